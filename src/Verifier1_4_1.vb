@@ -1,0 +1,71 @@
+Imports Zalrovan.Mos.Mos2016.Core
+
+''' <summary>
+''' Passes when the picture's caption text box holds an expected caption text and sits at nearly
+''' the same vertical offset as in the answer.
+''' </summary>
+Public Class Verifier1_4_1
+    Inherits AbstractWordprocessingDocumentVerifier
+
+    Private Const FileName As String = "neko2_bp.jpg"
+    ''' <summary>
+    ''' Graphic InnerText joins field instruction text with displayed text, so one form includes
+    ''' the SEQ field code text and the other holds only the displayed caption.
+    ''' </summary>
+    Private Shared ReadOnly MeanTexts As New List(Of String)({"図  SEQ 図 \* ARABIC 2ロシアンブルー", "図 2ロシアンブルー"})
+
+    Protected Overrides Function VerifyInner() As Boolean
+        Dim dWork As DocumentFormat.OpenXml.Wordprocessing.Drawing = Me.WorkDocument.GetDrawing(FileName)
+        If dWork Is Nothing Then
+            Return False
+        End If
+        Dim runWork As DocumentFormat.OpenXml.Wordprocessing.Run = dWork.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.Run).FirstOrDefault()
+        ' The caption is searched for only among the runs of the picture's own paragraph. The
+        ' first run holding AlternateContent is taken as the caption box, so another floating
+        ' object placed earlier in that paragraph would be picked instead.
+        Dim runWorkList As IEnumerable(Of DocumentFormat.OpenXml.Wordprocessing.Run) = runWork.Parent.Elements(Of DocumentFormat.OpenXml.Wordprocessing.Run).Where(Function(r) 0 < r.Elements(Of DocumentFormat.OpenXml.AlternateContent).Count)
+        If runWorkList Is Nothing OrElse runWorkList.Count = 0 Then
+            Return False
+        End If
+        Dim runWork2 As DocumentFormat.OpenXml.Wordprocessing.Run = runWorkList.FirstOrDefault()
+        Dim gWork As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Graphic) = runWork2.Descendants(Of DocumentFormat.OpenXml.Drawing.Graphic)()
+        If gWork Is Nothing OrElse gWork.Count = 0 Then
+            Return False
+        End If
+        Dim gWork2 As DocumentFormat.OpenXml.Drawing.Graphic = gWork.FirstOrDefault()
+        Dim dWork2 As DocumentFormat.OpenXml.Wordprocessing.Drawing = gWork2.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault()
+        ' Only an anchored, floating drawing has an Anchor, and the vertical offset read below
+        ' depends on it.
+        Dim anchorWork As DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor = dWork2.Elements(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor).FirstOrDefault()
+
+        ' The answer side is not null-checked, so the answer document must contain the same
+        ' picture, caption run and anchor or these lines throw.
+        Dim dAnswer As DocumentFormat.OpenXml.Wordprocessing.Drawing = Me.AnswerDocument.GetDrawing(FileName)
+        Dim runAnswer As DocumentFormat.OpenXml.Wordprocessing.Run = dAnswer.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.Run).FirstOrDefault()
+        Dim runAnswerList As IEnumerable(Of DocumentFormat.OpenXml.Wordprocessing.Run) = runAnswer.Parent.Elements(Of DocumentFormat.OpenXml.Wordprocessing.Run).Where(Function(r) 0 < r.Elements(Of DocumentFormat.OpenXml.AlternateContent).Count)
+        Dim runAnswer2 As DocumentFormat.OpenXml.Wordprocessing.Run = runAnswerList.FirstOrDefault()
+        Dim gAnswer As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Graphic) = runAnswer2.Descendants(Of DocumentFormat.OpenXml.Drawing.Graphic)()
+        Dim gAnswer2 As DocumentFormat.OpenXml.Drawing.Graphic = gAnswer.FirstOrDefault()
+        Dim dAnswer2 As DocumentFormat.OpenXml.Wordprocessing.Drawing = gAnswer2.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault()
+        Dim anchorAnswer As DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor = dAnswer2.Elements(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor).FirstOrDefault()
+
+
+        If Not MeanTexts.Contains(gWork2.InnerText) Then
+            Return False
+        End If
+
+        '図の縦位置が同一である許容範囲を設定
+        Dim testVal As Integer = CInt(anchorWork.VerticalPosition.PositionOffset.InnerText)
+        Dim answerVal As Integer = CInt(anchorAnswer.VerticalPosition.PositionOffset.InnerText)
+        ' PositionOffset is in EMUs (12,700 per point), so 15000 is about 1.2 pt. With an
+        ' answer offset of 500000, work offsets from 485000 through 515000 pass.
+        Dim val = 15000
+        If answerVal - val > testVal OrElse answerVal + val < testVal Then
+            Return False
+        End If
+
+        Return True
+
+    End Function
+
+End Class

@@ -1,0 +1,33 @@
+Imports DocumentFormat.OpenXml.Wordprocessing
+Imports Zalrovan.Mos.Mos2016.Core
+
+''' <summary>
+''' [1.5.3]文書内の表に"次の表"とキャプションを追加する
+''' </summary>
+''' <remarks></remarks>
+Public Class Verifier1_5_3
+    Inherits AbstractWordprocessingDocumentVerifier
+
+    Protected Overrides Function VerifyInner() As Boolean
+
+        ' A document without any table has no caption to check.
+        If workDocument.GetTables().Count = 0 Then
+            Return False
+        End If
+
+        Dim table_0 As Table = workDocument.GetTables().FirstOrDefault()
+        Dim answerTable_0 As Table = answerDocument.GetTables().FirstOrDefault()
+
+        Dim tablePro_0 As TableProperties = table_0.Elements(Of TableProperties)().FirstOrDefault()
+        Dim ansTablePro_0 As TableProperties = answerTable_0.Elements(Of TableProperties)().FirstOrDefault()
+
+        ' Only the first table of each document is compared, by the TableCaption value in its
+        ' properties.
+        If Not IsSameVal_OpenXmlLeafElement(tablePro_0.TableCaption, ansTablePro_0.TableCaption) Then
+            Return False
+        End If
+
+        Return True
+
+    End Function
+End Class

@@ -1,0 +1,318 @@
+Imports Zalrovan.Mos.Mos2016.Core
+Imports DocumentFormat.OpenXml.Wordprocessing
+Imports DocumentFormat.OpenXml
+
+
+''' <summary>
+''' Passes only when both documents have the same number of section properties and each pair,
+''' matched by position, has matching page borders.
+''' </summary>
+Public Class Verifier5_6_4
+    Inherits AbstractWordprocessingDocumentVerifier
+
+    Protected Overrides Function VerifyInner() As Boolean
+
+        Dim workSectionProperties = Me.WorkDocument.Body.Descendants(Of SectionProperties)()
+        Dim answerSectionProperties = Me.AnswerDocument.Body.Descendants(Of SectionProperties)()
+
+
+
+        ' Sections are paired by position, so an added or removed section break fails before any
+        ' border is compared.
+        If Not workSectionProperties.Count().Equals(answerSectionProperties.Count()) Then
+            Return False
+        End If
+
+        For i As Integer = 0 To workSectionProperties.Count - 1
+
+            If Not IsSamePageBorders(workSectionProperties.ElementAtOrDefault(i), answerSectionProperties.ElementAtOrDefault(i)) Then
+                Return False
+
+            End If
+        Next
+
+
+        Return True
+
+    End Function
+
+    ''' <summary>
+    ''' A work section with no page borders fails. OffsetFrom and all four edges must match the
+    ''' answer.
+    ''' </summary>
+    Private Function IsSamePageBorders(workSectionProperties As SectionProperties, answerSectionProperties As SectionProperties) As Boolean
+
+        If workSectionProperties Is Nothing Then Return False
+        Dim workpageBorders = workSectionProperties.Elements(Of PageBorders)().FirstOrDefault()
+
+        If workpageBorders Is Nothing Then Return False
+
+        Dim answerPageBorders = answerSectionProperties.Elements(Of PageBorders)().FirstOrDefault
+
+        If Not Me.IsSameVal_OpenXmlSimpleType(workpageBorders.OffsetFrom, answerPageBorders.OffsetFrom, Nothing) Then Return False
+
+        Dim workTopBorder = workpageBorders.TopBorder
+        Dim answerTopBorder = answerPageBorders.TopBorder
+        If Not Me.IsSameBorder(workTopBorder, answerTopBorder) Then Return False
+
+        Dim workLeftBorder = workpageBorders.LeftBorder
+        Dim answerLeftBorder = answerPageBorders.LeftBorder
+        If Not Me.IsSameBorder(workLeftBorder, answerLeftBorder) Then Return False
+
+        Dim workBottomBorder = workpageBorders.BottomBorder
+        Dim answerBottomBorder = answerPageBorders.BottomBorder
+        If Not Me.IsSameBorder(workBottomBorder, answerBottomBorder) Then Return False
+
+        Dim workRightBorder = workpageBorders.RightBorder
+        Dim answerRightBorder = answerPageBorders.RightBorder
+        If Not Me.IsSameBorder(workRightBorder, answerRightBorder) Then Return False
+
+        Return True
+
+
+    End Function
+End Class
+
+
+''' <summary>
+''' Only paragraphs directly under the body are searched, so text in tables, headers or shapes is
+''' not examined.
+''' </summary>
+Public Class Verifier5_6_5
+    Inherits AbstractWordprocessingDocumentVerifier
+
+    Private Const PreviousText As String = "セミナー"
+    Private Const TargetText As String = "研修"
+
+    Protected Overrides Function VerifyInner() As Boolean
+
+        Dim checkItems =
+            From p In Me.WorkDocument.Body.Elements(Of Paragraph)
+            Where p.InnerText.Contains(Verifier5_6_5.PreviousText)
+        ' Any remaining occurrence of PreviousText fails, even if TargetText is also present.
+        If checkItems.Count > 0 Then
+            Return False
+        End If
+
+        Dim checkItems2 =
+            From p In Me.WorkDocument.Body.Elements(Of Paragraph)
+            Where p.InnerText.Contains(Verifier5_6_5.TargetText)
+        ' Also requires TargetText to appear, so deleting the old word without replacing it is not
+        ' enough.
+        If checkItems2.Count <= 0 Then
+            Return False
+        End If
+
+        Return True
+
+    End Function
+
+End Class
+
+''' <summary>
+''' Compares the table-of-contents entries after the heading paragraph: same count, same hyperlink
+''' text and same number of Bold elements per entry.
+''' </summary>
+Public Class Verifier5_7_1
+    Inherits AbstractWordprocessingDocumentVerifier
+
+    Private Const MokujiStartText As String = "目次"
+
+    Protected Overrides Function VerifyInner() As Boolean
+
+        ' Entries start at the paragraph after the heading. NextSibling(Of Paragraph) skips
+        ' siblings that are not paragraphs.
+        Dim workMokujiStart = Me.WorkDocument.GetParagraph(MokujiStartText, False, False, True).NextSibling(Of Paragraph)
+        Dim answerMokujiStart = Me.AnswerDocument.GetParagraph(MokujiStartText, False, False, True).NextSibling(Of Paragraph)
+
+        If workMokujiStart Is Nothing Then
+            Return False
+        Else
+
+            Dim workMokujis = GetMokujiParagraphs(workMokujiStart)
+            Dim answerMokujis = GetMokujiParagraphs(answerMokujiStart)
+
+            If Not workMokujis.Count.Equals(answerMokujis.Count) Then
+                Return False
+            Else
+                For i As Integer = 0 To workMokujis.Count - 1
+
+                    Dim workMokuji = workMokujis.ElementAtOrDefault(i)
+                    Dim answerMokuji = answerMokujis.ElementAtOrDefault(i)
+
+                    Dim workMokujiStr = Me.GetText(workMokuji.GetFirstChild(Of Hyperlink))
+                    Dim answerMokujiStr = Me.GetText(answerMokuji.GetFirstChild(Of Hyperlink))
+
+                    If Not workMokujiStr.Equals(answerMokujiStr) Then
+                        Return False
+                    End If
+
+                    Dim workBolds = workMokuji.GetFirstChild(Of Hyperlink).Descendants(Of Bold)()
+                    Dim answerBolds = answerMokuji.GetFirstChild(Of Hyperlink).Descendants(Of Bold)()
+
+                    ' Only the number of Bold elements inside each entry's hyperlink is compared,
+                    ' not their values.
+                    If Not workBolds.Count.Equals(answerBolds.Count) Then
+                        Return False
+                    End If
+
+                Next
+
+                Return True
+
+            End If
+
+        End If
+
+    End Function
+
+    ''' <summary>
+    ''' Collects consecutive sibling paragraphs that each have a Hyperlink child and stops at the
+    ''' first one without. The list is empty when the start paragraph has none.
+    ''' </summary>
+    Private Function GetMokujiParagraphs(startParagraph As Paragraph) As IEnumerable(Of Paragraph)
+
+        Dim workMokujis As New List(Of Paragraph)
+        Dim mokujiParagraph = startParagraph
+        While mokujiParagraph.GetFirstChild(Of Hyperlink) IsNot Nothing
+            workMokujis.Add(mokujiParagraph)
+            mokujiParagraph = mokujiParagraph.NextSibling(Of Paragraph)
+        End While
+
+        Return workMokujis
+
+    End Function
+
+
+End Class
+
+''' <summary>
+''' Finds the paragraph holding TargetWordArtText and takes its first WordprocessingShape. It then
+''' compares the shape text and the first run's color, shadow and outline with the answer.
+''' </summary>
+Public Class Verifier5_7_2
+    Inherits AbstractWordprocessingDocumentVerifier
+
+    Private Const TargetWordArtText As String = "医食同源について"
+
+    Protected Overrides Function VerifyInner() As Boolean
+
+        Dim workParagraph = Me.WorkDocument.GetParagraph(TargetWordArtText, True, False, True)
+        Dim workWordArts = workParagraph.Descendants(Of DocumentFormat.OpenXml.Office2010.Word.DrawingShape.WordprocessingShape)
+        ' Fails when the paragraph holds no drawing shape.
+        If workWordArts Is Nothing OrElse workWordArts.Count = 0 Then
+            Return False
+        End If
+
+        Dim workWordArt = workWordArts.ElementAtOrDefault(0)
+        Dim workRun = workWordArt.Descendants(Of Run).FirstOrDefault
+
+        If workRun Is Nothing Then Return False
+
+        Dim answerParagraph = Me.AnswerDocument.GetParagraph(TargetWordArtText, True, False, True)
+        Dim answerWordArts = answerParagraph.Descendants(Of DocumentFormat.OpenXml.Office2010.Word.DrawingShape.WordprocessingShape)
+        Dim answerWordArt = answerWordArts.ElementAtOrDefault(0)
+        Dim answerRun = answerWordArts.ElementAtOrDefault(0).Descendants(Of Run).FirstOrDefault
+
+        ' The whole shape text must match exactly before any effects are compared.
+        If Not workWordArt.InnerText.Equals(answerWordArt.InnerText) Then
+            Return False
+        End If
+
+        Return Me.Compare(workRun, answerRun)
+
+    End Function
+
+    ''' <summary>
+    ''' Only the first RunProperties of each run is used. A run without properties on either side
+    ''' fails.
+    ''' </summary>
+    Private Function Compare(arg0 As Run, arg1 As Run) As Boolean
+        Dim runProp0 = arg0.Descendants(Of RunProperties).FirstOrDefault
+        Dim runProp1 = arg1.Descendants(Of RunProperties).FirstOrDefault
+
+        If runProp0 Is Nothing OrElse runProp1 Is Nothing Then Return False
+
+        ' Color is compared only when both runs set it, so a color missing on one side does not
+        ' fail the check.
+        If runProp0.Color IsNot Nothing AndAlso runProp1.Color IsNot Nothing AndAlso Not runProp0.Color.Val.Value.Equals(runProp1.Color.Val.Value) Then Return False
+
+        If Not Me.Compare(runProp0.Shadow14, runProp1.Shadow14) Then Return False
+
+        If Not Me.Compare(runProp0.TextOutlineEffect, runProp1.TextOutlineEffect) Then Return False
+
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' A shadow absent on both sides counts as a match, while one absent on only one side fails.
+    ''' </summary>
+    Private Function Compare(arg0 As DocumentFormat.OpenXml.Office2010.Word.Shadow, arg1 As DocumentFormat.OpenXml.Office2010.Word.Shadow) As Boolean
+        If arg0 Is Nothing AndAlso arg1 Is Nothing Then Return True
+        If arg0 Is Nothing Then Return False
+        If arg1 Is Nothing Then Return False
+
+        If Not Me.IsSameVal_OpenXmlSimpleType(arg0.Alignment, arg1.Alignment, Nothing) Then Return False
+
+        If Not Me.IsSameVal_OpenXmlSimpleType(arg0.BlurRadius, arg1.BlurRadius, Nothing) Then Return False
+
+        If Not Me.IsSameVal_OpenXmlSimpleType(arg0.DistanceFromText, arg1.DistanceFromText, Nothing) Then Return False
+
+        If Not Me.IsSameVal_OpenXmlSimpleType(arg0.DirectionAngle, arg1.DirectionAngle, Nothing) Then Return False
+
+        If Not arg0.XmlQualifiedName.Equals(arg1.XmlQualifiedName) Then Return False
+
+        ' Fails when exactly one shadow has an RGB color. When both lack one, that part passes.
+        If (arg0.RgbColorModelHex Is Nothing Xor arg1.RgbColorModelHex Is Nothing) Then Return False
+        If arg0.RgbColorModelHex IsNot Nothing AndAlso arg1.RgbColorModelHex IsNot Nothing Then
+            If Not Me.IsSameVal_OpenXmlSimpleType(arg0.RgbColorModelHex.Val, arg1.RgbColorModelHex.Val, Nothing) Then Return False
+        End If
+
+        Return True
+
+    End Function
+
+    ''' <summary>
+    ''' Uses the same absence rule as the shadow. Alignment, cap type, compound type and line width
+    ''' must then be equal.
+    ''' </summary>
+    Private Function Compare(arg0 As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect, arg1 As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect) As Boolean
+
+
+        If arg0 Is Nothing AndAlso arg1 Is Nothing Then Return True
+        If arg0 Is Nothing Then Return False
+        If arg1 Is Nothing Then Return False
+
+        If Not arg0.Alignment.Value.Equals(arg1.Alignment.Value) Then Return False
+
+        If Not arg0.CapType.Value.Equals(arg1.CapType.Value) Then Return False
+
+        If Not arg0.Compound.Value.Equals(arg1.Compound.Value) Then Return False
+
+        If Not arg0.LineWidth.Value.Equals(arg1.LineWidth.Value) Then Return False
+
+        If Not arg0.XmlQualifiedName.Equals(arg1.XmlQualifiedName) Then Return False
+
+        If Not arg0.XmlQualifiedName.Equals(arg1.XmlQualifiedName) Then Return False
+
+        Dim arg0SolidColorFillProperties = arg0.Elements(Of DocumentFormat.OpenXml.Office2010.Word.SolidColorFillProperties).FirstOrDefault
+        Dim arg1SolidColorFillProperties = arg1.Elements(Of DocumentFormat.OpenXml.Office2010.Word.SolidColorFillProperties).FirstOrDefault
+
+        ' Fill presence must agree. If only one outline has a solid fill, the check fails.
+        If (arg0SolidColorFillProperties Is Nothing Xor arg1SolidColorFillProperties Is Nothing) Then Return False
+
+        If arg0SolidColorFillProperties IsNot Nothing AndAlso arg1SolidColorFillProperties IsNot Nothing Then
+
+            If (arg0SolidColorFillProperties.RgbColorModelHex Is Nothing Xor arg1SolidColorFillProperties.RgbColorModelHex Is Nothing) Then
+                Return False
+            End If
+            If arg0SolidColorFillProperties.RgbColorModelHex IsNot Nothing AndAlso arg1SolidColorFillProperties.RgbColorModelHex IsNot Nothing Then
+                If Not Me.IsSameVal_OpenXmlSimpleType(arg0SolidColorFillProperties.RgbColorModelHex.Val, arg1SolidColorFillProperties.RgbColorModelHex.Val, Nothing) Then Return False
+
+            End If
+        End If
+
+        Return True
+
+    End Function
+End Class
