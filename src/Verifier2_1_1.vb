@@ -18,7 +18,7 @@ Public Class Verifier2_1_1
     ''' its replacement text.
     ''' </summary>
     Protected Overrides Function VerifyInner() As Boolean
-        Dim aclInfo As FileInfo = SettingsWorker2_1_1.GetMSO1033aclInfo()
+        Dim aclInfo As FileInfo = SettingsWorker5_1_4.GetMSO1033aclInfo()
         Dim aclInfoBytes As Byte() = File.ReadAllBytes(aclInfo.FullName)
 
         Dim nameBytes As List(Of Byte) = ToBytesData(targetName)

@@ -151,56 +151,56 @@ Public Class Verifier2_5_2
     ''' </summary>
     Protected Overrides Function VerifyInner() As Boolean
         ' 常に表示する記号 タブ記号
-        Dim showTabs = WordRegistry(Of Integer).ShowTabs.GetRegistoryInfo()
+        Dim showTabs = Word2013Registry(Of Integer).ShowTabs.GetRegistoryInfo()
 
         If showTabs.Value <> 1 Then
             Return False
         End If
 
         ' 常に表示する記号 スペース
-        Dim showSpaces = WordRegistry(Of Integer).ShowSpaces.GetRegistoryInfo()
+        Dim showSpaces = Word2013Registry(Of Integer).ShowSpaces.GetRegistoryInfo()
 
         If showSpaces.Value <> 0 Then
             Return False
         End If
 
         ' 常に表示する記号 段落記号
-        Dim showParaMarks = WordRegistry(Of Integer).ShowParaMarks.GetRegistoryInfo()
+        Dim showParaMarks = Word2013Registry(Of Integer).ShowParaMarks.GetRegistoryInfo()
 
         If showParaMarks.Value <> 0 Then
             Return False
         End If
 
         ' 常に表示する記号 隠し文字
-        Dim showHidden = WordRegistry(Of Integer).ShowHiddenText.GetRegistoryInfo()
+        Dim showHidden = Word2013Registry(Of Integer).ShowHiddenText.GetRegistoryInfo()
 
         If showHidden.Value <> 0 Then
             Return False
         End If
 
         ' 常に表示する記号 任意指定のハイフン
-        Dim showCondHyphens = WordRegistry(Of Integer).ShowCondHyphens.GetRegistoryInfo()
+        Dim showCondHyphens = Word2013Registry(Of Integer).ShowCondHyphens.GetRegistoryInfo()
 
         If showCondHyphens.Value <> 0 Then
             Return False
         End If
 
         ' 常に表示する記号 アンカー記号
-        Dim showAnchors = WordRegistry(Of Integer).ShowAnchors.GetRegistoryInfo()
+        Dim showAnchors = Word2013Registry(Of Integer).ShowAnchors.GetRegistoryInfo()
 
         If showAnchors.Value <> 1 Then
             Return False
         End If
 
         ' 常に表示する記号 任意指定の改行
-        Dim showOptBreaks = WordRegistry(Of Integer).ShowOptBreaks.GetRegistoryInfo()
+        Dim showOptBreaks = Word2013Registry(Of Integer).ShowOptBreaks.GetRegistoryInfo()
 
         If showOptBreaks.Value <> 0 Then
             Return False
         End If
 
         ' 常に表示する記号 すべての編集記号を表示する
-        Dim showAllFormatting = WordRegistry(Of Integer).ShowAllFormatting.GetRegistoryInfo()
+        Dim showAllFormatting = Word2013Registry(Of Integer).ShowAllFormatting.GetRegistoryInfo()
 
         If showAllFormatting.Value <> 0 Then
             Return False

@@ -2,6 +2,7 @@ Imports DocumentFormat.OpenXml
 Imports DocumentFormat.OpenXml.Wordprocessing
 Imports DocumentFormat.OpenXml.Drawing.Wordprocessing
 Imports DocumentFormat.OpenXml.Drawing
+Imports Anchor = DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor
 
 ''' <summary>
 ''' Checks the ellipse shape: wrapping, anchor bases, position inside a fixed region, exact size and

@@ -5,6 +5,7 @@ Imports DocumentFormat.OpenXml.Office2010.Word
 Imports DocumentFormat.OpenXml.Office2010.Word.DrawingShape
 Imports DocumentFormat.OpenXml.Wordprocessing
 Imports Zalrovan.Mos.Mos2016.Core
+Imports Anchor = DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor
 
 ''' <summary>
 ''' Compares the learner's text-box shape with the one in the answer and returns False on the

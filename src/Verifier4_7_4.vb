@@ -1,4 +1,5 @@
 Imports DocumentFormat.OpenXml.Wordprocessing
+Imports Zalrovan.Mos.Mos2016.Core
 Public Class Verifier4_7_4
 	Inherits Mos2016.Core.AbstractWordprocessingDocumentVerifier
 

@@ -32,31 +32,31 @@ Public Class Verifier5_5_5
     Private Function HasChechedEditMarks() As Boolean
 
         '編集記号のタブ文字(→) 
-        Dim showTabs = WordRegistry(Of Integer).ShowTabs.GetRegistoryInfo
+        Dim showTabs = Word2013Registry(Of Integer).ShowTabs.GetRegistoryInfo
         If showTabs.Value <> 0 Then Return False
         '編集記号のスペース(・) 
-        Dim showSpaces = WordRegistry(Of Integer).ShowSpaces.GetRegistoryInfo
+        Dim showSpaces = Word2013Registry(Of Integer).ShowSpaces.GetRegistoryInfo
         If showSpaces.Value <> 0 Then Return False
         '編集記号の段落(¶) 
-        Dim showParaMarks = WordRegistry(Of Integer).ShowParaMarks.GetRegistoryInfo
+        Dim showParaMarks = Word2013Registry(Of Integer).ShowParaMarks.GetRegistoryInfo
         If showParaMarks.Value <> 0 Then Return False
         '編集記号の隠し文字(点線) 
-        Dim showHiddenText = WordRegistry(Of Integer).ShowHiddenText.GetRegistoryInfo
+        Dim showHiddenText = Word2013Registry(Of Integer).ShowHiddenText.GetRegistoryInfo
         If showHiddenText.Value <> 1 Then Return False
 
         '編集記号の省略可能なハイフン(¬) 
-        Dim showCondHyphens = WordRegistry(Of Integer).ShowCondHyphens.GetRegistoryInfo
+        Dim showCondHyphens = Word2013Registry(Of Integer).ShowCondHyphens.GetRegistoryInfo
         If showCondHyphens.Value <> 0 Then Return False
         '編集記号のアンカー記号(⚓) 
-        Dim showAnchors = WordRegistry(Of Integer).ShowAnchors.GetRegistoryInfo
+        Dim showAnchors = Word2013Registry(Of Integer).ShowAnchors.GetRegistoryInfo
         If showAnchors.Value <> 0 Then Return False
 
         '編集記号の任意指定の境界(¬) 
-        Dim showOptBreaks = WordRegistry(Of Integer).ShowOptBreaks.GetRegistoryInfo
+        Dim showOptBreaks = Word2013Registry(Of Integer).ShowOptBreaks.GetRegistoryInfo
         If showOptBreaks.Value <> 0 Then Return False
 
         '書式記号の表示
-        Dim showAllFormatting = WordRegistry(Of Integer).ShowAllFormatting.GetRegistoryInfo
+        Dim showAllFormatting = Word2013Registry(Of Integer).ShowAllFormatting.GetRegistoryInfo
         If showAllFormatting.Value <> 0 Then Return False
 
         Return True
