@@ -257,7 +257,7 @@ Public Class Project4Tests
 
     <Fact>
     Public Sub Verifier4_5_5_ContentStatus()
-        ' The package rewrites its core properties on closing, without the cp prefix that Word
+        ' Mono's package rewrites its core properties on closing, without the cp prefix that Word
         ' writes and the class reads, so they are written in the zip itself.
         Dim core = Function(status As String) As String
                        Dim folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
