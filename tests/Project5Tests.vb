@@ -106,6 +106,21 @@ Public Class Project5Tests
     End Sub
 
     <Fact>
+    Public Sub Task5_1_5()
+        Dim text = "Word、Excelの基礎から活用までを実習し、ビジネスで役立つ文書作成とデータ活用方法を学びます。"
+        Dim done = Tbl("", Tc("内容", "<w:tcPr><w:vAlign w:val=""center""/></w:tcPr>") & Tc(text, "<w:tcPr><w:gridSpan w:val=""2""/></w:tcPr>"))
+        Assert.True(Grade("5.1.5", Write(done), Write(done)))
+        Assert.False(Grade("5.1.5", Write(Tbl("", Tc("内容", "<w:tcPr/>") & Tc(text, "<w:tcPr><w:gridSpan w:val=""2""/></w:tcPr>"))), Write(done)))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_1_6()
+        Dim boxes = AliasBox("作成者") & AliasBox("要約") & AliasBox("タイトル")
+        Assert.True(Grade("5.1.6", Write(Sdt(boxes)), Write(Sdt(boxes))))
+        Assert.False(Grade("5.1.6", Write(Sdt(boxes & AliasBox("サブタイトル"))), Write(Sdt(boxes))))
+    End Sub
+
+    <Fact>
     Public Sub Task5_2_1()
         Dim answer = Write(P("a") & "<w:sectPr><w:pgMar w:top=""1440"" w:bottom=""1440""/></w:sectPr>")
         Assert.True(Grade("5.2.1", Write(P("a") & "<w:sectPr><w:pgMar w:top=""1440"" w:bottom=""1440""/></w:sectPr>"), answer))
@@ -174,6 +189,207 @@ Public Class Project5Tests
         Dim done = P("計算式") & P(text, Pr("<w:jc w:val=""center""/><w:rPr><w:b/><w:sz w:val=""24""/></w:rPr>")) & P("例")
         Assert.True(Grade("5.3.4", Write(done), Write(done)))
         Assert.False(Grade("5.3.4", Write(P("計算式") & P(text) & P("例")), Write(done)))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_4_1()
+        Dim figure = Drw("<wp:inline><wp:docPr id=""1"" name=""図表 3""/></wp:inline>")
+        Dim done = figure & "<w:p><w:r><w:t xml:space=""preserve"">図表 </w:t></w:r><w:fldSimple w:instr="" SEQ 図表 \* ARABIC "">" &
+            "<w:r><w:t>1</w:t></w:r></w:fldSimple><w:r><w:t xml:space=""preserve""> ジャンプの種類</w:t></w:r></w:p>"
+        Assert.True(Grade("5.4.1", Write(done), Write(done)))
+        Assert.False(Grade("5.4.1", Write(figure & P("ジャンプの種類")), Write(done)))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_4_2()
+        Dim cells = Tc("8.4", "<w:tcPr><w:vAlign w:val=""center""/></w:tcPr>")
+        Assert.True(Grade("5.4.2", Write(Tbl("", cells, Grid("1200"))), Write(Tbl("", cells, Grid("1200")))))
+        Assert.False(Grade("5.4.2", Write(Tbl("", cells, Grid("3000"))), Write(Tbl("", cells, Grid("1200")))))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_4_3()
+        Dim sources = "<b:Sources xmlns:b=""http://schemas.openxmlformats.org/officeDocument/2006/bibliography"">{0}</b:Sources>"
+        Dim source = "<b:Source><b:Tag>Yam</b:Tag><b:SourceType>Book</b:SourceType><b:Author><b:Author><b:NameList><b:Person><b:Last>山田</b:Last>" &
+            "<b:First>太郎</b:First></b:Person></b:NameList></b:Author></b:Author><b:Publisher>技術出版</b:Publisher></b:Source>"
+        Dim answer = Write(P("a"), customXml:=String.Format(sources, source))
+        Assert.True(Grade("5.4.3", Write(P("a"), customXml:=String.Format(sources, source)), answer))
+        Assert.False(Grade("5.4.3", Write(P("a"), customXml:=String.Format(sources, "")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_4_4()
+        Dim text = "曲線的なコースを取るもの"
+        Dim done = "<w:p><w:r><w:br w:type=""page""/></w:r><w:r><w:t>" & text & "</w:t></w:r></w:p>"
+        Assert.True(Grade("5.4.4", Write(done), Write(done)))
+        Assert.False(Grade("5.4.4", Write(P(text)), Write(done)))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_5_1()
+        Dim style = "<w:style w:type=""paragraph"" w:styleId=""1""><w:name w:val=""heading 1""/><w:pPr><w:outlineLvl w:val=""0""/></w:pPr>" &
+            "<w:rPr><w:color w:val=""{0}""/></w:rPr></w:style>"
+        Dim answer = Write(P("a"), styles:=String.Format(style, "2E74B5"))
+        Assert.True(Grade("5.5.1", Write(P("a"), styles:=String.Format(style, "2E74B5")), answer))
+        Assert.False(Grade("5.5.1", Write(P("a"), styles:=String.Format(style, "000000")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_5_2()
+        Dim steps = {"茶葉を急須に入れる（１人当たり２ｇ程度）", "お湯を湯呑へそそぎ、お湯を７０度程度まで冷ます"}
+        Dim layout = "<dsp:drawing xmlns:dsp=""http://schemas.microsoft.com/office/drawing/2008/diagram"" " & Ns & "><dsp:spTree>" &
+            String.Concat(steps.Select(Function(s) "<dsp:sp><dsp:txBody><a:p><a:r><a:t>" & s & "</a:t></a:r></a:p></dsp:txBody></dsp:sp>")) & "</dsp:spTree></dsp:drawing>"
+        Dim diagram = Drw("<wp:inline><a:graphic><a:graphicData uri=""http://schemas.openxmlformats.org/drawingml/2006/diagram""/></a:graphic></wp:inline>")
+        Dim around = {P("おいしい入れ方（煎茶の場合）"), P("お茶に使用する水はお茶の味を左右します。")}
+        Dim answer = AddPart(Of DiagramPersistLayoutPart)(Write(around(0) & diagram & around(1)), layout)
+        Assert.True(Grade("5.5.2", AddPart(Of DiagramPersistLayoutPart)(Write(around(0) & diagram & around(1)), layout), answer))
+        Assert.False(Grade("5.5.2", Write(around(0) & String.Concat(steps.Select(Function(s) P(s))) & around(1)), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_5_3()
+        Dim answer = Write(P("1月～４月", NumPr()), numbering:=Numbering)
+        Assert.True(Grade("5.5.3", Write(P("1月～４月", NumPr()), numbering:=Numbering), answer))
+        Assert.False(Grade("5.5.3", Write(P("1月～４月"), numbering:=Numbering), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_5_4()
+        Dim heading = P("参考：都道府県別の摘採面積・生葉収穫量・荒茶生産量（上位12位まで）")
+        Dim done = heading & Tbl("", Tc("静岡県")) & P("お茶の効能")
+        Assert.True(Grade("5.5.4", Write(done), Write(done)))
+        Assert.False(Grade("5.5.4", Write(heading & P("お茶の効能")), Write(done)))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_5_6()
+        Dim done = P("産地") & P("静岡県", Pr("<w:pStyle w:val=""3""/>")) & P("鹿児島県")
+        Assert.True(Grade("5.5.6", Write(done), Write(done)))
+        Assert.False(Grade("5.5.6", Write(P("産地") & P("静岡県") & P("鹿児島県")), Write(done)))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_5_7()
+        Dim answer = WithBackground(Write(P("a")))
+        Assert.True(Grade("5.5.7", WithBackground(Write(P("a"))), answer))
+        Assert.False(Grade("5.5.7", Write(P("a")), answer))
+    End Sub
+
+    ''' <summary>Gives the document the page colour of a w:background.</summary>
+    Private Function WithBackground(path As String) As String
+        Using document = WordprocessingDocument.Open(path, True)
+            document.MainDocumentPart.Document.PrependChild(New DocumentFormat.OpenXml.Wordprocessing.DocumentBackground(
+                "<w:background " & Ns & " w:color=""FFF2CC""/>"))
+            document.MainDocumentPart.Document.Save()
+        End Using
+        Return path
+    End Function
+
+    <Fact>
+    Public Sub Task5_6_1()
+        Dim theme = "<a:theme " & Ns & " name=""{0}""><a:themeElements><a:clrScheme name=""{0}""/><a:fontScheme name=""{0}""/></a:themeElements></a:theme>"
+        Dim answer = AddPart(Of ThemePart)(Write(P("a")), String.Format(theme, "イオン"))
+        Assert.True(Grade("5.6.1", AddPart(Of ThemePart)(Write(P("a")), String.Format(theme, "イオン")), answer))
+        Assert.False(Grade("5.6.1", AddPart(Of ThemePart)(Write(P("a")), String.Format(theme, "Office")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_6_2()
+        Dim texts = {"5F　PC", "メール・ビジネス文書", "MS Office（基礎）", "MS Office（応用）"}
+        Dim answer = Write(String.Concat(texts.Select(Function(t) P(t, NumPr()))), numbering:=Numbering)
+        Assert.True(Grade("5.6.2", Write(String.Concat(texts.Select(Function(t) P(t, NumPr()))), numbering:=Numbering), answer))
+        Assert.False(Grade("5.6.2", Write(String.Concat(texts.Select(Function(t) P(t))), numbering:=Numbering), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_6_3()
+        Dim text = "申し込み確認書、筆記用具、事前アンケート用紙"
+        Assert.True(Grade("5.6.3", Write(P(text)), Write(P(text))))
+        Assert.False(Grade("5.6.3", Write(Tbl("", Tc(text))), Write(P(text))))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_6_4()
+        Dim done = P("a") & "<w:sectPr><w:pgBorders w:offsetFrom=""page""><w:top w:val=""single"" w:sz=""4"" w:space=""24""/></w:pgBorders></w:sectPr>"
+        Assert.True(Grade("5.6.4", Write(done), Write(done)))
+        Assert.False(Grade("5.6.4", Write(P("a") & "<w:sectPr/>"), Write(done)))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_6_5()
+        Assert.True(Grade("5.6.5", Write(P("研修のご案内")), Write(P("研修のご案内"))))
+        Assert.False(Grade("5.6.5", Write(P("セミナーのご案内")), Write(P("研修のご案内"))))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_7_1()
+        Dim done = P("目次") & "<w:p><w:hyperlink w:anchor=""_Toc1""><w:r><w:rPr><w:b/></w:rPr><w:t>医食同源</w:t></w:r></w:hyperlink></w:p>" & P("本文")
+        Assert.True(Grade("5.7.1", Write(done), Write(done)))
+        Assert.False(Grade("5.7.1", Write(P("目次") & P("本文")), Write(done)))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_7_2()
+        Dim done = Anchor(TextBox("<w:p><w:r>" & Effects("38100", "<w:color w:val=""C00000""/>") & "<w:t>医食同源について</w:t></w:r></w:p>"))
+        Assert.True(Grade("5.7.2", Write(done), Write(done)))
+        Assert.False(Grade("5.7.2", Write(P("医食同源について")), Write(done)))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_7_3()
+        Dim picture = Drw("<wp:anchor><wp:positionH relativeFrom=""margin""><wp:align>right</wp:align></wp:positionH><wp:positionV relativeFrom=""paragraph"">" &
+            "<wp:posOffset>0</wp:posOffset></wp:positionV>" & Pic("img_namuru.jpg", spPr:="<pic:spPr><a:prstGeom prst=""rect""/></pic:spPr>") & "</wp:anchor>")
+        Dim second = P("「医食同源」という言葉をご存知ですか？"), third = P("五味五色の効能と代表的な食べ物")
+        Assert.True(Grade("5.7.3", Write(second & picture & third), Write(second & picture & third)))
+        Assert.False(Grade("5.7.3", Write(picture & second & third), Write(second & picture & third)))
+    End Sub
+
+    <Fact>
+    Public Sub Task5_7_4()
+        Assert.True(Grade("5.7.4", Write(P("a") & "<w:sectPr><w:titlePg/></w:sectPr>"), Write(P("a") & "<w:sectPr><w:titlePg/></w:sectPr>")))
+        Assert.False(Grade("5.7.4", Write(P("a") & "<w:sectPr/>"), Write(P("a") & "<w:sectPr><w:titlePg/></w:sectPr>")))
+    End Sub
+
+End Class
+
+''' <summary>Tasks 5.x that read the user's files or Word's registry values.</summary>
+<Collection("UserSettings")>
+Public Class Project5UserSettingsTests
+
+    ''' <summary>An entry of the user's dictionary: two zero bytes, the length, a zero byte and the UTF-16 text.</summary>
+    Private Function Entry(word As String) As Byte()
+        Return New Byte() {0, 0, CByte(word.Length), 0}.Concat(Text.Encoding.Unicode.GetBytes(word)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub Task5_1_4()
+        Dim acl As New FileInfo(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft\Office", "MSO1033.acl"))
+        Dim saved = If(acl.Exists, File.ReadAllBytes(acl.FullName), Nothing)
+        Try
+            acl.Directory.Create()
+            File.WriteAllBytes(acl.FullName, Entry("pg").Concat(Entry("プログラム")).ToArray())
+            Assert.True(Grade("5.1.4", Write(P("a")), Write(P("a"))))
+            File.WriteAllBytes(acl.FullName, Entry("pc").Concat(Entry("パソコン")).ToArray())
+            Assert.False(Grade("5.1.4", Write(P("a")), Write(P("a"))))
+        Finally
+            If saved Is Nothing Then acl.Delete() Else File.WriteAllBytes(acl.FullName, saved)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Task5_5_5()
+        Dim table = "<w:tbl><w:tr><w:tc>" & P("日本国内で日常的に一番親しまれているお茶の種類です。") & "</w:tc></w:tr></w:tbl>"
+        Using key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Office\15.0\Word\Options")
+            Dim saved = key.GetValue("ShowHiddenText")
+            Try
+                key.SetValue("ShowHiddenText", 1)
+                Assert.True(Grade("5.5.5", Write(table), Write(table)))
+                key.DeleteValue("ShowHiddenText")
+                Assert.False(Grade("5.5.5", Write(table), Write(table)))
+            Finally
+                If saved IsNot Nothing Then key.SetValue("ShowHiddenText", saved)
+            End Try
+        End Using
     End Sub
 
 End Class
