@@ -74,14 +74,19 @@ Public Module Docx
     ''' <summary>Grades the task on the two files through the example, as the exam program does.</summary>
     Public Function Grade(task As String, work As String, answer As String, Optional real As Boolean = False) As Boolean
         Dim output As New IO.StringWriter()
-        Dim previous = Console.Out
-        Console.SetOut(output)
-        Try
-            Assert.Equal(0, Example.Program.Main(If(real, {"verify", task, work, answer, "real"}, {"verify", task, work, answer})))
-        Finally
-            Console.SetOut(previous)
-        End Try
+        SyncLock ConsoleLock
+            Dim previous = Console.Out
+            Console.SetOut(output)
+            Try
+                Assert.Equal(0, Example.Program.Main(If(real, {"verify", task, work, answer, "real"}, {"verify", task, work, answer})))
+            Finally
+                Console.SetOut(previous)
+            End Try
+        End SyncLock
         Return output.ToString().Trim().EndsWith("passed")
     End Function
+
+    ''' <summary>Held while the console is redirected, since test classes run in parallel.</summary>
+    Private ReadOnly ConsoleLock As New Object()
 
 End Module
