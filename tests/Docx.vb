@@ -89,7 +89,4 @@ Public Module Docx
         Return output.ToString().Trim().EndsWith("passed")
     End Function
 
-    ''' <summary>Held while the console is redirected, since test classes run in parallel.</summary>
-    Private ReadOnly ConsoleLock As New Object()
-
 End Module
