@@ -326,11 +326,12 @@ Public Class Project1SettingsTests
         Dim toolbar = "<mso:customUI xmlns:mso=""http://schemas.microsoft.com/office/2006/01/customui""><mso:ribbon><mso:qat><mso:documentControls>" &
             "<mso:control idQ=""mso:ZoomTwoPages"" visible=""true""/></mso:documentControls></mso:qat></mso:ribbon></mso:customUI>"
         Dim done = Project1Tests.AddPart(Of QuickAccessToolbarCustomizationsPart)(Write(P("a")), toolbar, True)
+        Dim answer = Project1Tests.AddPart(Of QuickAccessToolbarCustomizationsPart)(Write(P("a")), toolbar, True)
         Dim officeUI = Path.Combine(Zalrovan.Mos.Mos2016.Core.FileUtility.GetOfficeUiSettingsDirectory().FullName, "Word.officeUI")
-        WithFile(officeUI, Nothing, Sub() Project1Tests.Check("1.5.6", done, Write(P("a"))))
+        WithFile(officeUI, Nothing, Sub() Project1Tests.Check("1.5.6", done, Write(P("a")), answer))
         ' Added for all documents instead: Word.officeUI shows it, which fails in the real exam too.
         WithFile(officeUI, toolbar.Replace("2006/01", "2009/07").Replace("documentControls", "sharedControls"),
-                 Sub() Assert.False(Grade("1.5.6", done, done & ".answer.docx", True)))
+                 Sub() Assert.False(Grade("1.5.6", done, answer, True)))
     End Sub
 
 End Class
