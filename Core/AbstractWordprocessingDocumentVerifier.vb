@@ -101,7 +101,8 @@ Public MustInherit Class AbstractWordprocessingDocumentVerifier
     End Function
 
     ''' <summary>
-    ''' Same type, the same attributes (an on/off element without val is on) and the same children.
+    ''' Same type, the same attributes (an on/off element without val is on), the same text of a
+    ''' leaf text element (such as a position offset or an alignment) and the same children.
     ''' </summary>
     Protected Function IsSame(a As OpenXmlElement, b As OpenXmlElement) As Boolean
         If a Is Nothing OrElse b Is Nothing Then Return a Is b
@@ -117,6 +118,7 @@ Public MustInherit Class AbstractWordprocessingDocumentVerifier
             Dim value As String = Nothing
             If Not attributesA.TryGetValue(attribute.NamespaceUri & ":" & attribute.LocalName, value) OrElse value <> attribute.Value Then Return False
         Next
+        If TypeOf a Is OpenXmlLeafTextElement AndAlso a.InnerText <> b.InnerText Then Return False
         Return IsSameCollection(Of OpenXmlElement)(a.ChildElements, b.ChildElements, AddressOf IsSame)
     End Function
 
