@@ -152,9 +152,13 @@ Public Class WordprocessingDocument
         Return Body.Descendants(Of Table)().ToList()
     End Function
 
-    ''' <summary>The drawing whose name is the given one, or Nothing.</summary>
+    ''' <summary>
+    ''' The drawing whose name, or the name of its picture (the file name of an inserted picture),
+    ''' is the given one, or Nothing.
+    ''' </summary>
     Public Function GetDrawing(name As String) As Drawing
-        Return Body.Descendants(Of Drawing)().FirstOrDefault(Function(d) d.Descendants(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.DocProperties)().Any(Function(p) p.Name IsNot Nothing AndAlso p.Name.Value = name))
+        Return Body.Descendants(Of Drawing)().FirstOrDefault(Function(d) d.Descendants(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.DocProperties)().Any(Function(p) p.Name IsNot Nothing AndAlso p.Name.Value = name) OrElse
+                                                                 d.Descendants(Of Pictures.NonVisualDrawingProperties)().Any(Function(n) n.Name IsNot Nothing AndAlso n.Name.Value = name))
     End Function
 
     ''' <summary>The drawing whose text holds the given text, or Nothing.</summary>
