@@ -90,7 +90,7 @@ Public MustInherit Class AbstractWordprocessingDocumentVerifier
 
     ''' <summary>
     ''' Absent on both sides is the same, absent on one side only is different; otherwise the
-    ''' elements are the same when their attributes and children are.
+    ''' elements are the same when their attributes, text and children are (see IsSame).
     ''' </summary>
     Protected Function IsSameVal_OpenXmlLeafElement(a As OpenXmlElement, b As OpenXmlElement) As Boolean
         Return IsSame(a, b)

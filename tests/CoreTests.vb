@@ -58,7 +58,7 @@ Public Class CoreTests
     End Sub
 
     <Fact>
-    Public Sub RealRunsItsOwnCheckOnTheDocumentsTextOneLineAPargraph()
+    Public Sub RealRunsItsOwnCheckOnTheDocumentsTextOneLineAParagraph()
         Dim phrases = {"お電話でのお問い合わせ", "利用目的、利用希望日、活動内容についてご連絡ください", "利用開始", "当日、利用開始前に所定の手続きを行っていただきます。"}
         Dim answer = Write(String.Concat(phrases.Select(Function(t) P(t))) & P(""))
         Dim same = Write(String.Concat(phrases.Select(Function(t) P(t))))
@@ -78,14 +78,16 @@ Public Class CoreTests
         Assert.Contains("NullReferenceException", added)
     End Sub
 
+    ''' <summary>A table of task 1.3.4 whose grid column has the given attributes.</summary>
+    Private Function Grid(width As String) As String
+        Return Write("<w:tbl><w:tblGrid><w:gridCol" & width & "/></w:tblGrid><w:tr><w:tc>" & P("a") & "</w:tc></w:tr></w:tbl>")
+    End Function
+
     <Fact>
     Public Sub NumbersMayDifferByTheAllowedDifference()
-        Dim grid = Function(width As String) Write("<w:tbl><w:tblGrid><w:gridCol" & width & "/></w:tblGrid><w:tr><w:tc>" & P("a") & "</w:tc></w:tr></w:tbl>")
-        Dim answer = grid(" w:w=""1000""")
-        Assert.True(Passes(New Verifier1_3_4(), grid(" w:w=""950"""), answer))
-        Assert.False(Passes(New Verifier1_3_4(), grid(" w:w=""1051"""), answer))
-        Assert.True(Passes(New Verifier1_3_4(), grid(""), grid("")))
-        Assert.False(Passes(New Verifier1_3_4(), grid(""), answer))
+        Dim answer = Grid(" w:w=""1000""")
+        Assert.True(Passes(New Verifier1_3_4(), Grid(" w:w=""950"""), answer))
+        Assert.False(Passes(New Verifier1_3_4(), Grid(" w:w=""1051"""), answer))
     End Sub
 
     <Fact>
@@ -98,6 +100,8 @@ Public Class CoreTests
         Assert.True(Passes(New Verifier1_6_4(), list("", ""), answer))
         Assert.False(Passes(New Verifier1_6_4(), list(One, ""), answer))
         Assert.False(Passes(New Verifier1_6_4(), list(One, "<w:numPr><w:numId w:val=""2""/></w:numPr>"), answer))
+        Assert.True(Passes(New Verifier1_3_4(), Grid(""), Grid("")))
+        Assert.False(Passes(New Verifier1_3_4(), Grid(""), Grid(" w:w=""1000""")))
     End Sub
 
     <Fact>
