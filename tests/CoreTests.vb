@@ -16,18 +16,14 @@ Public Class CoreTests
         Return verifier.Verify(work, answer, If(real, VerifyMode.Real, VerifyMode.Practice))
     End Function
 
-    Private Function Anchored(anchor As String, graphic As String, Optional text As String = "") As String
+    Private Function Anchored(anchor As String, graphic As String) As String
         Return "<w:p><w:r><w:drawing><wp:anchor>" & anchor & "<a:graphic><a:graphicData>" & graphic &
-            "</a:graphicData></a:graphic></wp:anchor></w:drawing></w:r>" & text & "</w:p>"
+            "</a:graphicData></a:graphic></wp:anchor></w:drawing></w:r></w:p>"
     End Function
 
     Private Function Shape(geometry As String, paragraphs As String) As String
         Return "<wps:wsp><wps:spPr><a:prstGeom prst=""" & geometry & """/></wps:spPr><wps:txbx><w:txbxContent>" &
             paragraphs & "</w:txbxContent></wps:txbx></wps:wsp>"
-    End Function
-
-    Private Function Offsets(x As String, y As String) As String
-        Return "<wp:positionH relativeFrom=""column"">" & x & "</wp:positionH><wp:positionV relativeFrom=""paragraph"">" & y & "</wp:positionV>"
     End Function
 
     ''' <summary>The paragraph of task 1.6.3 with its style and, where given, its numbering.</summary>
@@ -60,8 +56,9 @@ Public Class CoreTests
     <Fact>
     Public Sub RealRunsItsOwnCheckOnTheDocumentsTextOneLineAParagraph()
         Dim phrases = {"お電話でのお問い合わせ", "利用目的、利用希望日、活動内容についてご連絡ください", "利用開始", "当日、利用開始前に所定の手続きを行っていただきます。"}
-        Dim answer = Write(String.Concat(phrases.Select(Function(t) P(t))) & P(""))
-        Dim same = Write(String.Concat(phrases.Select(Function(t) P(t))))
+        Dim lines = String.Concat(phrases.Select(Function(t) P(t)))
+        Dim answer = Write(lines & P(""))
+        Dim same = Write(lines)
         Dim joined = Write(P(String.Concat(phrases)))
         Assert.True(Passes(New Verifier3_6_1(), same, answer))
         Assert.False(Passes(New Verifier3_6_1(), joined, answer))
@@ -148,7 +145,8 @@ Public Class CoreTests
     <Fact>
     Public Sub APointPassesInsideTheGeometryOnly()
         Dim ellipse = Function(x As String) Write(Anchored(
-            Offsets("<wp:posOffset>" & x & "</wp:posOffset>", "<wp:posOffset>1000000</wp:posOffset>") & "<wp:extent cx=""9"" cy=""9""/><wp:wrapNone/>",
+            "<wp:positionH relativeFrom=""column""><wp:posOffset>" & x & "</wp:posOffset></wp:positionH>" &
+            "<wp:positionV relativeFrom=""paragraph""><wp:posOffset>1000000</wp:posOffset></wp:positionV><wp:extent cx=""9"" cy=""9""/><wp:wrapNone/>",
             Shape("ellipse", P("100人に聞いた"))))
         Assert.True(Passes(New Verifier3_5_7(), ellipse("-500000"), ellipse("-500000")))
         Assert.False(Passes(New Verifier3_5_7(), ellipse("0"), ellipse("-500000")))
