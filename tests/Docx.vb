@@ -76,17 +76,22 @@ Public Module Docx
 
     ''' <summary>Grades the task on the two files through the example, as the exam program does.</summary>
     Public Function Grade(task As String, work As String, answer As String, Optional real As Boolean = False) As Boolean
+        Return Start(If(real, {"verify", task, work, answer, "real"}, {"verify", task, work, answer})).EndsWith("passed")
+    End Function
+
+    ''' <summary>Starts the example, which must succeed, and gives what it printed.</summary>
+    Public Function Start(ParamArray args As String()) As String
         Dim output As New IO.StringWriter()
         SyncLock ConsoleLock
             Dim previous = Console.Out
             Console.SetOut(output)
             Try
-                Assert.Equal(0, Example.Program.Main(If(real, {"verify", task, work, answer, "real"}, {"verify", task, work, answer})))
+                Assert.Equal(0, Example.Program.Main(args))
             Finally
                 Console.SetOut(previous)
             End Try
         End SyncLock
-        Return output.ToString().Trim().EndsWith("passed")
+        Return output.ToString().Trim()
     End Function
 
 End Module

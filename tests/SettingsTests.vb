@@ -34,10 +34,6 @@ Public Class SettingsTests
         If IO.File.Exists(file) Then IO.File.Delete(file)
     End Sub
 
-    Private Sub Run(ParamArray args As String())
-        Assert.Equal(0, Example.Program.Main(args))
-    End Sub
-
     Private Sub WriteAll(files As String(), content As String)
         For Each f In files
             Directory.CreateDirectory(Path.GetDirectoryName(f))
@@ -51,13 +47,13 @@ Public Class SettingsTests
         Keeping(live.Concat(Backups("SettingsWorker5_1_4", "Normal.dotm", "MSO1033.acl")),
             Sub()
                 WriteAll(live, "user")
-                Run("backup", "5.1.4")
+                Start("backup", "5.1.4")
                 WriteAll(live, "candidate")
-                Run("backup", "5.1.4", "work")
+                Start("backup", "5.1.4", "work")
                 WriteAll(live, "changed")
-                Run("restore", "5.1.4")
+                Start("restore", "5.1.4")
                 Assert.All(live, Sub(f) Assert.Equal("user", File.ReadAllText(f)))
-                Run("restore", "5.1.4", "work")
+                Start("restore", "5.1.4", "work")
                 Assert.All(live, Sub(f) Assert.Equal("candidate", File.ReadAllText(f)))
             End Sub)
     End Sub
@@ -71,9 +67,9 @@ Public Class SettingsTests
                 For Each mode In {New String() {}, New String() {"work"}}
                     Array.ForEach(kept, AddressOf Remove)
                     WriteAll({sources}, "<Sources " & mode.Length & "/>")
-                    Run({"backup", "5.4.3"}.Concat(mode).ToArray())
+                    Start({"backup", "5.4.3"}.Concat(mode).ToArray())
                     Assert.False(File.Exists(sources))
-                    Run({"restore", "5.4.3"}.Concat(mode).ToArray())
+                    Start({"restore", "5.4.3"}.Concat(mode).ToArray())
                     Assert.Equal("<Sources " & mode.Length & "/>", File.ReadAllText(sources))
                 Next
             End Sub)
