@@ -71,16 +71,21 @@ Public Module Docx
         Return "<w:p>" & properties & "<w:r><w:t xml:space=""preserve"">" & text & "</w:t></w:r></w:p>"
     End Function
 
+    ''' <summary>Console.Out is one for the process: test classes that run in parallel take turns.</summary>
+    Private ReadOnly OutputLock As New Object()
+
     ''' <summary>Grades the task on the two files through the example, as the exam program does.</summary>
     Public Function Grade(task As String, work As String, answer As String, Optional real As Boolean = False) As Boolean
         Dim output As New IO.StringWriter()
-        Dim previous = Console.Out
-        Console.SetOut(output)
-        Try
-            Assert.Equal(0, Example.Program.Main(If(real, {"verify", task, work, answer, "real"}, {"verify", task, work, answer})))
-        Finally
-            Console.SetOut(previous)
-        End Try
+        SyncLock OutputLock
+            Dim previous = Console.Out
+            Console.SetOut(output)
+            Try
+                Assert.Equal(0, Example.Program.Main(If(real, {"verify", task, work, answer, "real"}, {"verify", task, work, answer})))
+            Finally
+                Console.SetOut(previous)
+            End Try
+        End SyncLock
         Return output.ToString().Trim().EndsWith("passed")
     End Function
 
