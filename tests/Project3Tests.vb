@@ -191,10 +191,208 @@ Public Class Project3Tests
         Assert.False(Grade("3.3.4", doc(""), answer))
     End Sub
 
+    <Fact>
+    Public Sub Task3_4_1()
+        Dim art = "<w:color w:val=""FFFFFF""/><w14:shadow w14:blurRad=""38100"" w14:dist=""19050"" w14:dir=""2700000"" w14:algn=""tl""><w14:srgbClr w14:val=""000000""/></w14:shadow>" &
+            "<w14:textOutline w14:w=""9525"" w14:cap=""flat"" w14:cmpd=""sng"" w14:algn=""ctr""/>"
+        Dim pos = "<wp:positionH relativeFrom=""margin""><wp:align>center</wp:align></wp:positionH><wp:positionV relativeFrom=""paragraph""><wp:posOffset>0</wp:posOffset></wp:positionV><wp:extent cx=""9"" cy=""9""/><wp:wrapNone/>"
+        Dim answer = Write(Para(Drawing(Shape("", Para(R("ザックリと日本の歴史", art))), Wps, pos:=pos)))
+        Assert.True(Grade("3.4.1", Write(Para(Drawing(Shape("", Para(R("ザックリと日本の歴史", art))), Wps, pos:=pos))), answer))
+        Assert.False(Grade("3.4.1", Write(P("ザックリと日本の歴史")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_4_2()
+        Dim doc = Function(w As Integer) Write(Tbl("", Cell("時代", "<w:tcW w:w=""" & w & """ w:type=""dxa""/>") & Cell("出来事", "<w:tcW w:w=""5000"" w:type=""dxa""/>")))
+        Dim answer = doc(1701)
+        Assert.True(Grade("3.4.2", doc(1701), answer))
+        Assert.False(Grade("3.4.2", doc(2000), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_4_3()
+        Dim source = Function(year As Integer) Write(P("a"), customXml:="<b:Sources xmlns:b=""http://schemas.openxmlformats.org/officeDocument/2006/bibliography""><b:Source><b:SourceType>Book</b:SourceType>" &
+            "<b:Author><b:Author><b:NameList><b:Person><b:Last>日本</b:Last><b:First>太郎</b:First></b:Person></b:NameList></b:Author></b:Author><b:Title>歴史入門</b:Title><b:Year>" & year & "</b:Year></b:Source></b:Sources>")
+        Dim answer = source(2016)
+        Assert.True(Grade("3.4.3", source(2016), answer))
+        Assert.False(Grade("3.4.3", source(2015), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_4_4()
+        Dim note = "<w:endnote w:id=""1""><w:p><w:r><w:rPr><w:rStyle w:val=""a5""/></w:rPr><w:endnoteRef/></w:r>" & R("外部からの侵入者を防ぐための堀") & "</w:p></w:endnote>"
+        Dim done = Function() Write(Para(R("集落の周りに「環濠"), "<w:r><w:rPr><w:rStyle w:val=""a5""/></w:rPr><w:endnoteReference w:id=""1""/></w:r>", R("」を巡らせた。")), endnotes:=note)
+        Dim answer = done()
+        Assert.True(Grade("3.4.4", done(), answer))
+        Assert.False(Grade("3.4.4", Write(P("集落の周りに「環濠（外部からの侵入者を防ぐための堀）」を巡らせた。")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_5_1()
+        Dim anchor = P("ただし、天候によっては中止する場合があります。") & P("マウンテンバイク")
+        Dim smartArt = Para(Drawing("", "http://schemas.openxmlformats.org/drawingml/2006/diagram"))
+        Dim after = P("マウンテンバイクは、荒地や悪路を走る専門の自転車で坂を駆け下りるスポーツです。")
+        Dim answer = Diagram(anchor & smartArt & after, "受付", "出発")
+        Assert.True(Grade("3.5.1", Diagram(anchor & smartArt & after, "受付", "出発"), answer))
+        Assert.False(Grade("3.5.1", Write(anchor & after), answer))
+        Assert.False(Grade("3.5.1", Diagram(smartArt & anchor & after, "受付", "出発"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_5_2()
+        Const Course = "3～4時間程度（初心者はガイドブックの所要時間の約1.5倍を目安）に目的のコースを選び、"
+        Dim link = "<w:hyperlink w:anchor=""_参考：高山植物"">" & R("高山植物") & "</w:hyperlink>"
+        Dim answer = Write(Para(R(Course), link, R("を楽しみましょう。")))
+        Assert.True(Grade("3.5.2", Write(Para(R(Course), link, R("を楽しみましょう。"))), answer))
+        Assert.False(Grade("3.5.2", Write(Para(R(Course), R("高山植物"), R("を楽しみましょう。"))), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_5_3()
+        Dim doc = Function(ln As String) Write(Para(Drawing(Shape(ln), Wps, "スクロール: 横 22")))
+        Dim answer = doc("<a:ln w=""28575""><a:solidFill><a:srgbClr val=""FF0000""/></a:solidFill></a:ln>")
+        Assert.True(Grade("3.5.3", doc("<a:ln w=""28575""><a:solidFill><a:srgbClr val=""FF0000""/></a:solidFill></a:ln>"), answer))
+        Assert.False(Grade("3.5.3", doc("<a:ln w=""12700""><a:solidFill><a:schemeClr val=""accent1""/></a:solidFill></a:ln>"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_5_5()
+        Dim theme = Function(name As String) AddPart(Of ThemePart)(Write(P("a")), "<a:theme " & Ns & " name=""" & name & """><a:themeElements><a:clrScheme name=""" & name &
+            """/><a:fontScheme name=""" & name & """/><a:fmtScheme name=""" & name & """/></a:themeElements></a:theme>")
+        Dim answer = theme("イオン")
+        Assert.True(Grade("3.5.5", theme("イオン"), answer))
+        Assert.False(Grade("3.5.5", theme("Office テーマ"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_5_6()
+        Dim answer = Write(P("a"), customXml:="<a/>")
+        Dim notDone = Write(P("a"), customXml:="<a/>")
+        Using document = WordprocessingDocument.Open(notDone, True)
+            document.PackageProperties.Creator = "日本太郎"
+        End Using
+        Assert.True(Grade("3.5.6", Write(P("a"), customXml:="<a/>"), answer))
+        Assert.False(Grade("3.5.6", notDone, answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_5_7()
+        Dim doc = Function(x As Integer) Write(Para(Drawing(Shape("<a:prstGeom prst=""ellipse""/>", P("100人に聞いた")), Wps, pos:="<wp:positionH relativeFrom=""column""><wp:posOffset>" & x &
+            "</wp:posOffset></wp:positionH><wp:positionV relativeFrom=""paragraph""><wp:posOffset>1200000</wp:posOffset></wp:positionV><wp:extent cx=""1440000"" cy=""900000""/><wp:wrapNone/>")))
+        Dim answer = doc(-640000)
+        Assert.True(Grade("3.5.7", doc(-600000), answer))
+        Assert.False(Grade("3.5.7", doc(0), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_6_1()
+        Dim flow = P("ご利用の流れ") & P("お電話でのお問い合わせ") & P("利用目的、利用希望日、活動内容についてご連絡ください") & P("利用開始") & P("当日、利用開始前に所定の手続きを行っていただきます。")
+        Dim answer = Write(flow)
+        For Each real In {False, True}
+            Assert.True(Grade("3.6.1", Write(flow), answer, real))
+            Assert.False(Grade("3.6.1", Write(P("ご利用の流れ")), answer, real))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Task3_6_2()
+        Dim page = "<w:sdt><w:sdtPr><w:docPartObj><w:docPartGallery w:val=""Page Numbers (Bottom of Page)""/><w:docPartUnique/></w:docPartObj></w:sdtPr><w:sdtContent>" &
+            Para("<w:pPr><w:jc w:val=""center""/></w:pPr><w:r><w:fldChar w:fldCharType=""begin""/></w:r><w:r><w:instrText xml:space=""preserve"">PAGE   \* MERGEFORMAT</w:instrText></w:r>",
+                 "<w:r><w:fldChar w:fldCharType=""separate""/></w:r>", R("1"), "<w:r><w:fldChar w:fldCharType=""end""/></w:r>") & "</w:sdtContent></w:sdt>"
+        Dim answer = Write(P("a"), settings:="", footer:=page)
+        Assert.True(Grade("3.6.2", Write(P("a"), settings:="", footer:=page), answer))
+        Assert.False(Grade("3.6.2", Write(P("a"), settings:=""), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_6_3()
+        Dim texts = {"宿泊施設", "本館", "大浴場×2、食堂、娯楽室", "別館", "中浴場×2、小浴場×4、娯楽室", "バンガロー", "キッチン、トイレ（浴場は本館または別館を利用）", "テント"}
+        Dim doc = Function(title As String) Write(String.Concat(texts.Select(Function(t, i) P(t, If(i Mod 2 = 1, "<w:pPr><w:numPr><w:ilvl w:val=""0""/><w:numId w:val=""1""/></w:numPr></w:pPr>", "")))),
+            numbering:="<w:numPicBullet w:numPicBulletId=""0""><w:pict><v:shape><v:imagedata o:title=""" & title & """/></v:shape></w:pict></w:numPicBullet><w:abstractNum w:abstractNumId=""0"">" &
+                "<w:lvl w:ilvl=""0""><w:numFmt w:val=""bullet""/><w:lvlPicBulletId w:val=""0""/></w:lvl></w:abstractNum><w:num w:numId=""1""><w:abstractNumId w:val=""0""/></w:num>")
+        Dim answer = doc("Leaf_bp")
+        Assert.True(Grade("3.6.3", doc("Leaf_bp"), answer))
+        Assert.False(Grade("3.6.3", doc("Star_bp"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_6_4()
+        Dim doc = Function(w As String) Write(Tbl("<w:tblPr><w:tblW " & w & "/></w:tblPr>", Cell("本館・別館")))
+        Dim answer = doc("w:w=""5000"" w:type=""pct""")
+        Assert.True(Grade("3.6.4", doc("w:w=""5000"" w:type=""pct"""), answer))
+        Assert.False(Grade("3.6.4", doc("w:w=""0"" w:type=""auto"""), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_6_5()
+        Const Fee = "宿泊料、施設使用料は原則として無料です。"
+        Dim mark = "<w:bookmarkStart w:id=""0"" w:name=""重要""/><w:bookmarkEnd w:id=""0""/>"
+        Dim answer = Write(Para(mark, R(Fee)))
+        Assert.True(Grade("3.6.5", Write(Para(mark, R(Fee))), answer))
+        Assert.False(Grade("3.6.5", Write(Para(R(Fee))), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_7_1()
+        Dim cover = Function(sdtPr As String) Write("<w:sdt><w:sdtPr><w:docPartObj><w:docPartGallery w:val=""Cover Pages""/><w:docPartUnique/></w:docPartObj></w:sdtPr><w:sdtContent>" &
+            Para(Drawing(Shape("<a:xfrm><a:off x=""0"" y=""0""/><a:ext cx=""5753100"" cy=""146304""/></a:xfrm>", "<w:sdt><w:sdtPr>" & sdtPr & "</w:sdtPr><w:sdtContent>" & P("歴史入門") &
+            "</w:sdtContent></w:sdt>"), Wps, pos:="<wp:extent cx=""6858000"" cy=""7068185""/>")) & "</w:sdtContent></w:sdt>" & P("a"))
+        Dim answer = cover("<w:alias w:val=""タイトル""/>")
+        Assert.True(Grade("3.7.1", cover("<w:alias w:val=""タイトル""/>"), answer))
+        Assert.False(Grade("3.7.1", cover("<w:alias w:val=""タイトル""/><w:showingPlcHdr/>"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_7_2()
+        Const Quote = "「九月二十日のころ、ある人に誘はれたてまつりて、明けくるまで月見ありくことはべりしに、・・・妻戸を今少しおしあけて月見るけしきなり。」"
+        Dim doc = Function(rPr As String) Write(P("たとえば、") & Para(R(Quote, rPr), R("（徒然草　第三十二段）")), styles:="<w:style w:type=""character"" w:styleId=""a5"">" &
+            "<w:name w:val=""Quote Char""/><w:rPr><w:i/><w:iCs/><w:color w:val=""404040"" w:themeColor=""text1"" w:themeTint=""BF""/></w:rPr></w:style>")
+        Dim answer = doc("<w:rStyle w:val=""a5""/>")
+        Assert.True(Grade("3.7.2", doc("<w:rStyle w:val=""a5""/>"), answer))
+        Assert.False(Grade("3.7.2", doc(""), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_7_3()
+        Dim mark = "<w:highlight w:val=""yellow""/>"
+        Dim answer = Write(Para(R("今回の"), R("科学調査結果", mark), R("をまとめます。")))
+        Assert.True(Grade("3.7.3", Write(Para(R("今回の"), R("科学調査結果", mark), R("をまとめます。"))), answer))
+        Assert.False(Grade("3.7.3", Write(Para(R("今回の科学調査結果をまとめます。"))), answer))
+        Assert.False(Grade("3.7.3", Write(Para(R("今回の", mark), R("科学調査結果", mark), R("をまとめます。"))), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Task3_7_4()
+        Dim doc = Function(effect As String) Write(Para(Drawing(Picture("図 1", spPr:="<a:effectLst>" & effect & "</a:effectLst>"))) & P("a"))
+        Dim reflection = "<a:reflection blurRad=""6350"" stA=""52000"" endA=""300"" endPos=""35000"" dir=""5400000"" sy=""-100000"" algn=""bl"" rotWithShape=""0""/>"
+        Dim answer = doc(reflection)
+        Assert.True(Grade("3.7.4", doc(reflection), answer))
+        Assert.False(Grade("3.7.4", doc(""), answer))
+    End Sub
+
 End Class
 
 ''' <summary>The tasks of project 3 that read the user's files: they run one at a time.</summary>
 <Collection("UserSettings")>
 Public Class Project3UserSettingsTests
+
+    <Fact>
+    Public Sub Task3_5_4()
+        Dim officeUi = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Microsoft", "Office", "Word.officeUI")
+        Dim qat = Function() Project3Tests.AddPart(Of QuickAccessToolbarCustomizationsPart)(Write(P("a")), "<mso:customUI xmlns:mso=""http://schemas.microsoft.com/office/2006/01/customui"">" &
+            "<mso:ribbon><mso:qat><mso:documentControls><mso:control idQ=""mso:PrintPreviewAndPrint"" visible=""true""/></mso:documentControls></mso:qat></mso:ribbon></mso:customUI>", True)
+        Dim answer = qat()
+        Assert.True(Grade("3.5.4", qat(), answer))
+        Assert.False(Grade("3.5.4", Write(P("a")), answer))
+        ' Added for all documents in Word's own file instead: a mistake, in the real exam too.
+        Directory.CreateDirectory(Path.GetDirectoryName(officeUi))
+        File.WriteAllText(officeUi, "<mso:customUI xmlns:mso=""http://schemas.microsoft.com/office/2009/07/customui""><mso:ribbon><mso:qat><mso:sharedControls>" &
+            "<mso:control idQ=""mso:PrintPreviewAndPrint"" visible=""true""/></mso:sharedControls></mso:qat></mso:ribbon></mso:customUI>")
+        Try
+            Assert.False(Grade("3.5.4", qat(), answer, real:=True))
+        Finally
+            File.Delete(officeUi)
+        End Try
+    End Sub
 
 End Class
