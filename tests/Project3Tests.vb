@@ -7,12 +7,12 @@ Public Class Project3Tests
     Private Const Wps As String = "http://schemas.microsoft.com/office/word/2010/wordprocessingShape"
 
     ''' <summary>A paragraph of the given parts (properties, runs).</summary>
-    Friend Shared Function Para(ParamArray parts As String()) As String
+    Private Shared Function Para(ParamArray parts As String()) As String
         Return "<w:p>" & String.Concat(parts) & "</w:p>"
     End Function
 
     ''' <summary>A run of the text, with run properties where some are given.</summary>
-    Friend Shared Function R(text As String, Optional rPr As String = "") As String
+    Private Shared Function R(text As String, Optional rPr As String = "") As String
         Return "<w:r>" & If(rPr = "", "", "<w:rPr>" & rPr & "</w:rPr>") & "<w:t xml:space=""preserve"">" & text & "</w:t></w:r>"
     End Function
 
@@ -26,7 +26,7 @@ Public Class Project3Tests
     End Function
 
     ''' <summary>A run holding a drawing: anchored by pos (positionH, positionV, extent, wrap) or inline.</summary>
-    Friend Shared Function Drawing(data As String, Optional uri As String = Pic, Optional name As String = "図 1", Optional pos As String = Nothing) As String
+    Private Shared Function Drawing(data As String, Optional uri As String = Pic, Optional name As String = "図 1", Optional pos As String = Nothing) As String
         Dim kind = If(pos Is Nothing, "inline", "anchor")
         Return "<w:r><w:drawing><wp:" & kind & ">" & If(pos, "<wp:extent cx=""9"" cy=""9""/>") & "<wp:docPr id=""1"" name=""" & name &
             """/><a:graphic><a:graphicData uri=""" & uri & """>" & data & "</a:graphicData></a:graphic></wp:" & kind & "></w:drawing></w:r>"
@@ -40,7 +40,7 @@ Public Class Project3Tests
     End Function
 
     ''' <summary>A shape with its shape properties and, where given, the paragraphs of its text box.</summary>
-    Friend Shared Function Shape(spPr As String, Optional text As String = Nothing) As String
+    Private Shared Function Shape(spPr As String, Optional text As String = Nothing) As String
         Return "<wps:wsp><wps:spPr>" & spPr & "</wps:spPr>" & If(text Is Nothing, "", "<wps:txbx><w:txbxContent>" & text & "</w:txbxContent></wps:txbx>") & "<wps:bodyPr/></wps:wsp>"
     End Function
 
@@ -382,16 +382,18 @@ Public Class Project3UserSettingsTests
         Dim qat = Function() Project3Tests.AddPart(Of QuickAccessToolbarCustomizationsPart)(Write(P("a")), "<mso:customUI xmlns:mso=""http://schemas.microsoft.com/office/2006/01/customui"">" &
             "<mso:ribbon><mso:qat><mso:documentControls><mso:control idQ=""mso:PrintPreviewAndPrint"" visible=""true""/></mso:documentControls></mso:qat></mso:ribbon></mso:customUI>", True)
         Dim answer = qat()
-        Assert.True(Grade("3.5.4", qat(), answer))
-        Assert.False(Grade("3.5.4", Write(P("a")), answer))
-        ' Added for all documents in Word's own file instead: a mistake, in the real exam too.
         Directory.CreateDirectory(Path.GetDirectoryName(officeUi))
-        File.WriteAllText(officeUi, "<mso:customUI xmlns:mso=""http://schemas.microsoft.com/office/2009/07/customui""><mso:ribbon><mso:qat><mso:sharedControls>" &
-            "<mso:control idQ=""mso:PrintPreviewAndPrint"" visible=""true""/></mso:sharedControls></mso:qat></mso:ribbon></mso:customUI>")
+        Dim before = If(File.Exists(officeUi), File.ReadAllText(officeUi), Nothing)
+        File.Delete(officeUi)
         Try
+            Assert.True(Grade("3.5.4", qat(), answer))
+            Assert.False(Grade("3.5.4", Write(P("a")), answer))
+            ' Added for all documents in Word's own file instead: a mistake, in the real exam too.
+            File.WriteAllText(officeUi, "<mso:customUI xmlns:mso=""http://schemas.microsoft.com/office/2009/07/customui""><mso:ribbon><mso:qat><mso:sharedControls>" &
+                "<mso:control idQ=""mso:PrintPreviewAndPrint"" visible=""true""/></mso:sharedControls></mso:qat></mso:ribbon></mso:customUI>")
             Assert.False(Grade("3.5.4", qat(), answer, real:=True))
         Finally
-            File.Delete(officeUi)
+            If before Is Nothing Then File.Delete(officeUi) Else File.WriteAllText(officeUi, before)
         End Try
     End Sub
 
