@@ -60,6 +60,17 @@ Public Module Docx
         Return path
     End Function
 
+    ''' <summary>Adds a part holding the XML to the main document part (or the package), and gives the path.</summary>
+    Public Function AddPart(Of T As {OpenXmlPart, IFixedContentTypePart})(path As String, xml As String, Optional toPackage As Boolean = False) As String
+        Using document = WordprocessingDocument.Open(path, True)
+            Dim container As OpenXmlPartContainer = If(toPackage, CType(document, OpenXmlPartContainer), document.MainDocumentPart)
+            Using writer As New IO.StreamWriter(container.AddNewPart(Of T)().GetStream())
+                writer.Write(xml)
+            End Using
+        End Using
+        Return path
+    End Function
+
     Private Sub Save(part As OpenXmlPart, root As String, inner As String)
         Using writer As New IO.StreamWriter(part.GetStream(IO.FileMode.Create))
             writer.Write("<w:" & root & " " & Ns & ">" & inner & "</w:" & root & ">")

@@ -23,17 +23,6 @@ Public Class Project1Tests
         End If
     End Sub
 
-    ''' <summary>Adds a part holding the XML to the main document part (or the package), and gives the path.</summary>
-    Friend Shared Function AddPart(Of T As {OpenXmlPart, IFixedContentTypePart})(path As String, xml As String, Optional toPackage As Boolean = False) As String
-        Using document = WordprocessingDocument.Open(path, True)
-            Dim container As OpenXmlPartContainer = If(toPackage, CType(document, OpenXmlPartContainer), document.MainDocumentPart)
-            Using writer As New StreamWriter(container.AddNewPart(Of T)().GetStream())
-                writer.Write(xml)
-            End Using
-        End Using
-        Return path
-    End Function
-
     ''' <summary>A paragraph of runs, each run given by its inside.</summary>
     Private Shared Function Para(ParamArray runs As String()) As String
         Return "<w:p>" & String.Concat(runs.Select(Function(r) "<w:r>" & r & "</w:r>")) & "</w:p>"
@@ -325,8 +314,8 @@ Public Class Project1SettingsTests
     Public Sub Task1_5_6_ZoomTwoPagesForTheDocument()
         Dim toolbar = "<mso:customUI xmlns:mso=""http://schemas.microsoft.com/office/2006/01/customui""><mso:ribbon><mso:qat><mso:documentControls>" &
             "<mso:control idQ=""mso:ZoomTwoPages"" visible=""true""/></mso:documentControls></mso:qat></mso:ribbon></mso:customUI>"
-        Dim done = Project1Tests.AddPart(Of QuickAccessToolbarCustomizationsPart)(Write(P("a")), toolbar, True)
-        Dim answer = Project1Tests.AddPart(Of QuickAccessToolbarCustomizationsPart)(Write(P("a")), toolbar, True)
+        Dim done = AddPart(Of QuickAccessToolbarCustomizationsPart)(Write(P("a")), toolbar, True)
+        Dim answer = AddPart(Of QuickAccessToolbarCustomizationsPart)(Write(P("a")), toolbar, True)
         Dim officeUI = Path.Combine(Zalrovan.Mos.Mos2016.Core.FileUtility.GetOfficeUiSettingsDirectory().FullName, "Word.officeUI")
         WithFile(officeUI, Nothing, Sub() Project1Tests.Check("1.5.6", done, Write(P("a")), answer))
         ' Added for all documents instead: Word.officeUI shows it, which fails in the real exam too.

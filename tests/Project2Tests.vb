@@ -44,13 +44,9 @@ Public Class Project2Tests
 
     ''' <summary>Adds a SmartArt drawing part to the document for each shape tree.</summary>
     Private Function WithDiagrams(path As String, ParamArray shapes As String()) As String
-        Using document = DocumentFormat.OpenXml.Packaging.WordprocessingDocument.Open(path, True)
-            For Each tree In shapes
-                Using writer As New StreamWriter(document.MainDocumentPart.AddNewPart(Of DocumentFormat.OpenXml.Packaging.DiagramPersistLayoutPart)().GetStream())
-                    writer.Write("<dsp:drawing xmlns:dsp='http://schemas.microsoft.com/office/drawing/2008/diagram' " & Ns & "><dsp:spTree>" & tree & "</dsp:spTree></dsp:drawing>")
-                End Using
-            Next
-        End Using
+        For Each tree In shapes
+            AddPart(Of DocumentFormat.OpenXml.Packaging.DiagramPersistLayoutPart)(path, "<dsp:drawing xmlns:dsp='http://schemas.microsoft.com/office/drawing/2008/diagram' " & Ns & "><dsp:spTree>" & tree & "</dsp:spTree></dsp:drawing>")
+        Next
         Return path
     End Function
 

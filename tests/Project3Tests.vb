@@ -44,17 +44,6 @@ Public Class Project3Tests
         Return "<wps:wsp><wps:spPr>" & spPr & "</wps:spPr>" & If(text Is Nothing, "", "<wps:txbx><w:txbxContent>" & text & "</w:txbxContent></wps:txbx>") & "<wps:bodyPr/></wps:wsp>"
     End Function
 
-    ''' <summary>Adds a part of the given XML to the main part (or the package) of the written file.</summary>
-    Friend Shared Function AddPart(Of T As {OpenXmlPart, IFixedContentTypePart})(path As String, xml As String, Optional toPackage As Boolean = False) As String
-        Using document = WordprocessingDocument.Open(path, True)
-            Dim part As OpenXmlPart = If(toPackage, document.AddNewPart(Of T)(), document.MainDocumentPart.AddNewPart(Of T)())
-            Using writer As New StreamWriter(part.GetStream())
-                writer.Write(xml)
-            End Using
-        End Using
-        Return path
-    End Function
-
     ''' <summary>A document with a SmartArt diagram whose shapes hold the texts, after the body given.</summary>
     Private Shared Function Diagram(body As String, ParamArray texts As String()) As String
         Return AddPart(Of DiagramPersistLayoutPart)(Write(body), "<dsp:drawing xmlns:dsp=""http://schemas.microsoft.com/office/drawing/2008/diagram"" " & Ns & "><dsp:spTree>" &
@@ -379,7 +368,7 @@ Public Class Project3UserSettingsTests
     <Fact>
     Public Sub Task3_5_4()
         Dim officeUi = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Microsoft", "Office", "Word.officeUI")
-        Dim qat = Function() Project3Tests.AddPart(Of QuickAccessToolbarCustomizationsPart)(Write(P("a")), "<mso:customUI xmlns:mso=""http://schemas.microsoft.com/office/2006/01/customui"">" &
+        Dim qat = Function() AddPart(Of QuickAccessToolbarCustomizationsPart)(Write(P("a")), "<mso:customUI xmlns:mso=""http://schemas.microsoft.com/office/2006/01/customui"">" &
             "<mso:ribbon><mso:qat><mso:documentControls><mso:control idQ=""mso:PrintPreviewAndPrint"" visible=""true""/></mso:documentControls></mso:qat></mso:ribbon></mso:customUI>", True)
         Dim answer = qat()
         Directory.CreateDirectory(Path.GetDirectoryName(officeUi))

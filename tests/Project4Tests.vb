@@ -1,3 +1,4 @@
+Imports DocumentFormat.OpenXml.Packaging
 ''' <summary>
 ''' Tasks 4.x through the example: the done work passes against the model answer, the work
 ''' before the task (or with a wrong setting that the class checks) fails.
@@ -48,17 +49,10 @@ Public Class Project4Tests
             String.Concat(texts.Select(Function(t) "<dsp:sp><dsp:txBody><a:p><a:r><a:t>" & t & "</a:t></a:r></a:p></dsp:txBody></dsp:sp>")) & "</dsp:spTree></dsp:drawing>"
     End Function
 
-    ''' <summary>
-    ''' Writes xml into a part of the .docx and gives its path: "layout" and "style" add a diagram
-    ''' part, otherwise it is the main document part.
-    ''' </summary>
-    Private Function Put(path As String, kind As String, xml As String) As String
-        Using document = DocumentFormat.OpenXml.Packaging.WordprocessingDocument.Open(path, True)
-            Dim main = document.MainDocumentPart
-            Dim part As DocumentFormat.OpenXml.Packaging.OpenXmlPart = main
-            If kind = "layout" Then part = main.AddNewPart(Of DocumentFormat.OpenXml.Packaging.DiagramPersistLayoutPart)()
-            If kind = "style" Then part = main.AddNewPart(Of DocumentFormat.OpenXml.Packaging.DiagramStylePart)()
-            Using writer As New StreamWriter(part.GetStream(FileMode.Create))
+    ''' <summary>Writes xml as the main document part of the .docx and gives its path.</summary>
+    Private Function PutMain(path As String, xml As String) As String
+        Using document = WordprocessingDocument.Open(path, True)
+            Using writer As New StreamWriter(document.MainDocumentPart.GetStream(FileMode.Create))
                 writer.Write(xml)
             End Using
         End Using
@@ -124,7 +118,7 @@ Public Class Project4Tests
 
     <Fact>
     Public Sub Verifier4_2_2_SmartArtStyle()
-        Dim smart = Function(style As String) Put(Write(P("a") & "<w:p>" & SmartArt & "</w:p>"), "style",
+        Dim smart = Function(style As String) AddPart(Of DiagramStylePart)(Write(P("a") & "<w:p>" & SmartArt & "</w:p>"),
             "<dgm:styleDef xmlns:dgm=""" & Dgm & """ uniqueId=""urn:microsoft.com/office/officeart/2005/8/quickstyle/" & style & """/>")
         Dim done = smart("3d2")
         Assert.True(Grade("4.2.2", done, done))
@@ -159,7 +153,7 @@ Public Class Project4Tests
     <Fact>
     Public Sub Verifier4_3_1_SmartArtBetweenTheHeadings()
         Dim body = P("フランスの格付け") & "<w:p>" & SmartArt & "</w:p>" & P("フランスは世界有数のワインの生産地です。")
-        Dim done = Put(Write(body), "layout", Layout("AOC", "VDQS"))
+        Dim done = AddPart(Of DiagramPersistLayoutPart)(Write(body), Layout("AOC", "VDQS"))
         Assert.True(Grade("4.3.1", done, done))
         Assert.False(Grade("4.3.1", Write(P("フランスの格付け") & P("フランスは世界有数のワインの生産地です。")), done))
     End Sub
@@ -217,7 +211,7 @@ Public Class Project4Tests
 
     <Fact>
     Public Sub Verifier4_4_4_PageColor()
-        Dim page = Function(tint As String) Put(Write(""), "main", "<w:document " & Ns & "><w:background w:color=""FFD966"" w:themeColor=""accent4"" w:themeTint=""" & tint & """/><w:body>" & P("a") & "</w:body></w:document>")
+        Dim page = Function(tint As String) PutMain(Write(""), "<w:document " & Ns & "><w:background w:color=""FFD966"" w:themeColor=""accent4"" w:themeTint=""" & tint & """/><w:body>" & P("a") & "</w:body></w:document>")
         Dim done = page("99")
         Assert.True(Grade("4.4.4", done, done))
         Assert.False(Grade("4.4.4", page("66"), done))
@@ -225,9 +219,9 @@ Public Class Project4Tests
 
     <Fact>
     Public Sub Verifier4_5_1_SmartArtTexts()
-        Dim done = Put(Write("<w:p>" & SmartArt & "</w:p>"), "layout", Layout("資産", "負債", "資本"))
+        Dim done = AddPart(Of DiagramPersistLayoutPart)(Write("<w:p>" & SmartArt & "</w:p>"), Layout("資産", "負債", "資本"))
         Assert.True(Grade("4.5.1", done, done))
-        Assert.False(Grade("4.5.1", Put(Write("<w:p>" & SmartArt & "</w:p>"), "layout", Layout("資産", "負債", "")), done))
+        Assert.False(Grade("4.5.1", AddPart(Of DiagramPersistLayoutPart)(Write("<w:p>" & SmartArt & "</w:p>"), Layout("資産", "負債", "")), done))
     End Sub
 
     <Fact>
@@ -291,9 +285,9 @@ Public Class Project4Tests
 
     <Fact>
     Public Sub Verifier4_6_1_SmartArtTexts()
-        Dim done = Put(Write("<w:p>" & SmartArt & "</w:p>"), "layout", Layout("簿記", "仕訳", "決算"))
+        Dim done = AddPart(Of DiagramPersistLayoutPart)(Write("<w:p>" & SmartArt & "</w:p>"), Layout("簿記", "仕訳", "決算"))
         Assert.True(Grade("4.6.1", done, done))
-        Assert.False(Grade("4.6.1", Put(Write("<w:p>" & SmartArt & "</w:p>"), "layout", Layout("簿記", "仕訳")), done))
+        Assert.False(Grade("4.6.1", AddPart(Of DiagramPersistLayoutPart)(Write("<w:p>" & SmartArt & "</w:p>"), Layout("簿記", "仕訳")), done))
     End Sub
 
     <Fact>

@@ -71,16 +71,6 @@ Public Class Project5Tests
             "<w14:solidFill><w14:srgbClr w14:val=""FF0000""/></w14:solidFill></w14:textOutline></w:rPr>"
     End Function
 
-    ''' <summary>Adds a part of type T holding the xml to the document.</summary>
-    Private Function AddPart(Of T As {OpenXmlPart, IFixedContentTypePart})(path As String, xml As String) As String
-        Using document = WordprocessingDocument.Open(path, True)
-            Using writer As New StreamWriter(document.MainDocumentPart.AddNewPart(Of T)().GetStream())
-                writer.Write(xml)
-            End Using
-        End Using
-        Return path
-    End Function
-
     <Fact>
     Public Sub Task5_1_1()
         Dim box = Sdt(AliasBox("要約", "<w:rPr><w:color w:val=""FF0000""/></w:rPr>")) & P(Title) & P("日時")
