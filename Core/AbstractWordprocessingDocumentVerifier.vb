@@ -142,11 +142,12 @@ Public MustInherit Class AbstractWordprocessingDocumentVerifier
             IsSameVal_OpenXmlSimpleType(work.Left, answer.Left, left)
     End Function
 
-    ''' <summary>Line style, width, spacing and colour of a border.</summary>
+    ''' <summary>Line style, width, spacing, colour, shadow and 3-D frame of a border.</summary>
     Protected Function IsSameBorder(a As BorderType, b As BorderType) As Boolean
         If a Is Nothing OrElse b Is Nothing Then Return a Is b
         Return IsSameVal_OpenXmlSimpleType(a.Val, b.Val) AndAlso IsSameVal_OpenXmlSimpleType(a.Size, b.Size) AndAlso
-            IsSameVal_OpenXmlSimpleType(a.Space, b.Space) AndAlso IsSameVal_OpenXmlSimpleType(a.Color, b.Color)
+            IsSameVal_OpenXmlSimpleType(a.Space, b.Space) AndAlso IsSameVal_OpenXmlSimpleType(a.Color, b.Color) AndAlso
+            IsSameVal_OpenXmlSimpleType(a.Shadow, b.Shadow) AndAlso IsSameVal_OpenXmlSimpleType(a.Frame, b.Frame)
     End Function
 
     Protected Function IsSameParagraphBorders(a As ParagraphBorders, b As ParagraphBorders) As Boolean

@@ -29,8 +29,13 @@ Public NotInheritable Class LogUtility
 
     ''' <summary>Appends the exception, its kind and the message to the log file.</summary>
     Public Shared Sub WriteException(ex As Exception, type As TraceEventType, message As String)
-        Directory.CreateDirectory(Path.GetDirectoryName(LogFile))
-        File.AppendAllText(LogFile, String.Format("{0:o} {1} {2}{3}{4}{3}", DateTime.Now, type, message, Environment.NewLine, ex))
+        ' One writer at a time: verifiers that fail together must not lock each other out of the file.
+        SyncLock Lock
+            Directory.CreateDirectory(Path.GetDirectoryName(LogFile))
+            File.AppendAllText(LogFile, String.Format("{0:o} {1} {2}{3}{4}{3}", DateTime.Now, type, message, Environment.NewLine, ex))
+        End SyncLock
     End Sub
+
+    Private Shared ReadOnly Lock As New Object
 
 End Class

@@ -93,7 +93,7 @@ Public Class WordprocessingDocument
     End Property
 
     ''' <summary>Every paragraph of the body in document order.</summary>
-    Public Function GetParagraphs() As List(Of Paragraph)
+    Public Function GetParagraphs() As IEnumerable(Of Paragraph)
         Return Body.Descendants(Of Paragraph)().ToList()
     End Function
 
@@ -125,7 +125,7 @@ Public Class WordprocessingDocument
         End Get
     End Property
 
-    ''' <summary>A paragraph with its text: that of its runs, text boxes included.</summary>
+    ''' <summary>A paragraph with its text: that of its runs, text boxes included; a tab gives vbTab.</summary>
     Public Class ParagraphWrapper
         Public ReadOnly Property Document As WordprocessingDocument
         Public ReadOnly Property Source As Paragraph
@@ -137,7 +137,7 @@ Public Class WordprocessingDocument
 
         Public ReadOnly Property Text As String
             Get
-                Return String.Concat(Source.Descendants(Of Text)().Select(Function(t) t.Text))
+                Return String.Concat(Source.Descendants().Where(Function(e) TypeOf e Is Text OrElse TypeOf e Is TabChar).Select(Function(e) If(TypeOf e Is TabChar, vbTab, e.InnerText)))
             End Get
         End Property
 

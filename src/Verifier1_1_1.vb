@@ -53,7 +53,7 @@ Public Class Verifier1_1_1
         Dim answerDocGrid = answerSection.Descendants(Of DocGrid)().FirstOrDefault
 
         Dim answerPageSize = answerSection.Elements(Of PageSize)().FirstOrDefault
-        Dim answerWorkPageMargin = answerSection.Elements(Of PageMargin).FirstOrDefault
+        Dim answerWorkPageMargin = targetSection.Elements(Of PageMargin).FirstOrDefault
         Dim answerAnswerPageMargin = answerSection.Elements(Of PageMargin).FirstOrDefault
 
         If Not ComparePageMargin(answerWorkPageMargin,

@@ -77,7 +77,7 @@ Public Class Verifier3_3_1
 
         If Not prv.ParagraphProperties.Justification Is Nothing Then Return False
         If Not prv.ParagraphProperties.ParagraphMarkRunProperties Is Nothing Then
-            If meanParagraph.ParagraphProperties.ParagraphMarkRunProperties.Elements(Of Italic).Count = 0 Then Return False
+            If prv.ParagraphProperties.ParagraphMarkRunProperties.Elements(Of Italic).Count > 0 Then Return False
         End If
         For Each run In prv.Elements(Of Run)()
             ' Runs without properties are skipped, so plain unformatted runs pass.

@@ -12,8 +12,7 @@ Public Class Verifier4_2_4
 
     Private Const TargetText As String = "編み始める前に自分のゲージを編んでみて、作品のゲージと照らし合わせましょう。"
     ''' <summary>
-    ''' Vertical posOffset bounds in EMUs, kept as text because they are compared with the
-    ''' offset's text.
+    ''' Vertical posOffset bounds in EMUs, kept as text like the offset's text.
     ''' </summary>
     Private Const HeightMin As String = "100965"
     Private Const HeightMax As String = "114935"
@@ -78,9 +77,8 @@ Public Class Verifier4_2_4
             Return True
         End If
 
-        ' This is a text comparison. With six-digit offsets it follows numeric order, so
-        ' "105000" passes and "120000" fails.
-        If workText < HeightMin OrElse HeightMax < workText Then
+        ' The offsets are compared as numbers, so "105000" passes and "120000" or "1100000" fails.
+        If CLng(workText) < CLng(HeightMin) OrElse CLng(HeightMax) < CLng(workText) Then
             Return False
         End If
 

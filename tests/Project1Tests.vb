@@ -68,9 +68,12 @@ Public Class Project1Tests
     Public Sub Task1_1_1_LastSection()
         Dim landscape = "<w:pgSz w:w=""16838"" w:h=""11906"" w:orient=""landscape""/>"
         Dim grid = "<w:docGrid w:type=""lines"" w:linePitch=""360""/>"
-        Dim done = "<w:p w:rsidR=""00A1""><w:pPr><w:sectPr>" & landscape & "</w:sectPr></w:pPr></w:p>" &
-            "<w:p w:rsidR=""00B2""/><w:sectPr w:rsidR=""00B2""><w:pgSz w:w=""11906"" w:h=""16838""/>" & grid & "</w:sectPr>"
-        Check("1.1.1", Write(done), Write("<w:p w:rsidR=""00A1""/><w:sectPr w:rsidR=""00A1"">" & landscape & grid & "</w:sectPr>"))
+        Dim done = Function(margin As String) Write("<w:p w:rsidR=""00A1""><w:pPr><w:sectPr>" & landscape & "</w:sectPr></w:pPr></w:p>" &
+            "<w:p w:rsidR=""00B2""/><w:sectPr w:rsidR=""00B2""><w:pgSz w:w=""11906"" w:h=""16838""/><w:pgMar w:top=""" & margin & """ w:right=""1701"" w:bottom=""1701"" w:left=""" & margin & """/>" & grid & "</w:sectPr>")
+        Dim answer = done("1440")
+        Check("1.1.1", done("1440"), Write("<w:p w:rsidR=""00A1""/><w:sectPr w:rsidR=""00A1"">" & landscape & grid & "</w:sectPr>"), answer)
+        ' The new section is right but its top and left margins are not the answer's.
+        Assert.False(Grade("1.1.1", done("720"), answer))
     End Sub
 
     <Fact>

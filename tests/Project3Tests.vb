@@ -76,6 +76,9 @@ Public Class Project3Tests
         Dim answer = Columns("<w:cols w:num=""2"" w:space=""425"" w:sep=""1""/>")
         Assert.True(Grade("3.1.3", Columns("<w:cols w:num=""2"" w:space=""425"" w:sep=""1""/>"), answer))
         Assert.False(Grade("3.1.3", Columns("<w:cols w:num=""2"" w:space=""425""/>"), answer))
+        ' The two columns run to the end: the body's own sectPr closes them.
+        Assert.True(Grade("3.1.3", Write(P("", "<w:pPr><w:sectPr><w:type w:val=""continuous""/><w:docGrid w:type=""lines"" w:linePitch=""360""/></w:sectPr></w:pPr>") &
+            P("目は暗いところで膨らみます。") & "<w:sectPr><w:type w:val=""continuous""/><w:cols w:num=""2"" w:space=""425"" w:sep=""1""/></w:sectPr>"), answer))
     End Sub
 
     <Fact>
@@ -149,10 +152,13 @@ Public Class Project3Tests
     <Fact>
     Public Sub Task3_3_1()
         Dim table = Tbl("<w:tblPr><w:jc w:val=""center""/></w:tblPr>", "<w:trPr/>" & Cell("日本の文化遺産"))
-        Dim doc = Function(rPr As String) Write(P("世界遺産", "<w:pPr><w:pStyle w:val=""1""/></w:pPr>") & Para("<w:pPr><w:jc w:val=""right""/></w:pPr>", R("2016年12月現在", rPr)) & table)
-        Dim answer = doc("<w:i/>")
-        Assert.True(Grade("3.3.1", doc("<w:i/>"), answer))
-        Assert.False(Grade("3.3.1", doc("<w:b/>"), answer))
+        Dim doc = Function(rPr As String, mark As String) Write(P("世界遺産", "<w:pPr><w:pStyle w:val=""1""/><w:rPr>" & mark & "</w:rPr></w:pPr>") &
+            Para("<w:pPr><w:jc w:val=""right""/></w:pPr>", R("2016年12月現在", rPr)) & table)
+        Dim answer = doc("<w:i/>", "")
+        Assert.True(Grade("3.3.1", doc("<w:i/>", "<w:rFonts w:hint=""eastAsia""/>"), answer))
+        Assert.False(Grade("3.3.1", doc("<w:b/>", "<w:rFonts w:hint=""eastAsia""/>"), answer))
+        ' The heading before it became italic too.
+        Assert.False(Grade("3.3.1", doc("<w:i/>", "<w:i/>"), answer))
     End Sub
 
     <Fact>
@@ -285,11 +291,12 @@ Public Class Project3Tests
 
     <Fact>
     Public Sub Task3_6_2()
-        Dim page = "<w:sdt><w:sdtPr><w:docPartObj><w:docPartGallery w:val=""Page Numbers (Bottom of Page)""/><w:docPartUnique/></w:docPartObj></w:sdtPr><w:sdtContent>" &
-            Para("<w:pPr><w:jc w:val=""center""/></w:pPr><w:r><w:fldChar w:fldCharType=""begin""/></w:r><w:r><w:instrText xml:space=""preserve"">PAGE   \* MERGEFORMAT</w:instrText></w:r>",
-                 "<w:r><w:fldChar w:fldCharType=""separate""/></w:r>", R("1"), "<w:r><w:fldChar w:fldCharType=""end""/></w:r>") & "</w:sdtContent></w:sdt>"
-        Dim answer = Write(P("a"), settings:="", footer:=page)
-        Assert.True(Grade("3.6.2", Write(P("a"), settings:="", footer:=page), answer))
+        Dim page = Function(open As String, close As String) "<w:sdt><w:sdtPr><w:docPartObj><w:docPartGallery w:val=""Page Numbers (Bottom of Page)""/><w:docPartUnique/></w:docPartObj></w:sdtPr><w:sdtContent>" &
+            Para("<w:pPr><w:jc w:val=""center""/></w:pPr>" & open & "<w:r><w:fldChar w:fldCharType=""begin""/></w:r><w:r><w:instrText xml:space=""preserve"">PAGE   \* MERGEFORMAT</w:instrText></w:r>",
+                 "<w:r><w:fldChar w:fldCharType=""separate""/></w:r>", R("1"), "<w:r><w:fldChar w:fldCharType=""end""/></w:r>" & close) & "</w:sdtContent></w:sdt>"
+        Dim answer = Write(P("a"), settings:="", footer:=page(R("["), R("]")))
+        Assert.True(Grade("3.6.2", Write(P("a"), settings:="", footer:=page(R("["), R("]"))), answer))
+        Assert.False(Grade("3.6.2", Write(P("a"), settings:="", footer:=page("", "")), answer))
         Assert.False(Grade("3.6.2", Write(P("a"), settings:=""), answer))
     End Sub
 

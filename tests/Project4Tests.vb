@@ -109,11 +109,14 @@ Public Class Project4Tests
 
     <Fact>
     Public Sub Verifier4_2_1_SuppliesStartAListOfTheirOwn()
-        Dim list = Function(numId As String) Write(String.Concat({"とじ針、まち針", "はさみ、メジャー", "ほつれ止め", "段数リング"}.Select(Function(t, i) P(t,
-            "<w:pPr><w:numPr><w:ilvl w:val=""0""/><w:numId w:val=""" & If(i < 2, "1", numId) & """/></w:numPr></w:pPr>"))), numbering:=Numbering)
-        Dim done = list("2")
+        Dim num = Function(id As String) "<w:pPr><w:numPr><w:ilvl w:val=""0""/><w:numId w:val=""" & id & """/></w:numPr></w:pPr>"
+        ' The 輪針 paragraph holds a w:tab between its two parts, as Word writes it.
+        Dim list = Function(ring As String, numId As String) Write(P("輪針</w:t></w:r><w:r><w:tab/><w:t>9号（40cm）（えりのゴム編みに使用）", num(ring)) &
+            String.Concat({"とじ針、まち針", "はさみ、メジャー", "ほつれ止め", "段数リング"}.Select(Function(t, i) P(t, num(If(i < 2, "1", numId))))), numbering:=Numbering)
+        Dim done = list("1", "2")
         Assert.True(Grade("4.2.1", done, done))
-        Assert.False(Grade("4.2.1", list("1"), done))
+        Assert.False(Grade("4.2.1", list("1", "1"), done))
+        Assert.False(Grade("4.2.1", list("2", "2"), done))
     End Sub
 
     <Fact>
@@ -135,11 +138,13 @@ Public Class Project4Tests
 
     <Fact>
     Public Sub Verifier4_2_4_TextBoxWrapsTopAndBottom()
-        Dim box = Function(wrap As String) Write("<w:p>" & Anchor(Pos("<wp:align>center</wp:align>", "<wp:posOffset>110000</wp:posOffset>") & wrap &
+        Dim box = Function(wrap As String, offset As String) Write("<w:p>" & Anchor(Pos("<wp:align>center</wp:align>", "<wp:posOffset>" & offset & "</wp:posOffset>") & wrap &
             TextBox(P("編み始める前に自分のゲージを編んでみて、作品のゲージと照らし合わせましょう。"))) & "</w:p>")
-        Dim done = box("<wp:wrapTopAndBottom/>")
-        Assert.True(Grade("4.2.4", done, done))
-        Assert.False(Grade("4.2.4", box("<wp:wrapSquare wrapText=""bothSides""/>"), done))
+        Dim answer = box("<wp:wrapTopAndBottom/>", "108000")
+        Assert.True(Grade("4.2.4", box("<wp:wrapTopAndBottom/>", "110000"), answer))
+        Assert.False(Grade("4.2.4", box("<wp:wrapSquare wrapText=""bothSides""/>", "110000"), answer))
+        ' About 3 cm below the paragraph: seven digits, outside the band.
+        Assert.False(Grade("4.2.4", box("<wp:wrapTopAndBottom/>", "1100000"), answer))
     End Sub
 
     <Fact>

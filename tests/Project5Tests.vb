@@ -300,9 +300,13 @@ Public Class Project5Tests
 
     <Fact>
     Public Sub Task5_6_4()
-        Dim done = P("a") & "<w:sectPr><w:pgBorders w:offsetFrom=""page""><w:top w:val=""single"" w:sz=""4"" w:space=""24""/></w:pgBorders></w:sectPr>"
+        Dim borders = Function(edge As String) P("a") & "<w:sectPr><w:pgBorders w:offsetFrom=""page"">" &
+            String.Concat({"top", "left", "bottom", "right"}.Select(Function(side) "<w:" & side & " " & edge & "/>")) & "</w:pgBorders></w:sectPr>"
+        Dim done = borders("w:val=""double"" w:sz=""4"" w:space=""24"" w:shadow=""1""")
         Assert.True(Grade("5.6.4", Write(done), Write(done)))
         Assert.False(Grade("5.6.4", Write(P("a") & "<w:sectPr/>"), Write(done)))
+        ' Box where the answer has Shadow: the same double line without w:shadow.
+        Assert.False(Grade("5.6.4", Write(borders("w:val=""double"" w:sz=""4"" w:space=""24""")), Write(done)))
     End Sub
 
     <Fact>
