@@ -65,10 +65,11 @@ Public Class Project3Tests
         Assert.False(Grade("3.1.2", Write(Para(R("プライベートエリア", done)) & Para(R("ハンティングエリア", "<w:b/><w:u w:val=""single""/>"))), answer))
     End Sub
 
-    ''' <summary>The text between a continuous section break and a two-column one.</summary>
-    Private Shared Function Columns(cols As String) As String
+    ''' <summary>The text between a continuous section break and a two-column one, or the body's own sectPr where toTheEnd.</summary>
+    Private Shared Function Columns(cols As String, Optional toTheEnd As Boolean = False) As String
+        Dim columnsSection = "<w:sectPr><w:type w:val=""continuous""/>" & cols & "</w:sectPr>"
         Return Write(P("", "<w:pPr><w:sectPr><w:type w:val=""continuous""/><w:docGrid w:type=""lines"" w:linePitch=""360""/></w:sectPr></w:pPr>") &
-            P("目は暗いところで膨らみます。") & P("", "<w:pPr><w:sectPr><w:type w:val=""continuous""/>" & cols & "</w:sectPr></w:pPr>") & P("b"))
+            P("目は暗いところで膨らみます。") & If(toTheEnd, columnsSection, P("", "<w:pPr>" & columnsSection & "</w:pPr>") & P("b")))
     End Function
 
     <Fact>
@@ -77,8 +78,7 @@ Public Class Project3Tests
         Assert.True(Grade("3.1.3", Columns("<w:cols w:num=""2"" w:space=""425"" w:sep=""1""/>"), answer))
         Assert.False(Grade("3.1.3", Columns("<w:cols w:num=""2"" w:space=""425""/>"), answer))
         ' The two columns run to the end: the body's own sectPr closes them.
-        Assert.True(Grade("3.1.3", Write(P("", "<w:pPr><w:sectPr><w:type w:val=""continuous""/><w:docGrid w:type=""lines"" w:linePitch=""360""/></w:sectPr></w:pPr>") &
-            P("目は暗いところで膨らみます。") & "<w:sectPr><w:type w:val=""continuous""/><w:cols w:num=""2"" w:space=""425"" w:sep=""1""/></w:sectPr>"), answer))
+        Assert.True(Grade("3.1.3", Columns("<w:cols w:num=""2"" w:space=""425"" w:sep=""1""/>", toTheEnd:=True), answer))
     End Sub
 
     <Fact>
