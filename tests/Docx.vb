@@ -90,6 +90,16 @@ Public Module Docx
         Return Start(If(real, {"verify", task, work, answer, "real"}, {"verify", task, work, answer})).EndsWith("passed")
     End Function
 
+    ''' <summary>Grades as Grade does, and asserts that the grading logged no exception of the task.</summary>
+    Public Function GradeUnlogged(task As String, work As String, answer As String, Optional real As Boolean = False) As Boolean
+        Dim log = Zalrovan.Mos.Mos2016.Core.LogUtility.LogFile
+        Dim before = If(File.Exists(log), New FileInfo(log).Length, 0)
+        Dim passed = Grade(task, work, answer, real)
+        Dim added = If(File.Exists(log), Text.Encoding.UTF8.GetString(File.ReadAllBytes(log).Skip(CInt(before)).ToArray()), "")
+        Assert.DoesNotContain(".Verifier" & task.Replace(".", "_") & Environment.NewLine, added)
+        Return passed
+    End Function
+
     ''' <summary>Starts the example, which must succeed, and gives what it printed.</summary>
     Public Function Start(ParamArray args As String()) As String
         Dim output As New IO.StringWriter()
