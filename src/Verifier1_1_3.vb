@@ -116,6 +116,7 @@ Public Class Verifier1_1_3
 
         If workPPr Is Nothing Then Return False
         If workPPr.SpacingBetweenLines Is Nothing Then Return False
+        If workPPr.SpacingBetweenLines.Line Is Nothing Then Return False
 
         If Not workPPr.SpacingBetweenLines.Line.Value.Equals(
              answerPPr.SpacingBetweenLines.Line.Value) Then Return False

@@ -48,8 +48,8 @@ Public Class Verifier1_1_4
 
         ' Exactly 2 columns of unequal width, with the first one wider. Widths 5000 and 3000
         ' pass; 3000 and 5000 fail.
-        If 2 <> targetCols.ColumnCount.Value Then Return False
-        If targetCols.EqualWidth.Value Then Return False
+        If targetCols.ColumnCount Is Nothing OrElse 2 <> targetCols.ColumnCount.Value Then Return False
+        If targetCols.EqualWidth Is Nothing OrElse targetCols.EqualWidth.Value Then Return False
 
         Dim targetColumns = targetCols.Elements(Of Column)
 

@@ -33,6 +33,9 @@ Public Class Verifier1_2_1
 
         Dim nextRun = runs(idx + 1)
         Dim endnoteRerence = nextRun.Elements(Of EndnoteReference)().FirstOrDefault()
+        If endnoteRerence Is Nothing Then
+            Return False
+        End If
         Dim id = endnoteRerence.Id.Value
 
         Dim foundEndnote = GetEndNote(WorkDocument, CInt(id))

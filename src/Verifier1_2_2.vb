@@ -122,9 +122,8 @@ Public Class Verifier1_2_2
                     End If
 
 
-                    ' Bold is required only in the learner's paragraph mark; the answer's mark is
-                    ' not tested for it.
-                    If wparamark.Elements(Of Bold)().Count = 0 Then
+                    ' Bold in the learner's paragraph mark must be as in the answer's.
+                    If (wparamark.Elements(Of Bold)().Count = 0) <> (aparamark.Elements(Of Bold)().Count = 0) Then
                         Return False
                     End If
 

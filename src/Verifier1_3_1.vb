@@ -133,7 +133,7 @@ Public Class Verifier1_3_1
             Return False
         ElseIf Not arg0.XmlQualifiedName.Equals(arg1.XmlQualifiedName) Then
             Return False
-        ElseIf Not arg0.RgbColorModelHex.Val.Value.Equals(arg1.RgbColorModelHex.Val.Value) Then
+        ElseIf arg0.RgbColorModelHex Is Nothing OrElse Not arg0.RgbColorModelHex.Val.Value.Equals(arg1.RgbColorModelHex.Val.Value) Then
             Return False
         End If
         Return True

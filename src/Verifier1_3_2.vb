@@ -53,16 +53,19 @@ Public Class Verifier1_3_2
     End Function
 
     ''' <summary>
-    ''' Same width-type check as VerifyInner, but without the row-count or cell-text comparisons.
+    ''' Same width-type check as VerifyInner, but without the cell-text comparison; rows beyond the
+    ''' answer's are not read.
     ''' </summary>
     Protected Overrides Function VerifyRealInner() As Boolean
         Dim workTable As Table = WorkDocument.GetTables().FirstOrDefault()
+        If workTable Is Nothing Then Return False
         Dim ansTable As Table = AnswerDocument.GetTables().FirstOrDefault()
 
         Dim workRows As IEnumerable(Of TableRow) = workTable.Elements(Of TableRow)()
         Dim ansRows As IEnumerable(Of TableRow) = ansTable.Elements(Of TableRow)()
         For iRow As Integer = 0 To ansRows.Count() - 1
             Dim workRow As TableRow = workRows.ElementAtOrDefault(iRow)
+            If workRow Is Nothing Then Return False
             Dim ansRow As TableRow = ansRows.ElementAtOrDefault(iRow)
             Dim workCells As IEnumerable(Of TableCell) = workRow.Elements(Of TableCell)()
             Dim ansCells As IEnumerable(Of TableCell) = ansRow.Elements(Of TableCell)()

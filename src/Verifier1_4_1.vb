@@ -37,6 +37,9 @@ Public Class Verifier1_4_1
         ' Only an anchored, floating drawing has an Anchor, and the vertical offset read below
         ' depends on it.
         Dim anchorWork As DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor = dWork2.Elements(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor).FirstOrDefault()
+        If anchorWork Is Nothing Then
+            Return False
+        End If
 
         ' The answer side is not null-checked, so the answer document must contain the same
         ' picture, caption run and anchor or these lines throw.

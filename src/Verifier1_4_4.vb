@@ -14,8 +14,10 @@ Public Class Verifier1_4_4
 
     Protected Overrides Function VerifyInner() As Boolean
 
-        ' Sources are read only from the first custom XML part. With no custom XML parts, the
-        ' helper receives Nothing and throws ArgumentNullException.
+        ' Sources are read only from the first custom XML part, so a work without one fails.
+        If WorkDocument.Document.MainDocumentPart.CustomXmlParts().FirstOrDefault Is Nothing Then
+            Return False
+        End If
         Dim workSourceList As IList(Of Source) = GetElementsByTagName(Of DocumentFormat.OpenXml.Bibliography.Source)(WorkDocument.Document.MainDocumentPart.CustomXmlParts().FirstOrDefault, "b:Source")
 
         ' Exactly one source must exist, so an extra or a missing source fails.
@@ -33,6 +35,9 @@ Public Class Verifier1_4_4
             Return False
         End If
 
+        If workSource.AuthorList Is Nothing Then
+            Return False
+        End If
         Dim workSourceAuthor As DocumentFormat.OpenXml.Bibliography.Author = workSource.AuthorList.Author
 
         If workSourceAuthor Is Nothing Then
@@ -45,20 +50,25 @@ Public Class Verifier1_4_4
             Return False
         End If
 
-        If Not "猫の不思議".Equals(workSource.Title.Text) Then 'タイトル = "猫の不思議"
+        If workSource.Title Is Nothing OrElse Not "猫の不思議".Equals(workSource.Title.Text) Then 'タイトル = "猫の不思議"
             Return False
         End If
-        If Not "2016".Equals(workSource.Year.Text) Then '年 = "2016"
+        If workSource.Year Is Nothing OrElse Not "2016".Equals(workSource.Year.Text) Then '年 = "2016"
             Return False
         End If
         ' The City element must be absent altogether, and an empty City element also fails.
         If workSource.City IsNot Nothing Then '都市 = ""
             Return False
         End If
-        If Not "ねずみ出版".Equals(workSource.Publisher.Text) Then '出版元 = "ねずみ出版"
+        If workSource.Publisher Is Nothing OrElse Not "ねずみ出版".Equals(workSource.Publisher.Text) Then '出版元 = "ねずみ出版"
             Return False
         End If
 
+        ' The citation's field must follow the target sentence in its paragraph.
+        Dim workParagraph = WorkDocument.GetParagraph(TargetText, True, False, True)
+        If workParagraph Is Nothing OrElse Not workParagraph.InnerText.Contains(TargetText & " CITATION ") Then
+            Return False
+        End If
 
         Return True
 

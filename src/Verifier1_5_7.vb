@@ -59,6 +59,9 @@ Public Class Verifier1_5_7
             End If
 
             Dim bibliographySources = GetElementsByTagName(Of Sources)(workDocument.Document.MainDocumentPart.CustomXmlParts().FirstOrDefault(), "b:Sources").FirstOrDefault()
+            If bibliographySources Is Nothing Then
+                Return False
+            End If
 
             ' ChildElements counts every child of Sources, so exactly one entry may remain.
             If bibliographySources.ChildElements.Count <> 1 Then

@@ -44,10 +44,13 @@ Public Class Verifier1_7_1
     ' When the shape is found in both paragraphs, the Min match is used.
     If minDrawing Is Nothing AndAlso maxDrawing Is Nothing Then Return False
     Dim drawing As Wordprocessing.Drawing = If(minDrawing Is Nothing, maxDrawing, minDrawing)
-    If drawing.Descendants(Of A.NoFill)() Is Nothing Then Return False
+    If drawing.Descendants(Of A.NoFill)().FirstOrDefault Is Nothing Then Return False
     Dim lnF As A.Outline = drawing.Descendants(Of A.Outline)().FirstOrDefault
+    If lnF Is Nothing Then Return False
     Dim solidFill As A.SolidFill = lnF.Elements(Of A.SolidFill).FirstOrDefault
+    If solidFill Is Nothing Then Return False
     Dim rgbColorModelHex As A.RgbColorModelHex = solidFill.Elements(Of A.RgbColorModelHex).FirstOrDefault
+    If rgbColorModelHex Is Nothing Then Return False
     ' The outline colour is compared case-sensitively, so the hex text must be exactly FF0000.
     If MeanColor.Equals(rgbColorModelHex.Val.Value) = False Then Return False
     Return True

@@ -34,6 +34,9 @@ Public Class Verifier1_7_4
         Dim answerProp As Wordprocessing.SdtProperties = answerControl.Elements(Of Wordprocessing.SdtProperties)().FirstOrDefault()
 
         ' ギャラリーの設定があり、ギャラリーで「表紙」が選択されているか確認
+        If answerProp Is Nothing OrElse answerProp.Descendants(Of Wordprocessing.DocPartGallery)().FirstOrDefault() Is Nothing Then
+            Return False
+        End If
         If Not "Cover Pages".Equals(answerProp.Descendants(Of Wordprocessing.DocPartGallery)().FirstOrDefault().Val.Value) Then
             Return False
         End If

@@ -86,6 +86,8 @@ Public Class Project1Tests
         Dim title = P("手編みセーターの作り方")
         Dim done = title & P("毛糸を用意します。", "<w:pPr><w:spacing w:line=""360"" w:lineRule=""auto""/><w:ind w:leftChars=""200"" w:left=""420""/></w:pPr>")
         Check("1.1.3", Write(done), Write(title & P("毛糸を用意します。")))
+        ' Spacing before the paragraph only, with no line spacing.
+        Assert.False(GradeUnlogged("1.1.3", Write(title & P("毛糸を用意します。", "<w:pPr><w:spacing w:before=""120""/><w:ind w:leftChars=""200"" w:left=""420""/></w:pPr>")), Write(done)))
     End Sub
 
     <Fact>
@@ -93,6 +95,10 @@ Public Class Project1Tests
         Dim body = "<w:p><w:pPr><w:sectPr><w:type w:val=""continuous""/></w:sectPr></w:pPr></w:p>" & P("必要な道具と素材") & P("目数段数カウンター") &
             "<w:p><w:pPr><w:sectPr><w:type w:val=""continuous""/><w:cols w:num=""2"" w:equalWidth=""0""><w:col w:w=""5000""/><w:col w:w=""3000""/></w:cols></w:sectPr></w:pPr></w:p>"
         Check("1.1.4", Write(body), Write(body.Replace("5000", "2000")))
+        ' Two equal columns (no equalWidth), and one column (no num).
+        For Each columns In {"<w:cols w:num=""2"" w:space=""425""/>", "<w:cols w:space=""425""/>"}
+            Assert.False(GradeUnlogged("1.1.4", Write(Text.RegularExpressions.Regex.Replace(body, "<w:cols .*</w:cols>", columns)), Write(body)))
+        Next
     End Sub
 
     <Fact>
@@ -107,6 +113,8 @@ Public Class Project1Tests
         Dim reference = "<w:rPr><w:rStyle w:val=""a5""/></w:rPr><w:endnoteReference w:id=""1""/>"
         Dim note = "<w:endnote w:id=""1"">" & Para("<w:rPr><w:rStyle w:val=""a5""/></w:rPr><w:endnoteRef/>", "<w:t xml:space=""preserve""> 石灰を多めに混ぜる</w:t>") & "</w:endnote>"
         Check("1.2.1", Write(Para("<w:t>土と石灰の混合</w:t>", reference), endnotes:=note), Write(P("土と石灰の混合")))
+        ' The run after the text holds no endnote reference.
+        Assert.False(GradeUnlogged("1.2.1", Write(Para("<w:t>土と石灰の混合</w:t>", "<w:t>です</w:t>")), Write(Para("<w:t>土と石灰の混合</w:t>", reference), endnotes:=note)))
     End Sub
 
     <Fact>
@@ -114,6 +122,9 @@ Public Class Project1Tests
         Dim mark = "<w:pPr><w:rPr><w:b/><w:color w:val=""00B050""/></w:rPr></w:pPr>"
         Dim body = Function(target As String) P("人気の野菜ベスト3", mark) & P("トマト") & P("野菜作りのポイント", target) & P("水やり") & P("野菜の収穫時期", target) & P("夏")
         Check("1.2.2", Write(body(mark)), Write(body("")))
+        ' A neighbour's paragraph mark has properties without bold, as in the answer.
+        Dim neighbour = body(mark).Replace(P("トマト"), P("トマト", "<w:pPr><w:rPr><w:sz w:val=""24""/></w:rPr></w:pPr>"))
+        Assert.True(Grade("1.2.2", Write(neighbour), Write(neighbour)))
     End Sub
 
     <Fact>
@@ -141,12 +152,19 @@ Public Class Project1Tests
         Dim body = Function(wrap As String) Para(Drawing("anchor", Position(0, 0) & wrap &
             Shape("<a:prstGeom prst=""rect""/>", Para("<w:rPr><w:color w:val=""FF0000""/></w:rPr><w:t>バザーのお知らせ</w:t>"))))
         Check("1.3.1", Write(body("<wp:wrapTopAndBottom/>")), Write(body("<wp:wrapSquare wrapText=""bothSides""/>")))
+        ' The trainee's text shadow has a theme colour, the answer's an RGB one.
+        Dim shadow = Function(color As String) Write(body("<wp:wrapTopAndBottom/>").Replace("<w:color w:val=""FF0000""/>", "<w:color w:val=""FF0000""/><w14:shadow w14:blurRad=""38100"" " &
+            "w14:dist=""19050"" w14:dir=""2700000"" w14:sx=""100000"" w14:sy=""100000"" w14:kx=""0"" w14:ky=""0"" w14:algn=""tl"">" & color & "</w14:shadow>"))
+        Assert.False(GradeUnlogged("1.3.1", shadow("<w14:schemeClr w14:val=""tx1""/>"), shadow("<w14:srgbClr w14:val=""000000""/>")))
     End Sub
 
     <Fact>
     Public Sub Task1_3_2_CellWidths()
         Dim table = Function(type As String) Tbl("", "<w:tcPr><w:tcW w:w=""2000"" w:type=""" & type & """/></w:tcPr>", "品名|価格", "紙|100")
         Check("1.3.2", Write(table("dxa")), Write(table("auto")), real:=True)
+        ' Real mode: no table, or fewer rows than the answer's.
+        Assert.False(GradeUnlogged("1.3.2", Write(P("a")), Write(table("dxa")), True))
+        Assert.False(GradeUnlogged("1.3.2", Write(Tbl("", "<w:tcPr><w:tcW w:w=""2000"" w:type=""dxa""/></w:tcPr>", "品名|価格")), Write(table("dxa")), True))
     End Sub
 
     <Fact>
@@ -166,6 +184,9 @@ Public Class Project1Tests
         Dim picture = Drawing("inline", "<wp:docPr id=""1"" name=""図 1""/>" & Pic("neko2_bp.jpg"))
         Dim caption = Alternate(Drawing("anchor", Position(0, 500000) & Shape("<a:prstGeom prst=""rect""/>", P("図 2ロシアンブルー"))), "")
         Check("1.4.1", Write(Para(picture, caption)), Write(Para(picture)))
+        ' The caption's text box is inline, so it has no anchor.
+        Dim inline = Alternate(Drawing("inline", Shape("<a:prstGeom prst=""rect""/>", P("図 2ロシアンブルー"))), "")
+        Assert.False(GradeUnlogged("1.4.1", Write(Para(picture, inline)), Write(Para(picture, caption))))
     End Sub
 
     <Fact>
@@ -192,7 +213,17 @@ Public Class Project1Tests
         Dim sources = Function(year As String) "<b:Sources xmlns:b=""http://schemas.openxmlformats.org/officeDocument/2006/bibliography""><b:Source><b:Tag>山田太16</b:Tag>" &
             "<b:SourceType>Book</b:SourceType><b:Author><b:Author><b:NameList><b:Person><b:Last>山田</b:Last><b:First>太郎</b:First></b:Person></b:NameList></b:Author></b:Author>" &
             "<b:Title>猫の不思議</b:Title><b:Year>" & year & "</b:Year><b:Publisher>ねずみ出版</b:Publisher></b:Source></b:Sources>"
-        Check("1.4.4", Write(P("名残だそうです。"), customXml:=sources("2016")), Write(P("名残だそうです。"), customXml:=sources("2014")))
+        Dim cited = Para("<w:t>名残だそうです。</w:t>", "<w:fldChar w:fldCharType=""begin""/>", "<w:instrText xml:space=""preserve""> CITATION 山田太16 \l 1041 </w:instrText>",
+            "<w:fldChar w:fldCharType=""separate""/>", "<w:t>[山田太郎 2016]</w:t>", "<w:fldChar w:fldCharType=""end""/>")
+        Dim done = Write(cited, customXml:=sources("2016"))
+        Check("1.4.4", done, Write(P("名残だそうです。"), customXml:=sources("2014")))
+        ' The source is added but no citation is inserted; and no source at all.
+        Assert.False(Grade("1.4.4", Write(P("名残だそうです。"), customXml:=sources("2016")), done))
+        Assert.False(GradeUnlogged("1.4.4", Write(cited), done))
+        ' The source lacks its author, title, year or publisher.
+        For Each field In {"Author", "Title", "Year", "Publisher"}
+            Assert.False(GradeUnlogged("1.4.4", Write(cited, customXml:=Text.RegularExpressions.Regex.Replace(sources("2016"), "<b:" & field & ">.*</b:" & field & ">", "")), done))
+        Next
     End Sub
 
     <Fact>
@@ -233,6 +264,8 @@ Public Class Project1Tests
         Dim done = Write(P("a"), lastModifiedBy:="山田")
         Check("1.5.7", done, Write(P("a"), header:=P("社外秘"), lastModifiedBy:="山田"), real:=True)
         Assert.True(Grade("1.5.7", Write(P("a"), customXml:=sources), done, True))
+        ' Real mode: one custom XML part, not a bibliography.
+        Assert.False(GradeUnlogged("1.5.7", Write(P("a"), customXml:="<x/>"), done, True))
     End Sub
 
     <Fact>
@@ -272,6 +305,12 @@ Public Class Project1Tests
             Shape("<a:prstGeom prst=""ellipse""/><a:noFill/><a:ln><a:solidFill><a:srgbClr val=""" & color & """/></a:solidFill></a:ln>")), "<w:pict><v:oval/></w:pict>"),
             "<w:t>おすすめのコース</w:t>")
         Check("1.7.1", Write(oval("FF0000")), Write(oval("0070C0")))
+        ' The oval is filled.
+        Assert.False(Grade("1.7.1", Write(oval("FF0000").Replace("<a:noFill/>", "<a:solidFill><a:srgbClr val=""FFFF00""/></a:solidFill>")), Write(oval("FF0000"))))
+        ' The outline is the default one, none, or of a theme colour.
+        For Each line In {"", "<a:ln><a:noFill/></a:ln>", "<a:ln><a:solidFill><a:schemeClr val=""accent1""/></a:solidFill></a:ln>"}
+            Assert.False(GradeUnlogged("1.7.1", Write(oval("FF0000").Replace("<a:ln><a:solidFill><a:srgbClr val=""FF0000""/></a:solidFill></a:ln>", line)), Write(oval("FF0000"))))
+        Next
     End Sub
 
     <Fact>
@@ -293,6 +332,10 @@ Public Class Project1Tests
         Dim cover = "<w:sdt><w:sdtPr><w:docPartObj><w:docPartGallery w:val=""Cover Pages""/><w:docPartUnique/></w:docPartObj></w:sdtPr><w:sdtContent>" &
             Para(Drawing("anchor", "<wp:extent cx=""2797810"" cy=""268605""/>")) & "</w:sdtContent></w:sdt>"
         Check("1.7.4", Write(cover & P("本文"), title:="ビジネス研修"), Write(P("本文")))
+        ' The first content control has no properties, or no gallery.
+        For Each properties In {"", "<w:sdtPr><w:alias w:val=""メモ""/></w:sdtPr>"}
+            Assert.False(GradeUnlogged("1.7.4", Write("<w:sdt>" & properties & "<w:sdtContent>" & P("メモ") & "</w:sdtContent></w:sdt>" & P("本文")), Write(cover & P("本文"), title:="ビジネス研修")))
+        Next
     End Sub
 
 End Class
