@@ -8,6 +8,9 @@ Public Class Verifier2_5_5
     Private Const TargetText As String = "生活面でも次の項目をこころがけましょう。"
     Protected Overrides Function VerifyInner() As Boolean
         Dim paragraph As Paragraph = MyBase.WorkDocument.GetParagraph(TargetText, True, False, True)
+        If paragraph Is Nothing Then
+            Return False
+        End If
 
 		' Whitespace-only runs are skipped, so unformatted spaces do not fail the check. Every
 		' other run must be italic with no bold, underline or strike. A paragraph with no such
@@ -159,18 +162,18 @@ Public Class Verifier2_6_1
 
         '置換対象が見つからない
         'ここでは、置換する前の文書での置換対象データが必要(変わっていると面倒)
-        Dim targetRun As Run = paragraph.Elements(Of Run)().FirstOrDefault(Function(t) CType(t.Descendants(Of Text)().FirstOrDefault, Text).Text = TargetText)
+        Dim targetRun As Run = paragraph.Elements(Of Run)().FirstOrDefault(Function(t) CType(t.Descendants(Of Text)().FirstOrDefault, Text)?.Text = TargetText)
         If targetRun Is Nothing Then
            Return False
         End If
 
         '太字や下線などの影響がないことを確認する
-        If Not targetRun.RunProperties.Bold Is Nothing Then
+        If Not targetRun.RunProperties?.Bold Is Nothing Then
             Return False
         End If
 
         '下線
-        If Not targetRun.RunProperties.Underline Is Nothing Then
+        If Not targetRun.RunProperties?.Underline Is Nothing Then
            Return False
         End If
 

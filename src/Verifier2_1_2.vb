@@ -31,8 +31,9 @@ Public Class Verifier2_1_2
     Private Function IsSameTextEffect(workParagraph As Paragraph, answerParagraph As Paragraph) As Boolean
         ' The first run whose first Text element equals targetText exactly is chosen, so a
         ' title split across several runs matches no run.
-        Dim workRun = (workParagraph.Elements(Of Run)()).FirstOrDefault(Function(t) (t.Elements(Of Text)()).FirstOrDefault().InnerText = targetText)
-        Dim answerRun = (answerParagraph.Elements(Of Run)()).FirstOrDefault(Function(t) (t.Elements(Of Text)()).FirstOrDefault().InnerText = targetText)
+        Dim workRun = (workParagraph.Elements(Of Run)()).FirstOrDefault(Function(t) (t.Elements(Of Text)()).FirstOrDefault()?.InnerText = targetText)
+        Dim answerRun = (answerParagraph.Elements(Of Run)()).FirstOrDefault(Function(t) (t.Elements(Of Text)()).FirstOrDefault()?.InnerText = targetText)
+        If workRun Is Nothing Then Return False
 
         '段落内の文字列設定
 
@@ -101,9 +102,10 @@ Public Class Verifier2_1_2
 
         'RunPropertyのAdvancedettings→Font TypeSettingーHint
         If (workRunProperties Is Nothing) Xor (answerRunProperties Is Nothing) Then Return False
+        If (workRunProperties Is Nothing) And (answerRunProperties Is Nothing) Then Return True
         ' The RunFonts hint decides which font slot, such as East Asian, renders the
         ' characters, so it must match the answer.
-        If Not IsSameVal_OpenXmlSimpleType(workRunProperties.RunFonts.Hint, answerRunProperties.RunFonts.Hint, Nothing) Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(workRunProperties.RunFonts?.Hint, answerRunProperties.RunFonts?.Hint, Nothing) Then Return False
 
         '太字
         Dim workBold = workRunProperties.Bold
@@ -184,14 +186,14 @@ Public Class Verifier2_1_2
         If Not IsSameVal_OpenXmlSimpleType(workProperties3D.PresetMaterialType, answerProperties3D.PresetMaterialType, Nothing) Then Return False
         If Not IsSameVal_OpenXmlSimpleType(workProperties3D.ExtrusionHeight, answerProperties3D.ExtrusionHeight, Nothing) Then Return False
         If Not IsSameVal_OpenXmlSimpleType(workProperties3D.ContourWidth, answerProperties3D.ContourWidth, Nothing) Then Return False
-        If Not IsSameVal_OpenXmlSimpleType(workProperties3D.ContourColor.SchemeColor.Val,
-                                           answerProperties3D.ContourColor.SchemeColor.Val, Nothing) Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(workProperties3D.ContourColor?.SchemeColor?.Val,
+                                           answerProperties3D.ContourColor?.SchemeColor?.Val, Nothing) Then Return False
 
         ' LuminanceModulation is in thousandths of a percent, e.g. 75000 scales the scheme
         ' colour's luminance to 75%.
-        Dim workLuminanceModulation = workProperties3D.ContourColor.SchemeColor.Elements(Of LuminanceModulation)().FirstOrDefault()
-        Dim answerLuminanceModulation = answerProperties3D.ContourColor.SchemeColor.Elements(Of LuminanceModulation)().FirstOrDefault()
-        If (Not IsSameVal_OpenXmlSimpleType(workLuminanceModulation.Val, answerLuminanceModulation.Val, Nothing)) Then Return False
+        Dim workLuminanceModulation = workProperties3D.ContourColor?.SchemeColor?.Elements(Of LuminanceModulation)().FirstOrDefault()
+        Dim answerLuminanceModulation = answerProperties3D.ContourColor?.SchemeColor?.Elements(Of LuminanceModulation)().FirstOrDefault()
+        If (Not IsSameVal_OpenXmlSimpleType(workLuminanceModulation?.Val, answerLuminanceModulation?.Val, Nothing)) Then Return False
 
         Return True
     End Function

@@ -33,7 +33,7 @@ Public Class Verifier2_1_4
         Dim workIndex = WorkDocument.GetParagraphs().IndexOf(workParagraph)
         Dim answerIndex = AnswerDocument.GetParagraphs().IndexOf(answerParagraph)
 
-        If workIndex < WorkDocument.GetParagraphs().Count() - 1 Then
+        If workIndex > 0 Then
             If Not IsSameSpacingBetweenLines(workIndex - 1, answerIndex - 1) Then Return False
         End If
         If workIndex < WorkDocument.GetParagraphs.Count - 1 Then
@@ -44,8 +44,8 @@ Public Class Verifier2_1_4
 
     Private Function IsSameSpacingBetweenLines(workIndex As Integer, answerIndex As Integer) As Boolean
         '次の段落の行間
-        Dim workSpacingBetweenLines = WorkDocument.GetParagraphs()(workIndex).ParagraphProperties.SpacingBetweenLines
-        Dim answerSpacingBetweenLines = AnswerDocument.GetParagraphs()(answerIndex).ParagraphProperties.SpacingBetweenLines
+        Dim workSpacingBetweenLines = WorkDocument.GetParagraphs()(workIndex).ParagraphProperties?.SpacingBetweenLines
+        Dim answerSpacingBetweenLines = AnswerDocument.GetParagraphs()(answerIndex).ParagraphProperties?.SpacingBetweenLines
         ' Spacing present in only one document fails, and spacing absent from both counts as
         ' equal.
         If (workSpacingBetweenLines Is Nothing) Xor (answerSpacingBetweenLines Is Nothing) Then Return False

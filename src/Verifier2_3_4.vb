@@ -80,7 +80,7 @@ Public Class Verifier2_3_4
                     Return False
                 End If
 
-                Dim fillOpacityInnerText As String = workFill.Opacity.InnerText
+                Dim fillOpacityInnerText As String = workFill.Opacity?.InnerText
                 ' The opacity must be the exact text ".5", so "0.5" or "50%" fails.
                 If ".5" <> fillOpacityInnerText Then
                     Return False

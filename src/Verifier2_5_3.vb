@@ -31,6 +31,9 @@ Public Class Verifier2_5_3
         End If
 
         Dim wtargets = Me.GetTargetParagraphList(Me.WorkDocument, TargetBeforeText, TargetAfeterText)
+        If wtargets Is Nothing Then
+            Return False
+        End If
         ' Only the first paragraph in the range that holds a drawing is used.
         Dim workTarget = wtargets.FirstOrDefault(Function(t) t.Descendants(Of Wordprocessing.Drawing)().Count() <> 0)
 
@@ -84,7 +87,7 @@ Public Class Verifier2_5_3
             If wScene3dCamera Is Nothing Xor aScene3dCamera Is Nothing Then
                 Return False
             End If
-            If Not Me.IsSameVal_OpenXmlSimpleType(wScene3dCamera.Camera.Preset, aScene3dCamera.Camera.Preset, Nothing) Then
+            If Not Me.IsSameVal_OpenXmlSimpleType(wScene3dCamera?.Camera.Preset, aScene3dCamera?.Camera.Preset, Nothing) Then
                 Return False
             End If
 
@@ -95,7 +98,7 @@ Public Class Verifier2_5_3
             End If
             ' Only the top bevel preset is compared. Bottom bevel, depth and other 3D settings
             ' are not checked.
-            If Not Me.IsSameVal_OpenXmlSimpleType(wShape3d.BevelTop.Preset, aShape3d.BevelTop.Preset, Nothing) Then
+            If Not Me.IsSameVal_OpenXmlSimpleType(wShape3d?.BevelTop?.Preset, aShape3d?.BevelTop?.Preset, Nothing) Then
                 Return False
             End If
 
@@ -109,6 +112,9 @@ Public Class Verifier2_5_3
     ''' </summary>
     Protected Overloads Overrides Function VerifyRealInner() As Boolean
         Dim wtargets = Me.GetTargetParagraphList(Me.WorkDocument, TargetBeforeText, TargetAfeterText)
+        If wtargets Is Nothing Then
+            Return False
+        End If
         Dim workTarget = wtargets.FirstOrDefault(Function(t) t.Descendants(Of Wordprocessing.Drawing)().Count() <> 0)
 
         Dim atargets = Me.GetTargetParagraphList(Me.AnswerDocument, TargetBeforeText, TargetAfeterText)
@@ -154,7 +160,7 @@ Public Class Verifier2_5_3
             If wScene3dCamera Is Nothing Xor aScene3dCamera Is Nothing Then
                 Return False
             End If
-            If Not Me.IsSameVal_OpenXmlSimpleType(wScene3dCamera.Camera.Preset, aScene3dCamera.Camera.Preset, Nothing) Then
+            If Not Me.IsSameVal_OpenXmlSimpleType(wScene3dCamera?.Camera.Preset, aScene3dCamera?.Camera.Preset, Nothing) Then
                 Return False
             End If
 
@@ -163,7 +169,7 @@ Public Class Verifier2_5_3
             If wShape3d Is Nothing Xor aShape3d Is Nothing Then
                 Return False
             End If
-            If Not Me.IsSameVal_OpenXmlSimpleType(wShape3d.BevelTop.Preset, aShape3d.BevelTop.Preset, Nothing) Then
+            If Not Me.IsSameVal_OpenXmlSimpleType(wShape3d?.BevelTop?.Preset, aShape3d?.BevelTop?.Preset, Nothing) Then
                 Return False
             End If
         Next

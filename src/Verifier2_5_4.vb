@@ -51,6 +51,9 @@ Public Class Verifier2_5_4
     Protected Overloads Overrides Function VerifyInner() As Boolean
         Dim wtargets = Me.GetTargetParagraphList(Me.WorkDocument, Me.TargetParagraphTextList, True)
         Dim atargets = Me.GetTargetParagraphList(Me.AnswerDocument, Me.TargetParagraphTextList, True)
+        If wtargets Is Nothing Then
+            Return False
+        End If
         If wtargets.Count <> atargets.Count Then
             Return False
         End If
@@ -60,6 +63,9 @@ Public Class Verifier2_5_4
             Dim aTarget = atargets(index)
             Dim wLevel = Me.GetLevel(Me.WorkDocument, wTarget)
             Dim aLevel = Me.GetLevel(Me.AnswerDocument, aTarget)
+            If wLevel Is Nothing Then
+                Return False
+            End If
             ' For a bullet level, LevelText holds the bullet character, so a different bullet
             ' fails here.
             If Not Me.IsSameVal_OpenXmlLeafElement(wLevel.LevelText, aLevel.LevelText) Then
@@ -94,6 +100,9 @@ Public Class Verifier2_5_4
     Protected Overloads Overrides Function VerifyInnerMistake() As Boolean
         Dim wtargets = Me.GetTargetParagraphList(Me.WorkDocument, Me.MistakeParagraphTextList, True)
         Dim atargets = Me.GetTargetParagraphList(Me.AnswerDocument, Me.MistakeParagraphTextList, True)
+        If wtargets Is Nothing Then
+            Return False
+        End If
         If wtargets.Count <> atargets.Count Then
             Return False
         End If

@@ -20,6 +20,9 @@ Public Class Verifier2_1_6
 
     Protected Overrides Function VerifyInner() As Boolean
         Dim workParagraph As Paragraph = WorkDocument.GetParagraph(TargetParagraphText, True, False, True)
+        If workParagraph Is Nothing Then
+            Return False
+        End If
         Dim answerParagraph As Paragraph = AnswerDocument.GetParagraph(TargetParagraphText, True, False, True)
         If Not IsSameFootnote(workParagraph, answerParagraph, TargetBeforeFootNoteText) Then
             Return False
@@ -146,6 +149,9 @@ Public Class Verifier2_2_1
 
         Dim workAnchor = workDrawingByText.Anchor
         Dim answerAnchor = targetDrawingByText.Anchor
+        If workAnchor Is Nothing Then
+            Return False
+        End If
 
         ' With square wrapping, WrapText must match the answer. Without it, only WrapNone that
         ' is not behind the text is accepted.
@@ -315,6 +321,9 @@ Public Class Verifier2_2_3
 
         Dim workAnchor = workDrawing.Anchor
         Dim targetAnchor = targetDrawing.Anchor
+        If workAnchor Is Nothing Then
+            Return False
+        End If
 
         Dim workWrap_Square As DW.WrapSquare = workAnchor.Elements(Of DW.WrapSquare).FirstOrDefault()
 
@@ -503,6 +512,9 @@ Public Class Verifier2_3_2
             If workTableRowProp Is Nothing AndAlso rowNumber <> 0 Then
                 'table行プロパティがなく、最初の行以外の場合はチェック対象外
                 Continue For
+            End If
+            If workTableRowProp Is Nothing Then
+                Return False
             End If
 
             Dim workHeader As TableHeader = workTableRow.TableRowProperties.Elements(Of TableHeader).FirstOrDefault()

@@ -64,6 +64,15 @@ Public Class Project2Tests
         Dim answer = Write(title)
         Assert.True(Grade("2.1.2", Write(title), answer))
         Assert.False(Grade("2.1.2", Write("<w:p><w:r>" & Jp & "<w:t>いも堀り会のご案内</w:t></w:r></w:p>"), answer))
+        ' A run without text before the title; a title split in two runs, without a font hint, without a contour colour or its luminance.
+        Assert.True(Grade("2.1.2", Write(title.Replace("<w:p>", "<w:p><w:r><w:lastRenderedPageBreak/></w:r>")), answer))
+        Assert.False(GradeUnlogged("2.1.2", Write("<w:p><w:r><w:t>いも堀り</w:t></w:r><w:r><w:t>会のご案内</w:t></w:r></w:p>"), answer))
+        Assert.False(GradeUnlogged("2.1.2", Write(title.Replace("<w:rFonts w:hint='eastAsia'/>", "")), answer))
+        Assert.False(GradeUnlogged("2.1.2", Write(title.Replace("<w14:contourClr><w14:schemeClr w14:val='accent4'><w14:lumMod w14:val='75000'/></w14:schemeClr></w14:contourClr>", "")), answer))
+        Assert.False(GradeUnlogged("2.1.2", Write(title.Replace("<w14:lumMod w14:val='75000'/>", "")), answer))
+        ' Title runs without run properties in both documents.
+        Dim plain = Write(P("いも堀り会のご案内"))
+        Assert.True(Grade("2.1.2", plain, plain))
     End Sub
 
     <Fact>
@@ -80,6 +89,10 @@ Public Class Project2Tests
         Dim answer = Write(PP("ご案内", around) & PP("参加・不参加", "<w:spacing w:before='180' w:after='180'/>") & PP("氏名", around))
         Assert.True(Grade("2.1.4", Write(PP("ご案内", around) & PP("参加・不参加", "<w:spacing w:before='180' w:after='180'/>") & PP("氏名", around)), answer))
         Assert.False(Grade("2.1.4", Write(PP("ご案内", around) & PP("参加・不参加", around) & PP("氏名", around)), answer))
+        ' The target as the first paragraph; neighbours without paragraph properties.
+        Assert.True(Grade("2.1.4", Write(PP("参加・不参加", "<w:spacing w:before='180' w:after='180'/>") & PP("氏名", around)), answer))
+        Dim plain = Write(P("ご案内") & PP("参加・不参加", "<w:spacing w:before='180' w:after='180'/>") & P("氏名"))
+        Assert.True(Grade("2.1.4", plain, plain))
     End Sub
 
     <Fact>
@@ -96,6 +109,7 @@ Public Class Project2Tests
         Dim answer = Write(body, footnotes:=footnotes)
         Assert.True(Grade("2.1.6", Write(body, footnotes:=footnotes), answer))
         Assert.False(Grade("2.1.6", Write(P("参加は園児と家族の計3名まで")), answer))
+        Assert.False(GradeUnlogged("2.1.6", Write(P("a")), answer))
     End Sub
 
     ''' <summary>The text box as Word writes it, with its VML fallback; horizontal places it.</summary>
@@ -113,6 +127,8 @@ Public Class Project2Tests
         Dim answer = Write(TextBox(right))
         Assert.True(Grade("2.2.1", Write(TextBox(right)), answer))
         Assert.False(Grade("2.2.1", Write(TextBox("<wp:positionH relativeFrom='column'><wp:posOffset>0</wp:posOffset></wp:positionH>")), answer))
+        ' In line with text.
+        Assert.False(GradeUnlogged("2.2.1", Write("<w:p>" & Inline("テキスト ボックス 2", "<wps:wsp><wps:txbx><w:txbxContent>" & P("入場無料！") & "</w:txbxContent></wps:txbx></wps:wsp>") & "</w:p>"), answer))
     End Sub
 
     ''' <summary>The two pictures with the shapes given.</summary>
@@ -134,6 +150,7 @@ Public Class Project2Tests
         Dim answer = group("<wp:wrapSquare wrapText='bothSides'/>")
         Assert.True(Grade("2.2.3", group("<wp:wrapSquare wrapText='bothSides'/>"), answer))
         Assert.False(Grade("2.2.3", group("<wp:wrapTopAndBottom/>"), answer))
+        Assert.False(GradeUnlogged("2.2.3", Write("<w:p>" & Inline("グループ化 42") & "</w:p>"), answer))
     End Sub
 
     <Fact>
@@ -167,6 +184,7 @@ Public Class Project2Tests
         Dim answer = Write("<w:tbl><w:tr><w:trPr><w:tblHeader/></w:trPr><w:tc>" & P("項目") & "</w:tc></w:tr><w:tr><w:tc>" & P("a") & "</w:tc></w:tr></w:tbl>")
         Assert.True(Grade("2.3.2", answer, answer))
         Assert.False(Grade("2.3.2", Write(Table("項目", "a")), answer))
+        Assert.False(GradeUnlogged("2.3.2", Write(Table("項目", "a")), answer))
     End Sub
 
     <Fact>
@@ -176,6 +194,8 @@ Public Class Project2Tests
         Dim answer = tables("4-1")
         Assert.True(Grade("2.3.3", tables("4-1"), answer))
         Assert.False(Grade("2.3.3", tables("a3"), answer))
+        ' The answer's style under another id in the work.
+        Assert.True(Grade("2.3.3", Write(Table("a") & P("") & Table("b").Replace("<w:tbl>", "<w:tbl><w:tblPr><w:tblStyle w:val='41'/></w:tblPr>"), styles.Replace("'4-1'", "'41'")), answer))
     End Sub
 
     <Fact>
@@ -186,6 +206,7 @@ Public Class Project2Tests
         Dim done = Write(P("a"), header:=header)
         Assert.True(Grade("2.3.4", done, done))
         Assert.False(Grade("2.3.4", Write(P("a"), header:=P("")), done))
+        Assert.False(GradeUnlogged("2.3.4", Write(P("a"), header:=header.Replace(" opacity='.5'", "")), done))
     End Sub
 
     <Fact>
@@ -243,6 +264,14 @@ Public Class Project2Tests
         Assert.False(Grade("2.5.3", notDone, answer))
         Assert.True(Grade("2.5.3", WithDiagrams(Write(body), done), answer, real:=True))
         Assert.False(Grade("2.5.3", notDone, answer, real:=True))
+        ' Without the anchor paragraphs.
+        Dim noAnchors = WithDiagrams(Write("<w:p>" & Inline("図表 2") & "</w:p>"), first, done)
+        Assert.False(GradeUnlogged("2.5.3", noAnchors, answer))
+        Assert.False(GradeUnlogged("2.5.3", noAnchors, answer, real:=True))
+        ' Shape pairs without a 3D scene and 3D shape, or without a top bevel.
+        Dim flat = WithDiagrams(Write(body), first, done & Shape("矢印") & Shape("線", threeD.Replace("<a:bevelT prst='circle'/>", "")))
+        Assert.True(Grade("2.5.3", flat, flat))
+        Assert.True(Grade("2.5.3", flat, flat, real:=True))
     End Sub
 
     <Fact>
@@ -253,6 +282,10 @@ Public Class Project2Tests
         Dim answer = bullets(2)
         Assert.True(Grade("2.5.4", bullets(2), answer))
         Assert.False(Grade("2.5.4", bullets(1), answer))
+        ' Without a target paragraph, without its bullets, without a mistake paragraph.
+        Assert.False(GradeUnlogged("2.5.4", Write(others, numbering:=Numbering), answer))
+        Assert.False(GradeUnlogged("2.5.4", Write(others & P("食事の時間") & P("アルコールは控えめに") & P("適度な運動"), numbering:=Numbering), answer))
+        Assert.False(GradeUnlogged("2.5.4", Write(Item("食事の時間", 2) & Item("アルコールは控えめに", 2) & Item("適度な運動", 2), numbering:=Numbering), answer))
     End Sub
 
     <Fact>
@@ -261,6 +294,7 @@ Public Class Project2Tests
         Dim answer = Write(P("栄養面") & italic("生活面でも次の項目をこころがけましょう。") & P("食事の時間"))
         Assert.True(Grade("2.5.5", Write(P("栄養面") & italic("生活面でも次の項目をこころがけましょう。") & P("食事の時間")), answer))
         Assert.False(Grade("2.5.5", Write(P("栄養面") & P("生活面でも次の項目をこころがけましょう。") & P("食事の時間")), answer))
+        Assert.False(GradeUnlogged("2.5.5", Write(P("a")), answer))
     End Sub
 
     <Fact>
@@ -284,6 +318,9 @@ Public Class Project2Tests
         Dim answer = Write("<w:p><w:r>" & Jp & "<w:t>焼成温度</w:t></w:r><w:r>" & Jp & "<w:t>は1200度</w:t></w:r></w:p>")
         Assert.True(Grade("2.6.1", answer, answer))
         Assert.False(Grade("2.6.1", Write("<w:p><w:r>" & Jp & "<w:t>焼く温度は1200度</w:t></w:r></w:p>"), answer))
+        ' A target run without run properties; a run without text before it.
+        Assert.True(Grade("2.6.1", Write("<w:p><w:r><w:t>焼成温度</w:t></w:r><w:r><w:t>は1200度</w:t></w:r></w:p>"), answer))
+        Assert.True(Grade("2.6.1", Write("<w:p><w:r><w:tab/></w:r><w:r>" & Jp & "<w:t>焼成温度</w:t></w:r></w:p>"), answer))
     End Sub
 
     <Fact>
