@@ -45,7 +45,7 @@ Public Class Verifier2_6_2
         Dim workParagraphList As List(Of Paragraph) = GetTargetParagraphList(WorkDocument, TargetParagraphTextList, True)
         Dim answerParagraphList As List(Of Paragraph) = GetTargetParagraphList(AnswerDocument, TargetParagraphTextList, True)
 
-        If workParagraphList.Count <> answerParagraphList.Count Then
+        If workParagraphList Is Nothing OrElse workParagraphList.Count <> answerParagraphList.Count Then
             Return False
         End If
 
@@ -95,8 +95,8 @@ Public Class Verifier2_6_2
         Dim workNumberingProp4 As NumberingProperties = WorkDocument.GetParagraph(TargetParagraphTextList(3), True, False, True).ParagraphProperties.Elements(Of NumberingProperties).FirstOrDefault()
         ' Despite the answer prefix, both values come from the work document's paragraphs
         ' above items 1 and 3.
-        Dim answerNumberingProp1 As NumberingProperties = workAbovedParagraph1.ParagraphProperties.Elements(Of NumberingProperties).FirstOrDefault()
-        Dim answerNumberingProp2 As NumberingProperties = workAbovedParagraph2.ParagraphProperties.Elements(Of NumberingProperties).FirstOrDefault()
+        Dim answerNumberingProp1 As NumberingProperties = workAbovedParagraph1?.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
+        Dim answerNumberingProp2 As NumberingProperties = workAbovedParagraph2?.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
 
         ' Items 1 and 2 must share one numbering instance, and items 3 and 4 another.
         If Not IsSameVal_OpenXmlSimpleType(workNumberingProp1.NumberingId.Val, workNumberingProp2.NumberingId.Val, Nothing) Then
@@ -108,8 +108,8 @@ Public Class Verifier2_6_2
         End If
 
         ' The two paragraphs above the item groups must share a numbering instance of their
-        ' own.
-        If Not IsSameVal_OpenXmlSimpleType(answerNumberingProp1.NumberingId.Val, answerNumberingProp2.NumberingId.Val, Nothing) Then
+        ' own, or both be unnumbered.
+        If Not IsSameVal_OpenXmlSimpleType(answerNumberingProp1?.NumberingId.Val, answerNumberingProp2?.NumberingId.Val, Nothing) Then
             Return False
         End If
 
@@ -120,11 +120,11 @@ Public Class Verifier2_6_2
             Return False
         End If
 
-        If IsSameVal_OpenXmlSimpleType(answerNumberingProp1.NumberingId.Val, workNumberingProp1.NumberingId.Val, Nothing) Then
+        If IsSameVal_OpenXmlSimpleType(answerNumberingProp1?.NumberingId.Val, workNumberingProp1.NumberingId.Val, Nothing) Then
             Return False
         End If
 
-        If IsSameVal_OpenXmlSimpleType(answerNumberingProp2.NumberingId.Val, workNumberingProp3.NumberingId.Val, Nothing) Then
+        If IsSameVal_OpenXmlSimpleType(answerNumberingProp2?.NumberingId.Val, workNumberingProp3.NumberingId.Val, Nothing) Then
             Return False
         End If
 
@@ -133,7 +133,7 @@ Public Class Verifier2_6_2
         Dim answerParagraphList As List(Of Paragraph) = GetTargetParagraphList(AnswerDocument, MistakeParagraphTextList, True)
 
         ' This check fails unless every phrase resolves in both documents with the same count.
-        If workParagraphList.Count <> answerParagraphList.Count Then
+        If workParagraphList Is Nothing OrElse workParagraphList.Count <> answerParagraphList.Count Then
             Return False
         End If
 

@@ -44,7 +44,7 @@ Public Class Verifier2_6_3
         Dim workParagraphList As List(Of Paragraph) = GetTargetParagraphList(WorkDocument, TargetParagraphTextList, False)
         Dim answerParagraphList As List(Of Paragraph) = GetTargetParagraphList(AnswerDocument, TargetParagraphTextList, False)
 
-        If workParagraphList.Count <> answerParagraphList.Count Then
+        If workParagraphList Is Nothing OrElse workParagraphList.Count <> answerParagraphList.Count Then
             Return False
         End If
 
@@ -59,6 +59,9 @@ Public Class Verifier2_6_3
         Dim workAfterParagraphList As List(Of Paragraph)
         ' Despite its name, this list holds the paragraphs found for BeforeParagraphTextList.
         workAfterParagraphList = GetTargetParagraphList(WorkDocument, BeforeParagraphTextList, False)
+        If workAfterParagraphList Is Nothing Then
+            Return False
+        End If
 
         For i = 0 To workParagraphList.Count - 1
             workParagraph = workParagraphList(i)
@@ -67,15 +70,18 @@ Public Class Verifier2_6_3
             ' Each item's numbering instance must differ from every one of these paragraphs'
             ' instances. A shared numId would make the items continue the same list.
             For Each workAfterParagraph In workAfterParagraphList
-                Dim workNumberingProp As NumberingProperties = workParagraph.ParagraphProperties.Elements(Of NumberingProperties).FirstOrDefault()
-                Dim AfterNumberingProp As NumberingProperties = workAfterParagraph.ParagraphProperties.Elements(Of NumberingProperties).FirstOrDefault()
-                If IsSameVal_OpenXmlSimpleType(workNumberingProp.NumberingId.Val, AfterNumberingProp.NumberingId.Val, Nothing) Then
+                Dim workNumberingProp As NumberingProperties = workParagraph.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
+                Dim AfterNumberingProp As NumberingProperties = workAfterParagraph.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
+                If IsSameVal_OpenXmlSimpleType(workNumberingProp?.NumberingId.Val, AfterNumberingProp?.NumberingId.Val, Nothing) Then
                     Return False
                 End If
             Next
 
             workLevel = GetLevel(WorkDocument, workParagraph)
             answerLevel = GetLevel(AnswerDocument, answerParagraph)
+            If workLevel Is Nothing Then
+                Return False
+            End If
 
             ' Unlike Verifier2_6_2, the numbering format is compared here and the start value
             ' is not.

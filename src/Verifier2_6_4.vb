@@ -42,21 +42,21 @@ Public Class Verifier2_6_4
                 Dim workCell As OpenXml.Wordprocessing.TableCell = workCellList(cellIndex)
                 Dim answerCell As OpenXml.Wordprocessing.TableCell = answerCellList(cellIndex)
 
-                Dim workVerticalAlignment = workCell.TableCellProperties.TableCellVerticalAlignment
+                Dim workVerticalAlignment = workCell.TableCellProperties?.TableCellVerticalAlignment
                 Dim answerVerticalAlignment = answerCell.TableCellProperties.TableCellVerticalAlignment
 
                 ' When neither cell sets a vertical alignment, the cell is skipped, and its
                 ' justification is not compared either.
                 If workVerticalAlignment Is Nothing And answerVerticalAlignment Is Nothing Then Continue For
 
-                If Not IsSameVal_OpenXmlSimpleType(workCell.TableCellProperties.TableCellVerticalAlignment.Val, answerCell.TableCellProperties.TableCellVerticalAlignment.Val) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(workVerticalAlignment?.Val, answerVerticalAlignment?.Val) Then Return False
 
                 ' Only the first paragraph in each cell is compared.
                 Dim workCellParagraph As OpenXml.Wordprocessing.Paragraph = workCell.Descendants(Of OpenXml.Wordprocessing.Paragraph)().FirstOrDefault
                 Dim answerCelllParagraph As OpenXml.Wordprocessing.Paragraph = answerCell.Descendants(Of OpenXml.Wordprocessing.Paragraph)().FirstOrDefault
 
-                Dim workParagraphAlignment = workCellParagraph.ParagraphProperties.Justification
-                Dim answerParagraphAlignment = answerCelllParagraph.ParagraphProperties.Justification
+                Dim workParagraphAlignment = workCellParagraph.ParagraphProperties?.Justification
+                Dim answerParagraphAlignment = answerCelllParagraph.ParagraphProperties?.Justification
                 ' Justification set on one side only counts as a mismatch.
                 If (workParagraphAlignment Is Nothing) Xor (answerParagraphAlignment Is Nothing) Then Return False
                 ' When neither side sets justification, both use the default, so the cell passes.

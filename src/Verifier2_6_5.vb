@@ -93,46 +93,46 @@ Public Class Verifier2_6_5
         ' Paragraph-level properties are checked only when arg1 has a paragraph properties
         ' element.
         If arg1.StyleParagraphProperties IsNot Nothing Then
-            If Not IsSameVal_OpenXmlLeafElement(Of KeepNext)(arg0.StyleParagraphProperties.KeepNext, arg1.StyleParagraphProperties.KeepNext) Then Return False
-            If Not IsSameVal_OpenXmlLeafElement(Of KeepLines)(arg0.StyleParagraphProperties.KeepLines, arg1.StyleParagraphProperties.KeepLines) Then Return False
+            If Not IsSameVal_OpenXmlLeafElement(Of KeepNext)(arg0.StyleParagraphProperties?.KeepNext, arg1.StyleParagraphProperties.KeepNext) Then Return False
+            If Not IsSameVal_OpenXmlLeafElement(Of KeepLines)(arg0.StyleParagraphProperties?.KeepLines, arg1.StyleParagraphProperties.KeepLines) Then Return False
             If arg1.StyleParagraphProperties.SpacingBetweenLines IsNot Nothing Then
-                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleParagraphProperties.SpacingBetweenLines.After, arg1.StyleParagraphProperties.SpacingBetweenLines.After) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleParagraphProperties?.SpacingBetweenLines?.After, arg1.StyleParagraphProperties.SpacingBetweenLines.After) Then Return False
                 ' A different space-before is tolerated for heading 1 only. Any other listed style
                 ' fails on it.
-                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleParagraphProperties.SpacingBetweenLines.Before, arg1.StyleParagraphProperties.SpacingBetweenLines.Before) Then
+                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleParagraphProperties?.SpacingBetweenLines?.Before, arg1.StyleParagraphProperties.SpacingBetweenLines.Before) Then
                     If Not "heading 1".Equals(arg0.StyleName.Val.Value) Then Return False
                 End If
                 ' Line and LineRule are compared separately, because the same Line value means
                 ' different spacing under different rules.
-                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleParagraphProperties.SpacingBetweenLines.Line, arg1.StyleParagraphProperties.SpacingBetweenLines.Line) Then Return False
-                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of LineSpacingRuleValues))(arg0.StyleParagraphProperties.SpacingBetweenLines.LineRule, arg1.StyleParagraphProperties.SpacingBetweenLines.LineRule) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleParagraphProperties?.SpacingBetweenLines?.Line, arg1.StyleParagraphProperties.SpacingBetweenLines.Line) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of LineSpacingRuleValues))(arg0.StyleParagraphProperties?.SpacingBetweenLines?.LineRule, arg1.StyleParagraphProperties.SpacingBetweenLines.LineRule) Then Return False
             End If
             ' The outline level is what makes a style appear in a table of contents, so it must
             ' match.
-            If Not IsSameVal_OpenXmlLeafElement(Of OutlineLevel)(arg0.StyleParagraphProperties.OutlineLevel, arg1.StyleParagraphProperties.OutlineLevel) Then Return False
+            If Not IsSameVal_OpenXmlLeafElement(Of OutlineLevel)(arg0.StyleParagraphProperties?.OutlineLevel, arg1.StyleParagraphProperties.OutlineLevel) Then Return False
         End If
         If arg1.StyleRunProperties IsNot Nothing Then
             If arg1.StyleRunProperties.RunFonts IsNot Nothing Then
                 ' Only the theme font slots are compared. Explicit font names are not checked.
-                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(arg0.StyleRunProperties.RunFonts.AsciiTheme, arg1.StyleRunProperties.RunFonts.AsciiTheme) Then Return False
-                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(arg0.StyleRunProperties.RunFonts.ComplexScriptTheme, arg1.StyleRunProperties.RunFonts.ComplexScriptTheme) Then Return False
-                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(arg0.StyleRunProperties.RunFonts.EastAsiaTheme, arg1.StyleRunProperties.RunFonts.EastAsiaTheme) Then Return False
-                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(arg0.StyleRunProperties.RunFonts.HighAnsiTheme, arg1.StyleRunProperties.RunFonts.HighAnsiTheme) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(arg0.StyleRunProperties?.RunFonts?.AsciiTheme, arg1.StyleRunProperties.RunFonts.AsciiTheme) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(arg0.StyleRunProperties?.RunFonts?.ComplexScriptTheme, arg1.StyleRunProperties.RunFonts.ComplexScriptTheme) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(arg0.StyleRunProperties?.RunFonts?.EastAsiaTheme, arg1.StyleRunProperties.RunFonts.EastAsiaTheme) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(arg0.StyleRunProperties?.RunFonts?.HighAnsiTheme, arg1.StyleRunProperties.RunFonts.HighAnsiTheme) Then Return False
             End If
             If arg1.StyleRunProperties.Color IsNot Nothing Then
-                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeColorValues))(arg0.StyleRunProperties.Color.ThemeColor, arg1.StyleRunProperties.Color.ThemeColor) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeColorValues))(arg0.StyleRunProperties?.Color?.ThemeColor, arg1.StyleRunProperties.Color.ThemeColor) Then Return False
                 ' ThemeShade and Val are compared along with ThemeColor, so the same theme colour
                 ' with a different shade fails.
-                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleRunProperties.Color.ThemeShade, arg1.StyleRunProperties.Color.ThemeShade) Then Return False
-                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleRunProperties.Color.Val, arg1.StyleRunProperties.Color.Val) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleRunProperties?.Color?.ThemeShade, arg1.StyleRunProperties.Color.ThemeShade) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleRunProperties?.Color?.Val, arg1.StyleRunProperties.Color.Val) Then Return False
             End If
             ' A font size difference is tolerated only for heading 3 and its localized linked
             ' style.
-            If Not IsSameVal_OpenXmlLeafElement(Of FontSize)(arg0.StyleRunProperties.FontSize, arg1.StyleRunProperties.FontSize) Then
+            If Not IsSameVal_OpenXmlLeafElement(Of FontSize)(arg0.StyleRunProperties?.FontSize, arg1.StyleRunProperties.FontSize) Then
                 If Not "heading 3".Equals(arg0.StyleName.Val.Value) AndAlso Not "見出し 3 (文字)".Equals(arg0.StyleName.Val.Value) Then Return False
             End If
             ' The complex-script size has the same heading 3 exception as FontSize above.
-            If Not IsSameVal_OpenXmlLeafElement(Of FontSizeComplexScript)(arg0.StyleRunProperties.FontSizeComplexScript, arg1.StyleRunProperties.FontSizeComplexScript) Then
+            If Not IsSameVal_OpenXmlLeafElement(Of FontSizeComplexScript)(arg0.StyleRunProperties?.FontSizeComplexScript, arg1.StyleRunProperties.FontSizeComplexScript) Then
                 If Not "heading 3".Equals(arg0.StyleName.Val.Value) AndAlso Not "見出し 3 (文字)".Equals(arg0.StyleName.Val.Value) Then Return False
             End If
         End If

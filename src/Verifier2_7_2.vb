@@ -18,7 +18,7 @@ Public Class Verifier2_7_2
 
         ' Lines is the number of lines the drop cap spans, and it must equal the model answer's
         ' value.
-        If workProperties.Lines.Value <> answerProperites.Lines.Value Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(Of OpenXml.Int32Value)(workProperties.Lines, answerProperites.Lines) Then Return False
 
         ' The drop cap placement value must match.
         If Not IsSameVal_OpenXmlSimpleType(Of OpenXml.EnumValue(Of OpenXml.Wordprocessing.DropCapLocationValues))(workProperties.DropCap, answerProperites.DropCap) Then Return False

@@ -12,14 +12,17 @@ Public Class Verifier2_7_3
 
     Protected Overrides Function VerifyInner() As Boolean
         Dim workTargetParagraphList = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText)
+        If workTargetParagraphList Is Nothing Then Return False
         Dim answerTargetParagraphList = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfeterText)
 
-        ' Paragraphs are paired by position, taking the count from the learner's range.
+        ' Paragraphs are paired by position, taking the count from the learner's range; a
+        ' paragraph past the end of the answer's range fails.
         For i As Integer = 0 To workTargetParagraphList.Count - 1
             Dim workParagraph = workTargetParagraphList(i)
             Dim answerParagraph = answerTargetParagraphList(i)
-            Dim workSpacingBetweenLines = workParagraph.ParagraphProperties.SpacingBetweenLines
-            Dim answerSpacingBetweenLines = answerParagraph.ParagraphProperties.SpacingBetweenLines
+            If answerParagraph Is Nothing Then Return False
+            Dim workSpacingBetweenLines = workParagraph.ParagraphProperties?.SpacingBetweenLines
+            Dim answerSpacingBetweenLines = answerParagraph.ParagraphProperties?.SpacingBetweenLines
             ' Spacing set on one side only counts as a mismatch.
             If workSpacingBetweenLines Is Nothing Xor answerSpacingBetweenLines Is Nothing Then Return False
             ' Spacing absent on both sides means both inherit the same value, so the paragraph

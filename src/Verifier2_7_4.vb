@@ -14,7 +14,7 @@ Public Class Verifier2_7_4
     Protected Overrides Function VerifyInner() As Boolean
         ' Entries start at the next sibling paragraph after the heading, not at the heading
         ' itself.
-        Dim workStartParagraph = WorkDocument.GetParagraph(MokujiStartText, False, False, True).NextSibling(Of OpenXml.Wordprocessing.Paragraph)()
+        Dim workStartParagraph = WorkDocument.GetParagraph(MokujiStartText, False, False, True)?.NextSibling(Of OpenXml.Wordprocessing.Paragraph)()
         Dim answerStartParagraph = AnswerDocument.GetParagraph(MokujiStartText, False, False, True).NextSibling(Of OpenXml.Wordprocessing.Paragraph)()
         If workStartParagraph Is Nothing Then Return False
 

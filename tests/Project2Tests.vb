@@ -293,6 +293,13 @@ Public Class Project2Tests
         Dim answer = methods(4)
         Assert.True(Grade("2.6.2", methods(4), answer))
         Assert.False(Grade("2.6.2", methods(3), answer))
+        ' A work without an item or a phrase fails; the paragraphs above the items may be unnumbered on both sides.
+        Dim body = Item("工業的な手法", 1) & Item("動力成形", 3) & P("石膏で作った型に土を入れ、") & Item("鋳込み成形", 3) & P("土を水で溶いた原料を") &
+            Item("手作りの手法", 1) & Item("ろくろ挽き", 4) & P("ろくろとは、回転する盤の上に粘土を置いて") & Item("手びねり", 4) & P("手だけで伸ばして成形する、")
+        Assert.False(GradeUnlogged("2.6.2", Write(body.Replace("手びねり", "手捏ね"), numbering:=Numbering), answer))
+        Assert.False(GradeUnlogged("2.6.2", Write(body.Replace("手だけで", "指で"), numbering:=Numbering), answer))
+        Dim plainHeads = Write(body.Replace(Item("工業的な手法", 1), P("工業的な手法")).Replace(Item("手作りの手法", 1), P("手作りの手法")), numbering:=Numbering)
+        Assert.True(Grade("2.6.2", plainHeads, plainHeads))
     End Sub
 
     <Fact>
@@ -302,6 +309,12 @@ Public Class Project2Tests
         Dim answer = kinds(3)
         Assert.True(Grade("2.6.3", kinds(3), answer))
         Assert.False(Grade("2.6.3", kinds(1), answer))
+        ' A work without an item or a heading, or with unnumbered items, fails; unnumbered headings start no list.
+        Dim items = String.Concat({"陶器", "炻器", "磁器", "半磁器"}.Select(Function(t) Item(t, 3)))
+        Assert.False(GradeUnlogged("2.6.3", Write(Item("工業的な手法", 1) & Item("手作りの手法", 1) & Item("陶器", 3), numbering:=Numbering), answer))
+        Assert.False(GradeUnlogged("2.6.3", Write(Item("工業的な手法", 1) & items, numbering:=Numbering), answer))
+        Assert.False(GradeUnlogged("2.6.3", Write(Item("工業的な手法", 1) & Item("手作りの手法", 1) & String.Concat({"陶器", "炻器", "磁器", "半磁器"}.Select(Function(t) P(t))), numbering:=Numbering), answer))
+        Assert.True(Grade("2.6.3", Write(P("工業的な手法") & P("手作りの手法") & items, numbering:=Numbering), answer))
     End Sub
 
     <Fact>
@@ -311,6 +324,10 @@ Public Class Project2Tests
         Dim answer = table(True)
         Assert.True(Grade("2.6.4", table(True), answer))
         Assert.False(Grade("2.6.4", table(False), answer))
+        ' A vertical alignment on one side only fails; a cell paragraph without properties has no justification.
+        Assert.False(GradeUnlogged("2.6.4", table(False), answer))
+        Dim plain = Write("<w:tbl><w:tr><w:tc><w:tcPr><w:vAlign w:val='center'/></w:tcPr>" & P("刺身盛や宴会料理に使う。") & "</w:tc></w:tr></w:tbl>")
+        Assert.True(Grade("2.6.4", plain, plain))
     End Sub
 
     <Fact>
@@ -322,6 +339,10 @@ Public Class Project2Tests
         Dim answer = Write(P("a"), styles(160))
         Assert.True(Grade("2.6.5", Write(P("a"), styles(160)), answer))
         Assert.False(Grade("2.6.5", Write(P("a"), styles(0)), answer))
+        ' A listed style without the answer's paragraph or run properties fails.
+        Dim heading = styles(160)
+        Assert.False(GradeUnlogged("2.6.5", Write(P("a"), heading.Replace("<w:pPr><w:keepNext/><w:outlineLvl w:val='0'/></w:pPr>", "")), answer))
+        Assert.False(GradeUnlogged("2.6.5", Write(P("a"), heading.Remove(heading.IndexOf("<w:rPr>")) & "</w:style>"), answer))
     End Sub
 
     <Fact>
@@ -336,6 +357,8 @@ Public Class Project2Tests
         Dim answer = Write(PP("私", "<w:framePr w:dropCap='drop' w:lines='3' w:wrap='around' w:vAnchor='text' w:hAnchor='text'/>") & P("たちの暮らしとワイン"))
         Assert.True(Grade("2.7.2", Write(PP("私", "<w:framePr w:dropCap='drop' w:lines='3' w:wrap='around' w:vAnchor='text' w:hAnchor='text'/>") & P("たちの暮らしとワイン")), answer))
         Assert.False(Grade("2.7.2", Write(P("私たちの暮らしとワイン")), answer))
+        ' A frame without the lines of a drop cap fails.
+        Assert.False(GradeUnlogged("2.7.2", Write(PP("私", "<w:framePr w:wrap='around' w:vAnchor='text' w:hAnchor='text'/>") & P("たちの暮らしとワイン")), answer))
     End Sub
 
     <Fact>
@@ -345,6 +368,11 @@ Public Class Project2Tests
         Dim answer = conditions("<w:spacing w:line='360' w:lineRule='auto'/>")
         Assert.True(Grade("2.7.3", conditions("<w:spacing w:line='360' w:lineRule='auto'/>"), answer))
         Assert.False(Grade("2.7.3", conditions(""), answer))
+        ' A paragraph without properties has no spacing; a work without a marker, or with an extra paragraph, fails.
+        Dim plain = Write(P("おおまかには以下の条件を満たすとよいでしょう。") & P("暗いこと") & P("ワインの飲み頃"))
+        Assert.True(Grade("2.7.3", plain, plain))
+        Assert.False(GradeUnlogged("2.7.3", Write(P("暗いこと") & P("ワインの飲み頃")), plain))
+        Assert.False(GradeUnlogged("2.7.3", Write(P("おおまかには以下の条件を満たすとよいでしょう。") & P("暗いこと") & P("") & P("ワインの飲み頃")), plain))
     End Sub
 
     <Fact>
@@ -353,6 +381,8 @@ Public Class Project2Tests
         Dim answer = Write(P("目次") & entry("ワインの歴史") & entry("ワインの飲み頃") & P("ワインの歴史"))
         Assert.True(Grade("2.7.4", Write(P("目次") & entry("ワインの歴史") & entry("ワインの飲み頃") & P("ワインの歴史")), answer))
         Assert.False(Grade("2.7.4", Write(P("目次") & entry("ワインの歴史") & P("ワインの歴史")), answer))
+        ' A work without the contents heading fails.
+        Assert.False(GradeUnlogged("2.7.4", Write(entry("ワインの歴史") & entry("ワインの飲み頃") & P("ワインの歴史")), answer))
     End Sub
 
 End Class
