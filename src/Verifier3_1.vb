@@ -143,7 +143,7 @@ Public Class Verifier3_1_2
             ' returned and the check fails.
             Dim wkRun = wkParagraph.
                             Elements(Of Run)().
-                            FirstOrDefault(Function(t) t.Descendants(Of Text)().FirstOrDefault().Text.Equals(targetText))
+                            FirstOrDefault(Function(t) t.Descendants(Of Text)().FirstOrDefault()?.Text = targetText)
 
             If wkRun Is Nothing Then _
                Return Nothing
@@ -230,7 +230,7 @@ Public Class Verifier3_1_3
                 Return False
 
             ' Exactly two columns pass; any other count fails.
-            If Not DefaultColumnCount = wkColumns.ColumnCount.Value Then _
+            If wkColumns.ColumnCount Is Nothing OrElse Not DefaultColumnCount = wkColumns.ColumnCount.Value Then _
                 Return False
 
         Else
@@ -248,7 +248,7 @@ Public Class Verifier3_1_3
             If wkColumns Is Nothing Then _
                 Return False
 
-            If Not DefaultColumnCount = wkColumns.ColumnCount.Value Then _
+            If wkColumns.ColumnCount Is Nothing OrElse Not DefaultColumnCount = wkColumns.ColumnCount.Value Then _
                 Return False
 
 
@@ -308,6 +308,7 @@ Public Class Verifier3_1_4
     Protected Overrides Function VerifyInner() As Boolean
 
         Dim wkParagraph As Paragraph = WorkDocument.GetParagraph(MeanTextStart, True, False, True)
+        If wkParagraph Is Nothing Then Return False
         Dim wkAnsParagraph As Paragraph = AnswerDocument.GetParagraph(MeanTextStart, True, False, True)
 
         Dim wkParagraphs = WorkDocument.GetParagraphs()
@@ -435,10 +436,10 @@ Public Class Verifier3_1_6
 
         Dim wkTargetRun = wkTargetParagraph.
                               Elements(Of Run)().
-                              FirstOrDefault(Function(t) t.Descendants(Of Text)().FirstOrDefault().Text.Equals(TargetText))
+                              FirstOrDefault(Function(t) t.Descendants(Of Text)().FirstOrDefault()?.Text = TargetText)
         Dim wkAnswerTargetRun = wkAnswerTargetParagraph.
                                     Elements(Of Run)().
-                                    FirstOrDefault(Function(t) t.Descendants(Of Text)().FirstOrDefault().Text.Equals(TargetText))
+                                    FirstOrDefault(Function(t) t.Descendants(Of Text)().FirstOrDefault()?.Text = TargetText)
 
         If (wkTargetRun Is Nothing) Xor (wkAnswerTargetRun Is Nothing) Then _
             Return False
@@ -453,8 +454,8 @@ Public Class Verifier3_1_6
         Dim wkTargetRunIndex = wkRuns.IndexOf(wkTargetRun)
         Dim wkAnswerTargetRunIndex = wkAnswerRuns.IndexOf(wkAnswerTargetRun)
 
-        ' Every run here that has properties must be bold with dot emphasis, so the
-        ' neighbouring runs need those settings too.
+        ' Each run here that has properties must match the answer's run in bold, emphasis and
+        ' colour, so the neighbouring runs must stay as the answer's are.
         For elementOffset = -1 To 1
 
             If Not IsSameRunStyle(wkRuns(wkTargetRunIndex + elementOffset),
@@ -478,17 +479,17 @@ Public Class Verifier3_1_6
         If (workRunPros Is Nothing) Xor (answerRunPros Is Nothing) Then _
             Return False
 
-        ' Bold and emphasis are checked on the trainee's run alone; only the colour is
-        ' compared with the answer.
-        If workRunPros.Elements(Of Bold)().Count = 0 Then _
+        ' Bold, emphasis and colour are each compared with the answer's run.
+        If (workRunPros.Elements(Of Bold)().Count = 0) <> (answerRunPros.Elements(Of Bold)().Count = 0) Then _
             Return False
 
-        '強調点の種類は「2」
+        '強調点の有無と種類は解答と同じ
         Dim wkEmphasis As Emphasis = workRunPros.Elements(Of Emphasis)().FirstOrDefault()
-        If wkEmphasis Is Nothing Then _
+        Dim ansEmphasis As Emphasis = answerRunPros.Elements(Of Emphasis)().FirstOrDefault()
+        If (wkEmphasis Is Nothing) Xor (ansEmphasis Is Nothing) Then _
             Return False
 
-        If wkEmphasis.Val.Value <> EmphasisMarkValues.Dot Then _
+        If wkEmphasis IsNot Nothing AndAlso wkEmphasis.Val.Value <> ansEmphasis.Val.Value Then _
             Return False
 
         '下線色は「緑、アクセント6、黒＋基本色25％」

@@ -25,6 +25,7 @@ Public Class Verifier3_2_3
 
         ' 対象テキストが残っていることを確認
         Dim workTargetParagraph As Paragraph = WorkDocument.GetParagraph(TargetParagraphText, True, False, True)
+        If workTargetParagraph Is Nothing Then Return False
         Dim answerTargetParagraph As Paragraph = AnswerDocument.GetParagraph(TargetParagraphText, True, False, True)
         '内容が残っていることを確認
         If Not IsSameFootnote(workTargetParagraph, answerTargetParagraph, TargetParagraphText) Then Return False

@@ -184,8 +184,8 @@ Public Class Verifier3_2_5
         If Not IsSameVal_OpenXmlSimpleType(workRunProperties.Color.Val, answerRunProperties.Color.Val) Then Return False
 
         'Sdt別名の存在有無
-        Dim workSdtAlias = workRunProperties.Elements(Of SdtAlias).FirstOrDefault()
-        Dim answerSdtAlias = answerRunProperties.Elements(Of SdtAlias).FirstOrDefault()
+        Dim workSdtAlias = workSdtProperties.Elements(Of SdtAlias).FirstOrDefault()
+        Dim answerSdtAlias = answerSdtProperties.Elements(Of SdtAlias).FirstOrDefault()
         If (workSdtAlias Is Nothing) Xor (answerSdtAlias Is Nothing) Then Return False
 
         If (Not workSdtAlias Is Nothing AndAlso Not answerSdtAlias Is Nothing) Then

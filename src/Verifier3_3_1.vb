@@ -75,8 +75,8 @@ Public Class Verifier3_3_1
         Dim idx = paragraphs.IndexOf(meanParagraph)
         Dim prv = paragraphs(idx - 1)
 
-        If Not prv.ParagraphProperties.Justification Is Nothing Then Return False
-        If Not prv.ParagraphProperties.ParagraphMarkRunProperties Is Nothing Then
+        If Not prv.ParagraphProperties?.Justification Is Nothing Then Return False
+        If Not prv.ParagraphProperties?.ParagraphMarkRunProperties Is Nothing Then
             If prv.ParagraphProperties.ParagraphMarkRunProperties.Elements(Of Italic).Count > 0 Then Return False
         End If
         For Each run In prv.Elements(Of Run)()
@@ -106,8 +106,8 @@ Public Class Verifier3_3_1
         '段落の配置設定
         Dim workTableRow = workTable.Elements(Of TableRow).FirstOrDefault()
         Dim answerTableRow = answerTable.Elements(Of TableRow).FirstOrDefault
-        Dim workTableRowProoperties = workTableRow.TableRowProperties.Elements(Of Justification).FirstOrDefault()
-        Dim answerTableRowProoperties = answerTableRow.TableRowProperties.Elements(Of Justification).FirstOrDefault
+        Dim workTableRowProoperties = workTableRow.TableRowProperties?.Elements(Of TableJustification).FirstOrDefault()
+        Dim answerTableRowProoperties = answerTableRow.TableRowProperties?.Elements(Of TableJustification).FirstOrDefault
         If (workTableRowProoperties Is Nothing) Xor (answerTableRowProoperties Is Nothing) Then Return False
         ' Row-level alignment missing on both sides counts as equal.
         If (workTableRowProoperties Is Nothing) AndAlso (answerTableRowProoperties Is Nothing) Then

@@ -23,7 +23,7 @@ Public Class Verifier3_3_4
 
 		' The picture's paragraph must be the last paragraph of the learner's document.
 		If TargetParaList.IndexOf(TrgDP) <> TargetParaList.IndexOf(TargetParaList.Last) Then Return False
-		If Not Me.IsSameVal_OpenXmlSimpleType(Of EnumValue(Of JustificationValues))(TrgDP.ParagraphProperties.Justification.Val, AnsDP.ParagraphProperties.Justification.Val, Nothing) Then Return False
+		If Not Me.IsSameVal_OpenXmlSimpleType(Of EnumValue(Of JustificationValues))(TrgDP.ParagraphProperties?.Justification?.Val, AnsDP.ParagraphProperties?.Justification?.Val, Nothing) Then Return False
 		' Each effect only has to be present in the learner's paragraph, whatever its settings;
 		' the answer's effects are not compared.
 		If Not TrgDP.Descendants(Of DocumentFormat.OpenXml.Drawing.EffectList).Count > 0 Then Return False

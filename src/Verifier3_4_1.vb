@@ -50,7 +50,7 @@ Public Class Verifier3_4_1
             If Not IsSameVal_OpenXmlSimpleType(workHorizontalPosition.RelativeFrom, answerHorizontalPosition.RelativeFrom, Nothing) Then
                 Return False
             End If
-            If Not answerHorizontalPosition.HorizontalAlignment.Text.Equals(workHorizontalPosition.HorizontalAlignment.Text) Then
+            If Not answerHorizontalPosition.HorizontalAlignment.Text.Equals(workHorizontalPosition.HorizontalAlignment?.Text) Then
                 Return False
             End If
         End If
@@ -73,6 +73,9 @@ Public Class Verifier3_4_1
                 ' and its offset lies in the allowed range. For example, posOffset 0 passes
                 ' when VerticalOffset is 0.
                 If workVerticalPosition.RelativeFrom.Value <> VerticalRelativePositionValues.Paragraph Then
+                    Return False
+                End If
+                If workVerticalPosition.PositionOffset Is Nothing Then
                     Return False
                 End If
                 Dim offset As Integer = Integer.Parse(workVerticalPosition.PositionOffset.Text)

@@ -10,7 +10,7 @@ Public Class Verifier3_4_3
     Protected Overrides Function VerifyInner() As Boolean
 
         '指定内容で文献ソースを追加する
-        Dim bookSource As Source = GetElementsByTagName(Of Source)(WorkDocument.Document.MainDocumentPart.CustomXmlParts.FirstOrDefault(), "b:Source").FirstOrDefault()
+        Dim bookSource As Source = WorkDocument.Document.MainDocumentPart.CustomXmlParts.SelectMany(Function(p) GetElementsByTagName(Of Source)(p, "b:Source")).FirstOrDefault()
         If bookSource Is Nothing Then
             Return False
         End If
@@ -21,8 +21,8 @@ Public Class Verifier3_4_3
         End If
 
         '[著者]が「日本太郎」であることの確認
-        Dim author As Author = bookSource.AuthorList.Author
-        ' An author list that has no Author element fails.
+        Dim author As Author = bookSource.AuthorList?.Author
+        ' A source without an author list, or with one that has no Author element, fails.
         If author Is Nothing Then
             Return False
         End If

@@ -34,6 +34,9 @@ Public Class Verifier3_5_2
             ' (begin, separate and end field chars), so the paragraph is found by its sentence
             ' text instead.
             workInsertParagraph = WorkDocument.GetParagraph(TargetParagraphText, True, False, True)
+            If workInsertParagraph Is Nothing Then
+                Return False
+            End If
             workInsertParagraphIndex = WorkDocument.Body.ChildElements.IndexOf(workInsertParagraph)
             Dim workRunsTextAddFieldCode As IEnumerable(Of Run) = GetRuns(workInsertParagraph)
             'Runの挿入がない

@@ -58,6 +58,7 @@ Public Class Verifier3_5_7
         ' The offset is measured from RelativeFrom, so the bases must match before a region test
         ' on the offsets means anything.
         If Not IsSameVal_OpenXmlSimpleType(workHorizontal.RelativeFrom, answerHorizontal.RelativeFrom, Nothing) Then Return False
+        If workHorizontal.PositionOffset Is Nothing Then Return False
         Dim workXPos As Integer = Integer.Parse(workHorizontal.PositionOffset.Text)
 
         Dim workVertical As VerticalPosition = workAnchor.Descendants(Of VerticalPosition)().FirstOrDefault()
@@ -65,6 +66,7 @@ Public Class Verifier3_5_7
         Dim answerVertical As VerticalPosition = answerAnchor.Descendants(Of VerticalPosition)().FirstOrDefault()
 
         If Not IsSameVal_OpenXmlSimpleType(workVertical.RelativeFrom, answerVertical.RelativeFrom, Nothing) Then Return False
+        If workVertical.PositionOffset Is Nothing Then Return False
         Dim workYPos As Integer = Integer.Parse(workVertical.PositionOffset.Text)
 
         Dim workPoint As New System.Drawing.Point(workXPos, workYPos)

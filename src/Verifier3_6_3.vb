@@ -62,7 +62,8 @@ Public Class Verifier3_6_3
         If Not targetParagraphs.Count = TargetTexts.Count Then Return False
 
         For Each targetParagraph As Paragraph In targetParagraphs
-            Dim numberingId As NumberingId = targetParagraph.ParagraphProperties.NumberingProperties.NumberingId
+            Dim numberingId As NumberingId = targetParagraph.ParagraphProperties?.NumberingProperties?.NumberingId
+            If numberingId Is Nothing Then Return False
 
             ' 箇条書きのタイトルが任意の文言でない場合
             If Not HasNumPicBulletTitle(numberingId) Then Return False
@@ -115,6 +116,7 @@ Public Class Verifier3_6_3
         Dim level As Level = abstractNum.Elements(Of Level)().FirstOrDefault()
 
         Dim levelPictureBulletId As LevelPictureBulletId = level.LevelPictureBulletId
+        If levelPictureBulletId Is Nothing Then Return False
         Dim numberingPictureBullet As NumberingPictureBullet = WorkDocument.GetNumberingPictureBullet(level.LevelPictureBulletId.Val)
         Dim imageData As ImageData = numberingPictureBullet.Descendants(Of ImageData)().FirstOrDefault()
         Dim workTitle As String = imageData.Title.Value

@@ -54,6 +54,9 @@ Public Class Verifier3_7_1
 
                                                                      Return extB IsNot Nothing
                                                                      End Function)
+        If gds Is Nothing Then
+            Return False
+        End If
 
 
         'ShowingPlaceholderが存在する

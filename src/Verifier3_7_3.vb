@@ -11,7 +11,7 @@ Public Class Verifier3_7_3
         ' The run must hold exactly one Text element equal to the target, so the highlight must
         ' cover exactly this text as a run of its own.
         Dim targetRun As Run =
-            targetPara.Elements(Of Run)()?.Where(Function(r) r.Elements(Of Text).Count = 1 AndAlso TargetText.Equals(r.Elements(Of Text).FirstOrDefault.Text)).FirstOrDefault
+            targetPara?.Elements(Of Run)().Where(Function(r) r.Elements(Of Text).Count = 1 AndAlso TargetText.Equals(r.Elements(Of Text).FirstOrDefault.Text)).FirstOrDefault
         If targetRun Is Nothing Then
             Return False
         End If

@@ -63,6 +63,8 @@ Public Class Project3Tests
         Dim answer = Write(Para(R("プライベートエリア", done)) & Para(R("ハンティングエリア", done)))
         Assert.True(Grade("3.1.2", Write(Para(R("プライベートエリア", done)) & Para(R("ハンティングエリア", done))), answer))
         Assert.False(Grade("3.1.2", Write(Para(R("プライベートエリア", done)) & Para(R("ハンティングエリア", "<w:b/><w:u w:val=""single""/>"))), answer))
+        ' A run without text, a tab, comes before the target's run.
+        Assert.True(Grade("3.1.2", Write(Para("<w:r><w:tab/></w:r>", R("プライベートエリア", done)) & Para(R("ハンティングエリア", done))), answer))
     End Sub
 
     ''' <summary>The text between a continuous section break and a two-column one, or the body's own sectPr where toTheEnd.</summary>
@@ -79,6 +81,9 @@ Public Class Project3Tests
         Assert.False(Grade("3.1.3", Columns("<w:cols w:num=""2"" w:space=""425""/>"), answer))
         ' The two columns run to the end: the body's own sectPr closes them.
         Assert.True(Grade("3.1.3", Columns("<w:cols w:num=""2"" w:space=""425"" w:sep=""1""/>", toTheEnd:=True), answer))
+        ' One column: the columns element holds a spacing and no count.
+        Assert.False(GradeUnlogged("3.1.3", Columns("<w:cols w:space=""425""/>"), answer))
+        Assert.False(GradeUnlogged("3.1.3", Columns("<w:cols w:space=""425""/>", toTheEnd:=True), answer))
     End Sub
 
     <Fact>
@@ -88,6 +93,7 @@ Public Class Project3Tests
         Dim answer = Write(P("a") & P(Cat, spacing) & P("b"))
         Assert.True(Grade("3.1.4", Write(P("a") & P(Cat, spacing) & P("b")), answer))
         Assert.False(Grade("3.1.4", Write(P("a") & P(Cat) & P("b")), answer))
+        Assert.False(GradeUnlogged("3.1.4", Write(P("a") & P("b") & P("c")), answer))
     End Sub
 
     <Fact>
@@ -104,6 +110,11 @@ Public Class Project3Tests
         Dim answer = Write(Para(R("猫は"), R("18時間くらい", done), R("眠ります。")))
         Assert.True(Grade("3.1.6", Write(Para(R("猫は"), R("18時間くらい", done), R("眠ります。"))), answer))
         Assert.False(Grade("3.1.6", Write(Para(R("猫は"), R("18時間くらい", "<w:b/>"), R("眠ります。"))), answer))
+        ' A tab run starts the paragraph; the neighbours carry a font and stay plain.
+        Assert.True(Grade("3.1.6", Write(Para("<w:r><w:tab/></w:r>", R("猫は"), R("18時間くらい", done), R("眠ります。"))), answer))
+        Dim font = "<w:rFonts w:hint=""eastAsia""/>"
+        Dim fonts = Function() Write(Para(R("猫は", font), R("18時間くらい", font & done), R("眠ります。", font)))
+        Assert.True(Grade("3.1.6", fonts(), fonts()))
     End Sub
 
     <Fact>
@@ -131,6 +142,7 @@ Public Class Project3Tests
         Dim answer = done()
         Assert.True(Grade("3.2.3", done(), answer))
         Assert.False(Grade("3.2.3", Write(P("原料は瓶詰めのホールトマト＊") & P("塩を加えて調味したものです。") & P("栄養素") & P("＊トマトを裏ごししたもの")), answer))
+        Assert.False(GradeUnlogged("3.2.3", Write(P("塩を加えて調味したものです。") & P("栄養素")), answer))
     End Sub
 
     <Fact>
@@ -147,6 +159,8 @@ Public Class Project3Tests
         Dim answer = Write(P("a"), header:=header)
         Assert.True(Grade("3.2.5", Write(P("a"), header:=header), answer))
         Assert.False(Grade("3.2.5", Write(P("a"), footer:=header), answer))
+        ' The content control has another alias.
+        Assert.False(Grade("3.2.5", Write(P("a"), header:=header.Replace("タイトル", "作成者")), answer))
     End Sub
 
     <Fact>
@@ -159,6 +173,13 @@ Public Class Project3Tests
         Assert.False(Grade("3.3.1", doc("<w:b/>", "<w:rFonts w:hint=""eastAsia""/>"), answer))
         ' The heading before it became italic too.
         Assert.False(Grade("3.3.1", doc("<w:i/>", "<w:i/>"), answer))
+        ' A heading without paragraph properties, a first row without row properties: done; the row aligned right: not.
+        Dim plain = Function(heading As String, trPr As String) Write(heading & Para("<w:pPr><w:jc w:val=""right""/></w:pPr>", R("2016年12月現在", "<w:i/>")) &
+            Tbl("<w:tblPr><w:jc w:val=""center""/></w:tblPr>", trPr & Cell("日本の文化遺産")))
+        Dim styled = P("世界遺産", "<w:pPr><w:pStyle w:val=""1""/></w:pPr>")
+        Assert.True(Grade("3.3.1", plain(P("世界遺産"), "<w:trPr/>"), answer))
+        Assert.True(Grade("3.3.1", plain(styled, ""), answer))
+        Assert.False(Grade("3.3.1", plain(styled, "<w:trPr><w:jc w:val=""right""/></w:trPr>"), answer))
     End Sub
 
     <Fact>
@@ -184,6 +205,7 @@ Public Class Project3Tests
         Dim answer = doc(effects)
         Assert.True(Grade("3.3.4", doc(effects), answer))
         Assert.False(Grade("3.3.4", doc(""), answer))
+        Assert.False(GradeUnlogged("3.3.4", Write(P("a") & Para(Drawing(Picture("図 2", spPr:=effects)))), answer))
     End Sub
 
     <Fact>
@@ -194,6 +216,11 @@ Public Class Project3Tests
         Dim answer = Write(Para(Drawing(Shape("", Para(R("ザックリと日本の歴史", art))), Wps, pos:=pos)))
         Assert.True(Grade("3.4.1", Write(Para(Drawing(Shape("", Para(R("ザックリと日本の歴史", art))), Wps, pos:=pos))), answer))
         Assert.False(Grade("3.4.1", Write(P("ザックリと日本の歴史")), answer))
+        ' Placed by an offset across where the answer aligns; aligned down from the paragraph where the answer is placed from the margin.
+        Dim wordArt = Function(position As String) Write(Para(Drawing(Shape("", Para(R("ザックリと日本の歴史", art))), Wps, pos:=position)))
+        Assert.False(GradeUnlogged("3.4.1", wordArt(pos.Replace("<wp:align>center</wp:align>", "<wp:posOffset>0</wp:posOffset>")), answer))
+        Assert.False(GradeUnlogged("3.4.1", wordArt(pos.Replace("<wp:posOffset>0</wp:posOffset></wp:positionV>", "<wp:align>top</wp:align></wp:positionV>")),
+            wordArt(pos.Replace("""paragraph""", """margin"""))))
     End Sub
 
     <Fact>
@@ -206,11 +233,24 @@ Public Class Project3Tests
 
     <Fact>
     Public Sub Task3_4_3()
-        Dim source = Function(year As Integer) Write(P("a"), customXml:="<b:Sources xmlns:b=""http://schemas.openxmlformats.org/officeDocument/2006/bibliography""><b:Source><b:SourceType>Book</b:SourceType>" &
-            "<b:Author><b:Author><b:NameList><b:Person><b:Last>日本</b:Last><b:First>太郎</b:First></b:Person></b:NameList></b:Author></b:Author><b:Title>歴史入門</b:Title><b:Year>" & year & "</b:Year></b:Source></b:Sources>")
+        Dim author = "<b:Author><b:Author><b:NameList><b:Person><b:Last>日本</b:Last><b:First>太郎</b:First></b:Person></b:NameList></b:Author></b:Author>"
+        Dim sources = Function(year As Integer) "<b:Sources xmlns:b=""http://schemas.openxmlformats.org/officeDocument/2006/bibliography""><b:Source><b:SourceType>Book</b:SourceType>" &
+            author & "<b:Title>歴史入門</b:Title><b:Year>" & year & "</b:Year></b:Source></b:Sources>"
+        Dim source = Function(year As Integer) Write(P("a"), customXml:=sources(year))
         Dim answer = source(2016)
         Assert.True(Grade("3.4.3", source(2016), answer))
         Assert.False(Grade("3.4.3", source(2015), answer))
+        ' No custom XML part, or a source without an author: not done.
+        Assert.False(GradeUnlogged("3.4.3", Write(P("a")), answer))
+        Assert.False(GradeUnlogged("3.4.3", Write(P("a"), customXml:=sources(2016).Replace(author, "")), answer))
+        ' Another custom XML part comes before the sources: done.
+        Dim second = Write(P("a"), customXml:="<a/>")
+        Using document = WordprocessingDocument.Open(second, True)
+            Using writer As New StreamWriter(document.MainDocumentPart.AddCustomXmlPart(CustomXmlPartType.Bibliography).GetStream())
+                writer.Write(sources(2016))
+            End Using
+        End Using
+        Assert.True(Grade("3.4.3", second, answer))
     End Sub
 
     <Fact>
@@ -240,6 +280,7 @@ Public Class Project3Tests
         Dim answer = Write(Para(R(Course), link, R("を楽しみましょう。")))
         Assert.True(Grade("3.5.2", Write(Para(R(Course), link, R("を楽しみましょう。"))), answer))
         Assert.False(Grade("3.5.2", Write(Para(R(Course), R("高山植物"), R("を楽しみましょう。"))), answer))
+        Assert.False(GradeUnlogged("3.5.2", Write(P("a")), answer))
     End Sub
 
     <Fact>
@@ -272,11 +313,16 @@ Public Class Project3Tests
 
     <Fact>
     Public Sub Task3_5_7()
-        Dim doc = Function(x As Integer) Write(Para(Drawing(Shape("<a:prstGeom prst=""ellipse""/>", P("100人に聞いた")), Wps, pos:="<wp:positionH relativeFrom=""column""><wp:posOffset>" & x &
-            "</wp:posOffset></wp:positionH><wp:positionV relativeFrom=""paragraph""><wp:posOffset>1200000</wp:posOffset></wp:positionV><wp:extent cx=""1440000"" cy=""900000""/><wp:wrapNone/>")))
+        Dim offset = Function(value As Integer) "<wp:posOffset>" & value & "</wp:posOffset>"
+        Dim placed = Function(h As String, v As String) Write(Para(Drawing(Shape("<a:prstGeom prst=""ellipse""/>", P("100人に聞いた")), Wps, pos:="<wp:positionH relativeFrom=""column"">" & h &
+            "</wp:positionH><wp:positionV relativeFrom=""paragraph"">" & v & "</wp:positionV><wp:extent cx=""1440000"" cy=""900000""/><wp:wrapNone/>")))
+        Dim doc = Function(x As Integer) placed(offset(x), offset(1200000))
         Dim answer = doc(-640000)
         Assert.True(Grade("3.5.7", doc(-600000), answer))
         Assert.False(Grade("3.5.7", doc(0), answer))
+        ' Placed by an alignment, across or down.
+        Assert.False(GradeUnlogged("3.5.7", placed("<wp:align>left</wp:align>", offset(1200000)), answer))
+        Assert.False(GradeUnlogged("3.5.7", placed(offset(-600000), "<wp:align>top</wp:align>"), answer))
     End Sub
 
     <Fact>
@@ -303,12 +349,17 @@ Public Class Project3Tests
     <Fact>
     Public Sub Task3_6_3()
         Dim texts = {"宿泊施設", "本館", "大浴場×2、食堂、娯楽室", "別館", "中浴場×2、小浴場×4、娯楽室", "バンガロー", "キッチン、トイレ（浴場は本館または別館を利用）", "テント"}
-        Dim doc = Function(title As String) Write(String.Concat(texts.Select(Function(t, i) P(t, If(i Mod 2 = 1, "<w:pPr><w:numPr><w:ilvl w:val=""0""/><w:numId w:val=""1""/></w:numPr></w:pPr>", "")))),
-            numbering:="<w:numPicBullet w:numPicBulletId=""0""><w:pict><v:shape><v:imagedata o:title=""" & title & """/></v:shape></w:pict></w:numPicBullet><w:abstractNum w:abstractNumId=""0"">" &
+        Dim listed = Function(numbering As String) Write(String.Concat(texts.Select(Function(t, i) P(t, If(i Mod 2 = 1, "<w:pPr><w:numPr><w:ilvl w:val=""0""/><w:numId w:val=""1""/></w:numPr></w:pPr>", "")))),
+            numbering:=numbering)
+        Dim doc = Function(title As String) listed("<w:numPicBullet w:numPicBulletId=""0""><w:pict><v:shape><v:imagedata o:title=""" & title & """/></v:shape></w:pict></w:numPicBullet><w:abstractNum w:abstractNumId=""0"">" &
                 "<w:lvl w:ilvl=""0""><w:numFmt w:val=""bullet""/><w:lvlPicBulletId w:val=""0""/></w:lvl></w:abstractNum><w:num w:numId=""1""><w:abstractNumId w:val=""0""/></w:num>")
         Dim answer = doc("Leaf_bp")
         Assert.True(Grade("3.6.3", doc("Leaf_bp"), answer))
         Assert.False(Grade("3.6.3", doc("Star_bp"), answer))
+        ' No bullets, or bullets of a symbol.
+        Assert.False(GradeUnlogged("3.6.3", Write(String.Concat(texts.Select(Function(t) P(t)))), answer))
+        Assert.False(GradeUnlogged("3.6.3", listed("<w:abstractNum w:abstractNumId=""0""><w:lvl w:ilvl=""0""><w:numFmt w:val=""bullet""/><w:lvlText w:val=""●""/></w:lvl></w:abstractNum>" &
+            "<w:num w:numId=""1""><w:abstractNumId w:val=""0""/></w:num>"), answer))
     End Sub
 
     <Fact>
@@ -330,12 +381,15 @@ Public Class Project3Tests
 
     <Fact>
     Public Sub Task3_7_1()
-        Dim cover = Function(sdtPr As String) Write("<w:sdt><w:sdtPr><w:docPartObj><w:docPartGallery w:val=""Cover Pages""/><w:docPartUnique/></w:docPartObj></w:sdtPr><w:sdtContent>" &
-            Para(Drawing(Shape("<a:xfrm><a:off x=""0"" y=""0""/><a:ext cx=""5753100"" cy=""146304""/></a:xfrm>", "<w:sdt><w:sdtPr>" & sdtPr & "</w:sdtPr><w:sdtContent>" & P("歴史入門") &
+        Dim coverOf = Function(sdtPr As String, spPr As String) Write("<w:sdt><w:sdtPr><w:docPartObj><w:docPartGallery w:val=""Cover Pages""/><w:docPartUnique/></w:docPartObj></w:sdtPr><w:sdtContent>" &
+            Para(Drawing(Shape(spPr, "<w:sdt><w:sdtPr>" & sdtPr & "</w:sdtPr><w:sdtContent>" & P("歴史入門") &
             "</w:sdtContent></w:sdt>"), Wps, pos:="<wp:extent cx=""6858000"" cy=""7068185""/>")) & "</w:sdtContent></w:sdt>" & P("a"))
+        Dim cover = Function(sdtPr As String) coverOf(sdtPr, "<a:xfrm><a:off x=""0"" y=""0""/><a:ext cx=""5753100"" cy=""146304""/></a:xfrm>")
         Dim answer = cover("<w:alias w:val=""タイトル""/>")
         Assert.True(Grade("3.7.1", cover("<w:alias w:val=""タイトル""/>"), answer))
         Assert.False(Grade("3.7.1", cover("<w:alias w:val=""タイトル""/><w:showingPlcHdr/>"), answer))
+        ' No graphic of the cover's size.
+        Assert.False(GradeUnlogged("3.7.1", coverOf("<w:alias w:val=""タイトル""/>", ""), answer))
     End Sub
 
     <Fact>
@@ -355,6 +409,7 @@ Public Class Project3Tests
         Assert.True(Grade("3.7.3", Write(Para(R("今回の"), R("科学調査結果", mark), R("をまとめます。"))), answer))
         Assert.False(Grade("3.7.3", Write(Para(R("今回の科学調査結果をまとめます。"))), answer))
         Assert.False(Grade("3.7.3", Write(Para(R("今回の", mark), R("科学調査結果", mark), R("をまとめます。"))), answer))
+        Assert.False(GradeUnlogged("3.7.3", Write(P("a")), answer))
     End Sub
 
     <Fact>
