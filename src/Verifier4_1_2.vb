@@ -17,6 +17,9 @@ Public Class Verifier4_1_2
     Protected Overrides Function VerifyInner() As Boolean
 
         Dim workTargetParagraph = WorkDocument.GetParagraph(MeanTextStart, True, False, True)
+        If workTargetParagraph Is Nothing Then
+            Return False
+        End If
         Dim answerTargetParagraph = AnswerDocument.GetParagraph(MeanTextStart, True, False, True)
 
         'NOTE: 段落の順番もチェックしておく

@@ -34,7 +34,7 @@ Public Class Verifier4_1_3
         ' The closing sectPr is found by rsid, not by position: the last other sectPr whose
         ' rsidSect equals the break's rsidR or rsidSect.
         Dim workSectionEnd = (From s In WorkDocument.Body.Descendants(Of SectionProperties)
-                              Where (s.RsidSect.Value = workSectionPrevious.RsidR.Value OrElse s.RsidSect.Value = workSectionPrevious.RsidSect.Value) AndAlso (s.Equals(workSectionPrevious) = False)).LastOrDefault
+                              Where s.RsidSect IsNot Nothing AndAlso (s.RsidSect.Value = workSectionPrevious.RsidR?.Value OrElse s.RsidSect.Value = workSectionPrevious.RsidSect?.Value) AndAlso (s.Equals(workSectionPrevious) = False)).LastOrDefault
         '途中で節区切りなしの場合は西暦で一旦終わっている
         If workSectionEnd Is Nothing Then
             ' With no rsid match, the body's last sectPr is taken as the end of the section.

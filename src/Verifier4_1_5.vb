@@ -102,6 +102,9 @@ Public Class Verifier4_1_5
     Protected Overrides Function VerifyInner() As Boolean
 
         Dim workDrawing = WorkDocument.GetDrawing(targetPictureName)
+        If workDrawing Is Nothing Then
+            Return False
+        End If
 
         '因子1：図の書式
         Dim workWrapTopBottom = workDrawing.Descendants(Of WrapTopBottom).FirstOrDefault

@@ -41,6 +41,9 @@ Public Class Verifier4_2_3
 
         Dim workAnchor As Anchor = workDrawing.Anchor
         Dim answerAnchor As Anchor = answerDrawing.Anchor
+        If workAnchor Is Nothing Then
+            Return False
+        End If
 
         ' 文字列の折り返し
         Dim workWrapSquare As WrapSquare = workAnchor.Elements(Of WrapSquare)().FirstOrDefault()

@@ -69,6 +69,9 @@ Public Class Verifier4_2_4
         End If
 
         ' 位置変更
+        If workVerticalPosition.PositionOffset Is Nothing Then
+            Return False
+        End If
         Dim workText As String = workVerticalPosition.PositionOffset.Text
         Dim answerText As String = answerVerticalPosition.PositionOffset.Text
 

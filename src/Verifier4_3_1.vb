@@ -21,7 +21,7 @@ Public Class Verifier4_3_1
 
         ' Only the first paragraph between the two headings that holds a Drawing is used. The
         ' diagram has to sit there, not in a heading.
-        Dim workTitleBefore As Paragraph = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText).FirstOrDefault(
+        Dim workTitleBefore As Paragraph = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText)?.FirstOrDefault(
             Function(t) t.Descendants(Of Drawing)().Any())
         Dim answerTitleBefore As Paragraph = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfeterText).FirstOrDefault(
             Function(t) t.Descendants(Of Drawing)().Any())

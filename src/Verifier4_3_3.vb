@@ -21,6 +21,9 @@ Public Class Verifier4_3_3
                         Return te.Text.Equals(TargetText)
                     End Function).Count > 0
             End Function)
+        If worktable Is Nothing Then
+            Return False
+        End If
 
         Dim answerTable As Table = AnswerDocument.GetTables.Where(
             Function(t As Table)

@@ -14,6 +14,9 @@ Public Class Verifier4_3_4
     Protected Overloads Overrides Function VerifyInner() As Boolean
         Dim workParagraph As Paragraph = WorkDocument.GetParagraph(TargetText, True, False, True)
         Dim answerParagraph As Paragraph = AnswerDocument.GetParagraph(TargetText, True, False, True)
+        If workParagraph Is Nothing Then
+            Return False
+        End If
 
         ' 手動改ページの検索
         Dim workBreak As DocumentFormat.OpenXml.Wordprocessing.Break = workParagraph.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Break)().FirstOrDefault()

@@ -73,6 +73,8 @@ Public Class Project4Tests
         Dim done = Write(P("a") & P(Target, "<w:pPr><w:spacing w:line=""360"" w:lineRule=""auto""/></w:pPr>") & P("b"))
         Assert.True(Grade("4.1.2", done, done))
         Assert.False(Grade("4.1.2", Write(P("a") & P(Target) & P("b")), done))
+        ' Without the target paragraph the check fails.
+        Assert.False(GradeUnlogged("4.1.2", Write(P("a") & P("b")), done))
     End Sub
 
     <Fact>
@@ -81,6 +83,8 @@ Public Class Project4Tests
         Dim done = Write(P("a", "<w:pPr><w:sectPr w:rsidR=""01"" w:rsidSect=""01""/></w:pPr>") & P("接着する") & Last)
         Assert.True(Grade("4.1.3", done, done))
         Assert.False(Grade("4.1.3", Write(P("a") & P("接着する") & Last), done))
+        ' Section properties as other editors write them, with no rsid attributes.
+        Assert.True(Grade("4.1.3", Write(P("a", "<w:pPr><w:sectPr/></w:pPr>") & P("接着する") & Last.Replace(" w:rsidR=""02"" w:rsidSect=""02""", "")), done))
     End Sub
 
     <Fact>
@@ -98,6 +102,8 @@ Public Class Project4Tests
         Dim done = picture("<wp:wrapSquare wrapText=""bothSides""/>")
         Assert.True(Grade("4.1.5", done, done))
         Assert.False(Grade("4.1.5", picture("<wp:wrapTopAndBottom/>"), done))
+        ' Without the picture the check fails.
+        Assert.False(GradeUnlogged("4.1.5", Write(P("金継ぎの歴史")), done))
     End Sub
 
     <Fact>
@@ -117,6 +123,9 @@ Public Class Project4Tests
         Assert.True(Grade("4.2.1", done, done))
         Assert.False(Grade("4.2.1", list("1", "1"), done))
         Assert.False(Grade("4.2.1", list("2", "2"), done))
+        ' An item left unnumbered fails; a paragraph of the list above left unnumbered is no list that the items continue.
+        Assert.False(GradeUnlogged("4.2.1", Write(P("はさみ、メジャー", num("1")) & P("ほつれ止め") & P("段数リング", num("2")), numbering:=Numbering), done))
+        Assert.True(Grade("4.2.1", Write(P("はさみ、メジャー") & P("ほつれ止め", num("2")) & P("段数リング", num("2")), numbering:=Numbering), done))
     End Sub
 
     <Fact>
@@ -134,6 +143,8 @@ Public Class Project4Tests
         Dim done = picture("<wp:align>right</wp:align>")
         Assert.True(Grade("4.2.3", done, done))
         Assert.False(Grade("4.2.3", picture("<wp:posOffset>0</wp:posOffset>"), done))
+        ' A picture left in line with the text has no anchor and fails.
+        Assert.False(GradeUnlogged("4.2.3", Write("<w:p>" & Dr("<wp:inline><wp:docPr id=""1"" name=""セーター_bp.png""/></wp:inline>") & "</w:p>" & P("セーターの編み方")), done))
     End Sub
 
     <Fact>
@@ -145,6 +156,9 @@ Public Class Project4Tests
         Assert.False(Grade("4.2.4", box("<wp:wrapSquare wrapText=""bothSides""/>", "110000"), answer))
         ' About 3 cm below the paragraph: seven digits, outside the band.
         Assert.False(Grade("4.2.4", box("<wp:wrapTopAndBottom/>", "1100000"), answer))
+        ' Placed by a vertical alignment, with no offset: fails.
+        Assert.False(GradeUnlogged("4.2.4", Write("<w:p>" & Anchor(Pos("<wp:align>center</wp:align>", "<wp:align>top</wp:align>") & "<wp:wrapTopAndBottom/>" &
+            TextBox(P("編み始める前に自分のゲージを編んでみて、作品のゲージと照らし合わせましょう。"))) & "</w:p>"), answer))
     End Sub
 
     <Fact>
@@ -161,6 +175,8 @@ Public Class Project4Tests
         Dim done = AddPart(Of DiagramPersistLayoutPart)(Write(body), Layout("AOC", "VDQS"))
         Assert.True(Grade("4.3.1", done, done))
         Assert.False(Grade("4.3.1", Write(P("フランスの格付け") & P("フランスは世界有数のワインの生産地です。")), done))
+        ' Without the heading above it the diagram is not found, and the check fails.
+        Assert.False(GradeUnlogged("4.3.1", AddPart(Of DiagramPersistLayoutPart)(Write("<w:p>" & SmartArt & "</w:p>" & P("フランスは世界有数のワインの生産地です。")), Layout("AOC", "VDQS")), done))
     End Sub
 
     <Fact>
@@ -177,6 +193,8 @@ Public Class Project4Tests
         Dim done = Write(Tbl("", "ソーヴィニヨン・ブラン種", "白"))
         Assert.True(Grade("4.3.3", done, done))
         Assert.False(Grade("4.3.3", Write(Tbl("", "ソーヴィニヨン・ブラン種", "")), done))
+        ' Without the table the check fails.
+        Assert.False(GradeUnlogged("4.3.3", Write(P("ソーヴィニヨン・ブラン種")), done))
     End Sub
 
     <Fact>
@@ -184,6 +202,8 @@ Public Class Project4Tests
         Dim done = Write("<w:p><w:r><w:br w:type=""page""/></w:r><w:r><w:t>ワインの保存</w:t></w:r></w:p>")
         Assert.True(Grade("4.3.4", done, done))
         Assert.False(Grade("4.3.4", Write("<w:p><w:r><w:t>ワインの保存</w:t></w:r><w:r><w:br w:type=""page""/></w:r></w:p>"), done))
+        ' Without the heading the check fails.
+        Assert.False(GradeUnlogged("4.3.4", Write(P("ワイン")), done))
     End Sub
 
     <Fact>
