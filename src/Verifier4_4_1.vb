@@ -22,6 +22,9 @@ Public Class Verifier4_4_1
         Dim workTable As Table = Me.WorkDocument.GetTables().FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(te) te.Text.Equals(TargetText)).Count() > 0)
         ' Both documents use the same lookup and take the first matching table.
         Dim answerTable As Table = Me.AnswerDocument.GetTables().Where(Function(t) t.Descendants(Of Text).Where(Function(te) te.Text.Equals(TargetText)).Count() > 0).FirstOrDefault()
+        If workTable Is Nothing Then
+            Return False
+        End If
 
         ' 行の高さが一致しているか検証
         If Not Me.IsSameTableRowHeight(workTable, answerTable) Then

@@ -22,6 +22,9 @@ Public Class Verifier4_4_2
         ' 検証対象の表を取得
         Dim workTable As Table = Me.WorkDocument.GetTables().FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(te) te.Text.Equals(TargetText)).Count() > 0)
         Dim answerTable As Table = Me.AnswerDocument.GetTables().Where(Function(t) t.Descendants(Of Text).Where(Function(te) te.Text.Equals(TargetText)).Count() > 0).FirstOrDefault()
+        If workTable Is Nothing Then
+            Return False
+        End If
 
         ' 先頭行の繰り返しが設定されており,かつ分割されないものであるかを検証
         If Not Me.IsSameTableHeader(workTable, answerTable) Then
@@ -72,6 +75,15 @@ Public Class Verifier4_4_2
             ElseIf workTableHeader Is Nothing AndAlso answertableHeader Is Nothing Then
                 ' A row that is a repeat header in neither document counts as a match.
                 Continue For
+            End If
+
+            ' On a repeated header row, only whether the cannot-split element exists is compared.
+            Dim workCantSplit As CantSplit = workTableRow.TableRowProperties.Elements(Of CantSplit)().FirstOrDefault()
+            Dim answerCantSplit As CantSplit = answerTableRow.TableRowProperties.Elements(Of CantSplit)().FirstOrDefault()
+
+            '分割しない設定の状態が偽
+            If workCantSplit Is Nothing Xor answerCantSplit Is Nothing Then
+                Return False
             End If
 
         Next

@@ -63,8 +63,8 @@ Public Class Verifier4_4_3
         '①オートシェイプは、文章の上に追加され、余白からの左オフセットは、「0.25」インチ
         If IsSameVal_OpenXmlSimpleType(workAnchorHorizontalPosition.RelativeFrom, ansAnchorHorizontalPosition.RelativeFrom, Nothing) Then
             ' Same reference frame as the answer: an equal alignment passes outright,
-            ' otherwise the work must use a numeric offset instead of an alignment.
-            If IsSameVal_OpenXmlLeafElement(workAnchorHorizontalPosition.HorizontalAlignment, ansAnchorHorizontalPosition.HorizontalAlignment) = False Then
+            ' otherwise the work must use a numeric offset in range instead of an alignment.
+            If IsSameVal_OpenXmlLeafElement(workAnchorHorizontalPosition.HorizontalAlignment, ansAnchorHorizontalPosition.HorizontalAlignment) = False OrElse workAnchorHorizontalPosition.HorizontalAlignment Is Nothing Then
                 If workAnchorHorizontalPosition.HorizontalAlignment IsNot Nothing Then Return False
                 If workAnchorHorizontalPosition.PositionOffset Is Nothing Then Return False
                 ' The PositionOffset text must be an integer EMU value; Integer.Parse throws
@@ -87,7 +87,7 @@ Public Class Verifier4_4_3
         Dim ansAnchorVerticalPosition = ansAnchor.VerticalPosition
         If IsSameVal_OpenXmlSimpleType(workAnchorVerticalPosition.RelativeFrom, ansAnchorVerticalPosition.RelativeFrom, Nothing) Then
             ' Mirrors the horizontal check.
-            If IsSameVal_OpenXmlLeafElement(workAnchorVerticalPosition.VerticalAlignment, ansAnchorVerticalPosition.VerticalAlignment) = False Then
+            If IsSameVal_OpenXmlLeafElement(workAnchorVerticalPosition.VerticalAlignment, ansAnchorVerticalPosition.VerticalAlignment) = False OrElse workAnchorVerticalPosition.VerticalAlignment Is Nothing Then
                 If workAnchorVerticalPosition.VerticalAlignment IsNot Nothing Then Return False
                 If workAnchorVerticalPosition.PositionOffset Is Nothing Then Return False
                 Dim workOffset = Integer.Parse(workAnchorVerticalPosition.PositionOffset.Text)
@@ -166,6 +166,11 @@ Public Class Verifier4_4_3
         ' Only the presence of the adjust-value list is compared, not its guides.
         If workPresetGeometry.AdjustValueList Is Nothing Xor ansPresetGeometry.AdjustValueList Is Nothing Then Return False
 
+        ' The shape fill: "no fill" (a:noFill in spPr) must be set on both sides or on neither.
+        Dim workShapeNoFill = workShapeProperties.Elements(Of DocumentFormat.OpenXml.Drawing.NoFill)().FirstOrDefault()
+        Dim ansShapeNoFill = ansShapeProperties.Elements(Of DocumentFormat.OpenXml.Drawing.NoFill)().FirstOrDefault()
+        If workShapeNoFill Is Nothing Xor ansShapeNoFill Is Nothing Then Return False
+
         Dim workOutline = workShapeProperties.Elements(Of DocumentFormat.OpenXml.Drawing.Outline).FirstOrDefault()
         Dim ansOutline = ansShapeProperties.Elements(Of DocumentFormat.OpenXml.Drawing.Outline).FirstOrDefault()
         If workOutline Is Nothing Then Return False
@@ -206,9 +211,10 @@ Public Class Verifier4_4_3
     ''' borders are not compared.
     ''' </summary>
     Private Function IsSameAustinTextBox(workTextBoxInfo2 As TextBoxInfo2, answerTextBoxInfo2 As TextBoxInfo2) As Boolean
-        ' Only the first ParagraphBorders in each text box is used, and both are expected to
-        ' have one because their borders are read without a Nothing check.
+        ' Only the first ParagraphBorders in each text box is used. The work fails without one;
+        ' the answer's is assumed present.
         Dim workConseptAustinTextBox = workTextBoxInfo2.Descendants(Of ParagraphBorders)().FirstOrDefault()
+        If workConseptAustinTextBox Is Nothing Then Return False
         Dim ansConseptAustinTextBox = answerTextBoxInfo2.Descendants(Of ParagraphBorders)().FirstOrDefault()
 
         ' A border present on one side only fails. When both exist, style, size, spacing,
@@ -232,11 +238,11 @@ Public Class Verifier4_4_3
 
         ' Read from the first paragraph mark's run properties only; the presence of Italic is
         ' compared, not its value.
-        Dim workItalic = workTextBoxInfo2.Descendants(Of ParagraphMarkRunProperties).FirstOrDefault().Elements(Of Italic)().FirstOrDefault()
+        Dim workItalic = workTextBoxInfo2.Descendants(Of ParagraphMarkRunProperties).FirstOrDefault()?.Elements(Of Italic)().FirstOrDefault()
         Dim ansItalic = answerTextBoxInfo2.Descendants(Of ParagraphMarkRunProperties).FirstOrDefault().Elements(Of Italic)().FirstOrDefault()
         If (workItalic Is Nothing) Xor (ansItalic Is Nothing) Then Return False
 
-        Dim workParagraphMarkRunPropertiesFirstColor = workTextBoxInfo2.Descendants(Of ParagraphMarkRunProperties).FirstOrDefault().Elements(Of DocumentFormat.OpenXml.Wordprocessing.Color)().FirstOrDefault()
+        Dim workParagraphMarkRunPropertiesFirstColor = workTextBoxInfo2.Descendants(Of ParagraphMarkRunProperties).FirstOrDefault()?.Elements(Of DocumentFormat.OpenXml.Wordprocessing.Color)().FirstOrDefault()
         Dim ansParagraphMarkRunPropertiesFirstColor = answerTextBoxInfo2.Descendants(Of ParagraphMarkRunProperties).FirstOrDefault().Elements(Of DocumentFormat.OpenXml.Wordprocessing.Color)().FirstOrDefault()
         If (workParagraphMarkRunPropertiesFirstColor Is Nothing) Xor (ansParagraphMarkRunPropertiesFirstColor Is Nothing) Then Return False
         If workParagraphMarkRunPropertiesFirstColor IsNot Nothing AndAlso ansParagraphMarkRunPropertiesFirstColor IsNot Nothing Then

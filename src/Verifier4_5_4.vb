@@ -13,8 +13,8 @@ Public Class Verifier4_5_4
         If Not Me.WorkDocument.GetTables().Count = Me.AnswerDocument.GetTables().Count Then Return False
 
         Dim workParagraphList = GetTargetParagraphList(Me.WorkDocument, TargetBeforeText, TargetAfeterText)
-        ' An empty range between the two marker paragraphs fails the check.
-        If workParagraphList.Count = 0 Then Return False
+        ' A missing marker paragraph, or an empty range between the two, fails the check.
+        If workParagraphList Is Nothing OrElse workParagraphList.Count = 0 Then Return False
         Dim answerParagraphList = GetTargetParagraphList(Me.AnswerDocument, TargetBeforeText, TargetAfeterText)
 
         Dim workCount = workParagraphList.Count

@@ -18,6 +18,9 @@ Public Class Verifier4_5_7
 
         '検定でチェックする段落を指定する
         Dim TargetparagraphWork As Paragraph = WorkDocument.GetParagraph(TaargetparagraphText, True, False, True)
+        If TargetparagraphWork Is Nothing Then
+            Return False
+        End If
 
         'Docuwmentの中での位置を取得
         Dim WorkParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(TargetparagraphWork)
@@ -61,7 +64,8 @@ Public Class Verifier4_5_7
         Dim Work_ParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(NextParagraphWork)
 
         'ブックマークより図のほうがあとであること
-        Dim Work_SentenceParagraph As Paragraph = GetDrawingByTitle(WorkDocument, Drawingtitle).Ancestors(Of Paragraph).FirstOrDefault
+        ' A missing figure gives index -1, which comes before the bookmark and fails.
+        Dim Work_SentenceParagraph As Paragraph = GetDrawingByTitle(WorkDocument, Drawingtitle)?.Ancestors(Of Paragraph).FirstOrDefault
         Dim Work_SentenceParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(Work_SentenceParagraph)
 
         ' Equal indexes pass, so the bookmark may end in the figure's own paragraph.

@@ -32,6 +32,10 @@ Public Class Verifier4_6_2
         Dim work_paragraphList As List(Of Paragraph) = GetTargetParagraphList(WorkDocument, TargetParagraphTextList, True)
         Dim answer_paragraphList As List(Of Paragraph) = GetTargetParagraphList(AnswerDocument, TargetParagraphTextList, True)
 
+        If work_paragraphList Is Nothing Then
+            Return False
+        End If
+
         If work_paragraphList.Count <> answer_paragraphList.Count Then
             Return False
         End If

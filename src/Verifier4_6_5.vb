@@ -333,6 +333,9 @@ Public Class Verifier4_6_5 : Inherits AbstractWordprocessingDocumentVerifier
         ' a paragraph is not picked up here.
         Dim workFirstSdtBlock As SdtBlock = workfirstTableCell.Elements(Of SdtBlock)().FirstOrDefault()
         Dim answerFirstSdtBlock As SdtBlock = answerFirstTableCell.Elements(Of SdtBlock)().FirstOrDefault()
+        If (workFirstSdtBlock Is Nothing Xor answerFirstSdtBlock Is Nothing) Then
+            Return False
+        End If
 
         'check the controls  
         If Not IsSameSdtBlock(workFirstSdtBlock, answerFirstSdtBlock) Then
@@ -360,14 +363,14 @@ Public Class Verifier4_6_5 : Inherits AbstractWordprocessingDocumentVerifier
         Dim answerBold As RunProperties = answerSdtProperties.Elements(Of RunProperties).FirstOrDefault()
         ' Caps is compared only as present or absent, so w:caps with value off still matches a set
         ' caps. The color must agree in both theme color and explicit value.
-        If (workBold.Caps Is Nothing Xor answerBold.Caps Is Nothing) Then
+        If (workBold?.Caps Is Nothing Xor answerBold?.Caps Is Nothing) Then
             Return False
         End If
 
         'Check the Color  
-        If Not IsSameVal_OpenXmlSimpleType(workBold.Color.ThemeColor, answerBold.Color.ThemeColor, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workBold?.Color?.ThemeColor, answerBold?.Color?.ThemeColor, Nothing) Then
             Return False
-        ElseIf Not IsSameVal_OpenXmlSimpleType(workBold.Color.Val, answerBold.Color.Val, Nothing) Then
+        ElseIf Not IsSameVal_OpenXmlSimpleType(workBold?.Color?.Val, answerBold?.Color?.Val, Nothing) Then
             Return False
         End If
 

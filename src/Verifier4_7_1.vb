@@ -14,7 +14,7 @@ Public Class Verifier4_7_1
 
         ' The entry list starts two paragraphs after the paragraph matching MokujiText, so the
         ' heading and the paragraph after it are not treated as entries.
-        Dim workMokujiParagraph As Paragraph = WorkDocument.GetParagraph(MokujiText, False, False, False).NextSibling(Of Paragraph)().NextSibling(Of Paragraph)()
+        Dim workMokujiParagraph As Paragraph = WorkDocument.GetParagraph(MokujiText, False, False, False)?.NextSibling(Of Paragraph)()?.NextSibling(Of Paragraph)()
         Dim answerMokujiParagraph As Paragraph = AnswerDocument.GetParagraph(MokujiText, False, False, False).NextSibling(Of Paragraph)().NextSibling(Of Paragraph)()
 
         If workMokujiParagraph Is Nothing Then
@@ -125,6 +125,10 @@ Public Class Verifier4_7_1
         If work Is Nothing AndAlso answer Is Nothing Then
 
             Return True
+
+        ElseIf work Is Nothing OrElse answer Is Nothing Then
+
+            Return False
 
         End If
 

@@ -16,11 +16,11 @@ Public Class Verifier4_7_2
 
         ' The range runs from the paragraph matching targetStartText to the one matching
         ' targetEndText, with both ends included.
-        Dim paragraphList As List(Of Paragraph) = GetTargetParagraphList(WorkDocument, targetStartText, targetEndText).ToList()
+        Dim paragraphList As List(Of Paragraph) = GetTargetParagraphList(WorkDocument, targetStartText, targetEndText)?.ToList()
 
-        ' An empty range fails. This includes the case where the end paragraph comes before the
-        ' start paragraph.
-        If paragraphList.Count <= 0 Then
+        ' A missing or empty range fails. This includes the case where the end paragraph comes
+        ' before the start paragraph.
+        If paragraphList Is Nothing OrElse paragraphList.Count <= 0 Then
 
             Return False
 

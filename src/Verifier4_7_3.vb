@@ -22,6 +22,9 @@ Public Class Verifier4_7_3
 
 		'指定されたテキストを含む図を探す(Work側)
 		Dim workDrawing As DocumentFormat.OpenXml.Wordprocessing.Drawing = GetDrawingByPartText(workDoc, TargetDrawingText)
+		If workDrawing Is Nothing Then
+			Return False
+		End If
 
 		'指定されたテキストを含む図を探す(Answer側)
 		Dim answerDrawing As DocumentFormat.OpenXml.Wordprocessing.Drawing = GetDrawingByPartText(answerDoc, TargetDrawingText)
@@ -33,6 +36,9 @@ Public Class Verifier4_7_3
 
 		'内部の対象文字を含んだ段落情報の取得
 		Dim workTargetPara As DocumentFormat.OpenXml.Wordprocessing.Paragraph = workGraphicData.Descendants(Of Paragraph)().FirstOrDefault(Function(p) p.InnerText.Contains(targetText))
+		If workTargetPara Is Nothing Then
+			Return False
+		End If
 		' Whole paragraph texts are compared, so added or missing characters around targetText
 		' also fail.
 		Dim answerTargetPara As DocumentFormat.OpenXml.Wordprocessing.Paragraph = answerGraphicData.Descendants(Of Paragraph)().FirstOrDefault(Function(p) p.InnerText.Contains(targetText))

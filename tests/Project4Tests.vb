@@ -192,6 +192,7 @@ Public Class Project4Tests
         Dim done = table("<w:trPr><w:trHeight w:val=""567""/></w:trPr>")
         Assert.True(Grade("4.4.1", done, done))
         Assert.False(Grade("4.4.1", table(""), done))
+        Assert.False(GradeUnlogged("4.4.1", Write(P("世界遺産の種類")), done))
     End Sub
 
     <Fact>
@@ -200,6 +201,11 @@ Public Class Project4Tests
         Dim done = table("<w:trPr><w:tblHeader/></w:trPr>")
         Assert.True(Grade("4.4.2", done, done))
         Assert.False(Grade("4.4.2", table(""), done))
+        Assert.False(GradeUnlogged("4.4.2", Write(P("日本の文化遺産")), done))
+        ' The header row that must not break across pages.
+        Dim kept = table("<w:trPr><w:cantSplit/><w:tblHeader/></w:trPr>")
+        Assert.True(Grade("4.4.2", kept, kept))
+        Assert.False(Grade("4.4.2", done, kept))
     End Sub
 
     <Fact>
@@ -212,6 +218,16 @@ Public Class Project4Tests
         Dim done = Write(Tbl("", "日本の文化遺産") & box)
         Assert.True(Grade("4.4.3", done, done))
         Assert.False(Grade("4.4.3", Write(Tbl("", "日本の文化遺産") & P("")), done))
+        ' Offsets far from the answer's, in the same frames and without alignments.
+        Assert.False(Grade("4.4.3", Write(Tbl("", "日本の文化遺産") & box.Replace(">225000<", ">900000<")), done))
+        Assert.False(Grade("4.4.3", Write(Tbl("", "日本の文化遺産") & box.Replace(">1770380<", ">900000<")), done))
+        ' The shape without fill, against the default fill.
+        Dim noFill = Write(Tbl("", "日本の文化遺産") & box.Replace("</a:prstGeom>", "</a:prstGeom><a:noFill/>"))
+        Assert.True(Grade("4.4.3", noFill, noFill))
+        Assert.False(Grade("4.4.3", done, noFill))
+        ' The text without its borders, or without the paragraph mark's formatting.
+        Assert.False(GradeUnlogged("4.4.3", Write(Tbl("", "日本の文化遺産") & box.Replace("<w:pBdr><w:top " & border & "/><w:bottom " & border & "/></w:pBdr>", "")), done))
+        Assert.False(GradeUnlogged("4.4.3", Write(Tbl("", "日本の文化遺産") & box.Replace("<w:rPr><w:i/></w:rPr>", "")), done))
     End Sub
 
     <Fact>
@@ -252,6 +268,7 @@ Public Class Project4Tests
         Dim done = body("<w:p><w:r><w:t>資産</w:t></w:r><w:r><w:tab/><w:t>現金</w:t></w:r></w:p>")
         Assert.True(Grade("4.5.4", done, done))
         Assert.False(Grade("4.5.4", body(Tbl("", "資産", "現金")), done))
+        Assert.False(GradeUnlogged("4.5.4", Write(P("それぞれの要素を理解しましょう。") & P("資産")), done))
     End Sub
 
     <Fact>
@@ -283,9 +300,13 @@ Public Class Project4Tests
     <Fact>
     Public Sub Verifier4_5_7_BookmarkOnTheHeading()
         Dim figure = "<w:p>" & Dr("<wp:inline><wp:docPr id=""1"" name=""図 1"" title=""簿記の五大要素""/></wp:inline>") & "</w:p>"
-        Dim done = Write("<w:p><w:bookmarkStart w:id=""0"" w:name=""要確認""/><w:r><w:t>簿記の五大要素とは</w:t></w:r><w:bookmarkEnd w:id=""0""/></w:p>" & figure)
+        Dim heading = "<w:p><w:bookmarkStart w:id=""0"" w:name=""要確認""/><w:r><w:t>簿記の五大要素とは</w:t></w:r><w:bookmarkEnd w:id=""0""/></w:p>"
+        Dim done = Write(heading & figure)
         Assert.True(Grade("4.5.7", done, done))
         Assert.False(Grade("4.5.7", Write(P("簿記の五大要素とは") & figure), done))
+        ' Without the heading, or without the figure.
+        Assert.False(GradeUnlogged("4.5.7", Write(figure), done))
+        Assert.False(GradeUnlogged("4.5.7", Write(heading), done))
     End Sub
 
     <Fact>
@@ -301,6 +322,7 @@ Public Class Project4Tests
         Dim done = items("<w:pPr><w:numPr><w:ilvl w:val=""0""/><w:numId w:val=""1""/></w:numPr></w:pPr>")
         Assert.True(Grade("4.6.2", done, done))
         Assert.False(Grade("4.6.2", items(""), done))
+        Assert.False(GradeUnlogged("4.6.2", Write(P("ラフティング")), done))
     End Sub
 
     <Fact>
@@ -326,15 +348,26 @@ Public Class Project4Tests
         Dim done = Write(P("a"), settings:="", footer:=footer)
         Assert.True(Grade("4.6.5", done, done))
         Assert.False(Grade("4.6.5", Write(P("a"), settings:=""), done))
+        ' The name typed in the cell, without the control.
+        Assert.False(GradeUnlogged("4.6.5", Write(P("a"), settings:="", footer:=Text.RegularExpressions.Regex.Replace(footer, "</?w:sdt(Content)?>|<w:sdtPr>.*</w:sdtPr>", "")), done))
+        ' A control without run properties, or with the default color.
+        Dim plain = Write(P("a"), settings:="", footer:=footer.Replace("<w:rPr><w:caps/><w:color w:val=""FFFFFF"" w:themeColor=""background1""/></w:rPr>", ""))
+        Assert.True(Grade("4.6.5", plain, plain))
+        Dim uncolored = Write(P("a"), settings:="", footer:=footer.Replace("<w:color w:val=""FFFFFF"" w:themeColor=""background1""/>", ""))
+        Assert.True(Grade("4.6.5", uncolored, uncolored))
     End Sub
 
     <Fact>
     Public Sub Verifier4_7_1_TableOfContents()
-        Dim toc = Function(rPr As String) Write(P("表紙") & "<w:sdt><w:sdtContent>" & P("内容") & P("") & String.Concat({"はじめに", "施設"}.Select(Function(t) "<w:p><w:pPr><w:tabs><w:tab w:val=""right"" w:leader=""dot"" w:pos=""8494""/></w:tabs><w:rPr>" &
+        Dim tabbed = Function(tabs As String, rPr As String) Write(P("表紙") & "<w:sdt><w:sdtContent>" & P("内容") & P("") & String.Concat({"はじめに", "施設"}.Select(Function(t) "<w:p><w:pPr>" & tabs & "<w:rPr>" &
             rPr & "</w:rPr></w:pPr><w:hyperlink w:anchor=""_Toc1""><w:r><w:t>" & t & "</w:t></w:r></w:hyperlink></w:p>")) & P("") & "</w:sdtContent></w:sdt>")
+        Dim toc = Function(rPr As String) tabbed("<w:tabs><w:tab w:val=""right"" w:leader=""dot"" w:pos=""8494""/></w:tabs>", rPr)
         Dim done = toc("<w:b/><w:caps/>")
         Assert.True(Grade("4.7.1", done, done))
         Assert.False(Grade("4.7.1", toc(""), done))
+        ' Without the heading, or with entries that set no tabs.
+        Assert.False(GradeUnlogged("4.7.1", Write(P("表紙")), done))
+        Assert.False(GradeUnlogged("4.7.1", tabbed("", "<w:b/><w:caps/>"), done))
     End Sub
 
     <Fact>
@@ -344,6 +377,7 @@ Public Class Project4Tests
         Dim done = range(Gothic)
         Assert.True(Grade("4.7.2", done, done))
         Assert.False(Grade("4.7.2", range(""), done))
+        Assert.False(GradeUnlogged("4.7.2", Write(P("a") & P("お電話でのお問い合わせ")), done))
     End Sub
 
     <Fact>
@@ -352,6 +386,9 @@ Public Class Project4Tests
         Dim done = box("山野沢少年自然の家")
         Assert.True(Grade("4.7.3", done, done))
         Assert.False(Grade("4.7.3", box("山野沢少年自然の家（仮称）"), done))
+        ' Without the text box, or without the name in it.
+        Assert.False(GradeUnlogged("4.7.3", Write(P("山野沢少年自然の家")), done))
+        Assert.False(GradeUnlogged("4.7.3", Write("<w:p>" & Anchor(TextBox(P("山野沢市三吉１２３４－５"))) & "</w:p>"), done))
     End Sub
 
     <Fact>
