@@ -28,8 +28,9 @@ Public Class SettingsWorker5_4_3
 
         If sourceFile.Exists Then
             ' The file is moved, not copied, so it is absent from the bibliography folder
-            ' until restore. FileInfo.MoveTo throws IOException if the backup folder already
-            ' holds a file of that name.
+            ' until restore. FileInfo.MoveTo does not overwrite, so an earlier backup of that
+            ' name, which restore leaves in place, is removed first.
+            File.Delete(Path.Combine(getBackupPathFunc().FullName, sourceFile.Name))
             sourceFile.MoveTo(Path.Combine(getBackupPathFunc().FullName, sourceFile.Name))
         End If
 

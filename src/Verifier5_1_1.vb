@@ -55,8 +55,12 @@ Public Class Verifier5_1_1
     End Function
     Protected Overrides Function VerifyInnerMistake() As Boolean
 
-        Dim workParagraph As Paragraph = CType(Me.WorkDocument.GetParagraph(TargetText, True, False, True).NextSibling, Paragraph)
+        Dim workParagraph As Paragraph = TryCast(Me.WorkDocument.GetParagraph(TargetText, True, False, True)?.NextSibling, Paragraph)
         Dim answerParagraph As Paragraph = CType(Me.AnswerDocument.GetParagraph(TargetText, True, False, True).NextSibling(), Paragraph)
+        If workParagraph Is Nothing Then
+
+            Return False
+        End If
 
         If Not workParagraph.InnerText.Equals(answerParagraph.InnerText) Then
 

@@ -13,6 +13,10 @@ Public Class Verifier5_1_2
 
         Dim workParagraph As Paragraph = Me.WorkDocument.GetParagraph(TargetText, True, False, True)
         Dim answerParagraph As Paragraph = Me.AnswerDocument.GetParagraph(TargetText, True, False, True)
+        If workParagraph Is Nothing Then
+
+            Return False
+        End If
 
         Dim workParagraphProperties As ParagraphProperties = workParagraph.ParagraphProperties
         If workParagraphProperties Is Nothing Then
@@ -125,6 +129,11 @@ Public Class Verifier5_1_2
     ''' </summary>
     Private Function IsSameW14Shadow(ByVal workShadow As DocumentFormat.OpenXml.Office2010.Word.Shadow, answerShadow As DocumentFormat.OpenXml.Office2010.Word.Shadow) As Boolean
 
+        ' A work run without a shadow fails.
+        If workShadow Is Nothing Then
+
+            Return False
+        End If
         If Not Me.IsSameVal_OpenXmlSimpleType(Of EnumValue(Of RectangleAlignmentValues))(workShadow.Alignment, answerShadow.Alignment, Nothing) Then
 
             Return False
@@ -191,8 +200,9 @@ Public Class Verifier5_1_2
     End Function
     Private Function IsSameW14TextOutLineEffect(ByVal workTextOutLine As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect, answerTextOutLine As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect) As Boolean
 
-        ' Without an answer outline there is nothing to compare against, so the check fails.
-        If answerTextOutLine Is Nothing Then
+        ' Without an answer outline there is nothing to compare against, so the check fails, as
+        ' it does for a work run without an outline.
+        If answerTextOutLine Is Nothing OrElse workTextOutLine Is Nothing Then
 
             Return False
         End If

@@ -78,14 +78,14 @@ Public Class Verifier5_1_3
                If afterSectionColumns Is Nothing Then Return False
                ' Only the column count is compared here. Spacing and separator are compared after
                ' the grid checks.
-               If ansAfterSectionColumns.ColumnCount.Value <> afterSectionColumns.ColumnCount.Value Then Return False
+               If Not IsSameVal_OpenXmlSimpleType(afterSectionColumns.ColumnCount, ansAfterSectionColumns.ColumnCount) Then Return False
            Else
                Dim afterSectionProperties = Me.WorkDocument.GetSectionProperties
                If afterSectionProperties Is Nothing Then Return False
 
                afterSectionColumns = afterSectionProperties.Elements(Of Columns).FirstOrDefault
                If afterSectionColumns Is Nothing Then Return False
-               If ansAfterSectionColumns.ColumnCount.Value <> afterSectionColumns.ColumnCount.Value Then Return False
+               If Not IsSameVal_OpenXmlSimpleType(afterSectionColumns.ColumnCount, ansAfterSectionColumns.ColumnCount) Then Return False
            End If
 
            Dim workDocGrid = beforeSectionProperties.Elements(Of DocGrid).FirstOrDefault

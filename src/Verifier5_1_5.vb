@@ -21,6 +21,7 @@ Public Class Verifier5_1_5
            ' sentence is split across several runs does not match.
            Dim workTable = Me.WorkDocument.GetTables.FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(u) u.Text.Equals(TargetTableText)).Count > 0)
            Dim ansTable = Me.AnswerDocument.GetTables.FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(u) u.Text.Equals(TargetTableText)).Count > 0)
+           If workTable Is Nothing Then Return False
 
            Dim workTaleRows = workTable.Elements(Of TableRow)()
            Dim ansTableRows = ansTable.Elements(Of TableRow)()

@@ -27,10 +27,11 @@ Public Class Verifier5_2_3
         ' or column break is skipped, even if a later break in it is a page break.
         Dim workPageBreakP = WorkDocument.Body.Descendants(Of Paragraph)().FirstOrDefault(
             Function(p) p.Descendants(Of Break)().FirstOrDefault() IsNot Nothing _
+                AndAlso p.Descendants(Of Break)().FirstOrDefault().Type IsNot Nothing _
                 AndAlso p.Descendants(Of Break)().FirstOrDefault().Type.Value.Equals(BreakValues.Page))
         Dim workTargetPIndex = WorkDocument.GetParagraphs().IndexOf(workTargetP)
         Dim workPageBreakPIndex = WorkDocument.GetParagraphs().IndexOf(workPageBreakP)
-        If workPageBreakPIndex >= workTargetPIndex Then
+        If workPageBreakP Is Nothing OrElse workPageBreakPIndex >= workTargetPIndex Then
             Return False
         End If
 
@@ -43,6 +44,9 @@ Public Class Verifier5_2_3
 
         Dim workWdGrp = workGraphicData.Elements(Of WordprocessingGroup)().FirstOrDefault()
         Dim answerWdGrp = answerGraphicData.Elements(Of WordprocessingGroup)().FirstOrDefault()
+        If workWdGrp Is Nothing Then
+            Return False
+        End If
         ' The group's direct children must match in number, so an extra or missing shape fails
         ' before any layout is compared.
         If workWdGrp.ChildElements.Count <> answerWdGrp.ChildElements.Count Then

@@ -19,6 +19,9 @@ Public Class Verifier5_2_5
 
         Dim wDrawing As Drawing = GetDrawingByParagraphText(WorkDocument, TargetText)
         Dim aDrawing As Drawing = GetDrawingByParagraphText(AnswerDocument, TargetText)
+        If wDrawing Is Nothing Then
+            Return False
+        End If
 
         Dim wTCont As TextBoxContent = wDrawing.Descendants(Of TextBoxContent).FirstOrDefault()
         If wTCont Is Nothing Then

@@ -77,11 +77,12 @@ Public Class Verifier5_5_2
 
         ' 図の入った段落と紐づくParagraphが入れ替わっていないこと
         Dim targetParagraph As Paragraph = WorkDocument.GetParagraphs().FirstOrDefault(Function(p) p.Descendants(Of DocumentFormat.OpenXml.Drawing.GraphicData)().FirstOrDefault(Function(g) g.Uri.Value.Equals(UriText)) IsNot Nothing)
+        If targetParagraph Is Nothing Then Return False
         Dim previousParagraph As Paragraph = targetParagraph.PreviousSibling(Of Paragraph)
         Dim nextParagraph As Paragraph = targetParagraph.NextSibling(Of Paragraph)
         ' The neighbours use a contains test, so extra text around the expected text still passes.
-        If Not previousParagraph.InnerText.Contains(BeforeParagraphText) Then Return False
-        If Not nextParagraph.InnerText.Contains(AfterParagraphText) Then Return False
+        If previousParagraph Is Nothing OrElse Not previousParagraph.InnerText.Contains(BeforeParagraphText) Then Return False
+        If nextParagraph Is Nothing OrElse Not nextParagraph.InnerText.Contains(AfterParagraphText) Then Return False
 
         Return True
     End Function

@@ -25,6 +25,7 @@ Public Class Verifier5_5_4
         '段落の次に表を挿入していること
         Dim workParagraph As Paragraph = WorkDocument.GetParagraph(BeforeParagraphText, True, False, True)
         Dim answerParagraph As Paragraph = AnswerDocument.GetParagraph(BeforeParagraphText, True, False, True)
+        If workParagraph Is Nothing Then Return False
         ' NextSibling(Of Table) skips non-table siblings, so the table does not have to be the
         ' very next element.
         Dim workTable As Table = workParagraph.NextSibling(Of Table)()

@@ -20,6 +20,7 @@ Public Class Verifier5_5_5
         Dim wrkTbl = WorkDocument.GetTables().FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(e) e.Text.Equals(TargetTableText)).Count > 0)
         Dim ansTbl = AnswerDocument.GetTables().FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(e) e.Text.Equals(TargetTableText)).Count > 0)
 
+        If wrkTbl Is Nothing Then Return False
         If Not IsSameTableString(wrkTbl, ansTbl) Then Return False
 
         Return True

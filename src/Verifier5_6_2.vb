@@ -32,6 +32,7 @@ Public Class Verifier5_6_2
         Dim workParagraphList = GetTargetParagraphList(WorkDocument, TargetParagraphTextList, True)
         Dim answerParagraphList = GetTargetParagraphList(AnswerDocument, TargetParagraphTextList, True)
 
+        If workParagraphList Is Nothing Then Return False
         If Not workParagraphList.Count = answerParagraphList.Count Then Return False
 
         For count As Integer = 0 To workParagraphList.Count - 1

@@ -18,6 +18,7 @@ Public Class Verifier5_6_3
         ' removed text fails.
         Dim paragraph = WorkDocument.GetParagraph(TargetText, True, False, True)
         Dim answerParagraph = AnswerDocument.GetParagraph(TargetText, True, False, True)
+        If paragraph Is Nothing Then Return False
 
         If Not paragraph.InnerText.Equals(answerParagraph.InnerText) Then
             Return False

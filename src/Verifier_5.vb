@@ -174,7 +174,7 @@ Public Class Verifier5_7_1
 
         Dim workMokujis As New List(Of Paragraph)
         Dim mokujiParagraph = startParagraph
-        While mokujiParagraph.GetFirstChild(Of Hyperlink) IsNot Nothing
+        While mokujiParagraph IsNot Nothing AndAlso mokujiParagraph.GetFirstChild(Of Hyperlink) IsNot Nothing
             workMokujis.Add(mokujiParagraph)
             mokujiParagraph = mokujiParagraph.NextSibling(Of Paragraph)
         End While

@@ -76,6 +76,9 @@ Public Class Project5Tests
         Dim box = Sdt(AliasBox("要約", "<w:rPr><w:color w:val=""FF0000""/></w:rPr>")) & P(Title) & P("日時")
         Assert.True(Grade("5.1.1", Write(box), Write(box)))
         Assert.False(Grade("5.1.1", Write(P(Title) & P("日時")), Write(box)))
+        ' No title, or a table after it: the mistake check fails without an exception.
+        Assert.False(GradeUnlogged("5.1.1", Write(box.Replace(P(Title), "")), Write(box)))
+        Assert.False(GradeUnlogged("5.1.1", Write(box.Replace(P("日時"), Tbl("", Tc("日時")))), Write(box)))
     End Sub
 
     <Fact>
@@ -84,6 +87,10 @@ Public Class Project5Tests
         Dim answer = Write(done)
         Assert.True(Grade("5.1.2", Write(done), answer))
         Assert.False(Grade("5.1.2", Write(done.Replace("38100", "50800")), answer))
+        ' No title, a run without a shadow, or (under the paragraph's shadow) without an outline, fails without an exception.
+        Assert.False(GradeUnlogged("5.1.2", Write(P("日時")), answer))
+        Assert.False(GradeUnlogged("5.1.2", Write(P(Title, Pr("")) & P("日時")), answer))
+        Assert.False(GradeUnlogged("5.1.2", Write(P(Title, Pr("<w:rPr><w14:shadow w14:blurRad=""38100""/></w:rPr>")) & P("日時")), answer))
     End Sub
 
     <Fact>
@@ -93,6 +100,9 @@ Public Class Project5Tests
             P("", Sect("<w:cols w:num=""2"" w:space=""425"" w:sep=""1""/>")) & P("会場")
         Assert.True(Grade("5.1.3", Write(done), Write(done)))
         Assert.False(Grade("5.1.3", Write(P("概要") & range & P("") & P("会場")), Write(done)))
+        ' One column, as Word writes it (no w:num), after the range or at its end, fails without an exception.
+        Assert.False(GradeUnlogged("5.1.3", Write(done.Replace("w:num=""2"" ", "")), Write(done)))
+        Assert.False(GradeUnlogged("5.1.3", Write(P("概要", Sect("<w:docGrid w:type=""lines"" w:linePitch=""360""/>")) & range & "<w:sectPr><w:cols w:space=""425""/></w:sectPr>"), Write(done)))
     End Sub
 
     <Fact>
@@ -101,6 +111,7 @@ Public Class Project5Tests
         Dim done = Tbl("", Tc("内容", "<w:tcPr><w:vAlign w:val=""center""/></w:tcPr>") & Tc(text, "<w:tcPr><w:gridSpan w:val=""2""/></w:tcPr>"))
         Assert.True(Grade("5.1.5", Write(done), Write(done)))
         Assert.False(Grade("5.1.5", Write(Tbl("", Tc("内容", "<w:tcPr/>") & Tc(text, "<w:tcPr><w:gridSpan w:val=""2""/></w:tcPr>"))), Write(done)))
+        Assert.False(GradeUnlogged("5.1.5", Write(Tbl("", Tc("内容") & Tc("Word、Excel"))), Write(done)))
     End Sub
 
     <Fact>
@@ -133,6 +144,11 @@ Public Class Project5Tests
             "<wp:positionH relativeFrom=""margin""><wp:align>center</wp:align></wp:positionH>")
         Assert.True(Grade("5.2.3", Write(P("a") & Page & group), Write(P("a") & Page & group)))
         Assert.False(Grade("5.2.3", Write(P("a") & group & Page), Write(P("a") & Page & group)))
+        ' No page break fails; a line break before the page break is skipped; text in one ungrouped shape fails without an exception.
+        Assert.False(Grade("5.2.3", Write(P("a") & group), Write(P("a") & Page & group)))
+        Assert.True(Grade("5.2.3", Write("<w:p><w:r><w:t>a</w:t><w:br/><w:t>b</w:t></w:r></w:p>" & Page & group), Write(P("a") & Page & group)))
+        Dim shape = Anchor(TextBox(P("4月1日オープン") & Sdt(P("東京都港区"))), "<wp:positionH relativeFrom=""margin""><wp:align>center</wp:align></wp:positionH>")
+        Assert.False(GradeUnlogged("5.2.3", Write(P("a") & Page & shape), Write(P("a") & Page & group)))
     End Sub
 
     <Fact>
@@ -149,6 +165,7 @@ Public Class Project5Tests
         Dim done = Anchor(TextBox(text & Drw("<wp:inline>" & Pic("フィットチーネ_bp.jpg") & "</wp:inline>")))
         Assert.True(Grade("5.2.5", Write(done), Write(done)))
         Assert.False(Grade("5.2.5", Write(Anchor(TextBox(text))), Write(done)))
+        Assert.False(GradeUnlogged("5.2.5", Write(text), Write(done)))
     End Sub
 
     <Fact>
@@ -234,6 +251,9 @@ Public Class Project5Tests
         Dim answer = AddPart(Of DiagramPersistLayoutPart)(Write(around(0) & diagram & around(1)), layout)
         Assert.True(Grade("5.5.2", AddPart(Of DiagramPersistLayoutPart)(Write(around(0) & diagram & around(1)), layout), answer))
         Assert.False(Grade("5.5.2", Write(around(0) & String.Concat(steps.Select(Function(s) P(s))) & around(1)), answer))
+        ' A diagram part with no diagram in the body, or a diagram that ends the body, fails without an exception.
+        Assert.False(GradeUnlogged("5.5.2", AddPart(Of DiagramPersistLayoutPart)(Write(around(0) & around(1)), layout), answer))
+        Assert.False(GradeUnlogged("5.5.2", AddPart(Of DiagramPersistLayoutPart)(Write(around(0) & diagram), layout), answer))
     End Sub
 
     <Fact>
@@ -249,6 +269,7 @@ Public Class Project5Tests
         Dim done = heading & Tbl("", Tc("静岡県")) & P("お茶の効能")
         Assert.True(Grade("5.5.4", Write(done), Write(done)))
         Assert.False(Grade("5.5.4", Write(heading & P("お茶の効能")), Write(done)))
+        Assert.False(GradeUnlogged("5.5.4", Write(Tbl("", Tc("静岡県")) & P("お茶の効能")), Write(done)))
     End Sub
 
     <Fact>
@@ -289,6 +310,7 @@ Public Class Project5Tests
         Dim answer = Write(String.Concat(texts.Select(Function(t) P(t, NumPr()))), numbering:=Numbering)
         Assert.True(Grade("5.6.2", Write(String.Concat(texts.Select(Function(t) P(t, NumPr()))), numbering:=Numbering), answer))
         Assert.False(Grade("5.6.2", Write(String.Concat(texts.Select(Function(t) P(t))), numbering:=Numbering), answer))
+        Assert.False(GradeUnlogged("5.6.2", Write(String.Concat(texts.Skip(1).Select(Function(t) P(t, NumPr()))), numbering:=Numbering), answer))
     End Sub
 
     <Fact>
@@ -296,6 +318,7 @@ Public Class Project5Tests
         Dim text = "申し込み確認書、筆記用具、事前アンケート用紙"
         Assert.True(Grade("5.6.3", Write(P(text)), Write(P(text))))
         Assert.False(Grade("5.6.3", Write(Tbl("", Tc(text))), Write(P(text))))
+        Assert.False(GradeUnlogged("5.6.3", Write(P("申し込み確認書")), Write(P(text))))
     End Sub
 
     <Fact>
@@ -320,6 +343,8 @@ Public Class Project5Tests
         Dim done = P("目次") & "<w:p><w:hyperlink w:anchor=""_Toc1""><w:r><w:rPr><w:b/></w:rPr><w:t>医食同源</w:t></w:r></w:hyperlink></w:p>" & P("本文")
         Assert.True(Grade("5.7.1", Write(done), Write(done)))
         Assert.False(Grade("5.7.1", Write(P("目次") & P("本文")), Write(done)))
+        ' The last entry may end the body.
+        Assert.True(Grade("5.7.1", Write(done.Replace(P("本文"), "")), Write(done)))
     End Sub
 
     <Fact>
@@ -378,6 +403,7 @@ Public Class Project5UserSettingsTests
             Try
                 key.SetValue("ShowHiddenText", 1)
                 Assert.True(Grade("5.5.5", Write(table), Write(table)))
+                Assert.False(GradeUnlogged("5.5.5", Write(P("日本国内で日常的に一番親しまれているお茶の種類です。")), Write(table)))
                 key.DeleteValue("ShowHiddenText")
                 Assert.False(Grade("5.5.5", Write(table), Write(table)))
             Finally

@@ -71,6 +71,11 @@ Public Class SettingsTests
                     Assert.False(File.Exists(sources))
                     Start({"restore", "5.4.3"}.Concat(mode).ToArray())
                     Assert.Equal("<Sources " & mode.Length & "/>", File.ReadAllText(sources))
+                    ' A second backup replaces the first, which restore left in the backup folder.
+                    WriteAll({sources}, "<Sources again/>")
+                    Start({"backup", "5.4.3"}.Concat(mode).ToArray())
+                    Start({"restore", "5.4.3"}.Concat(mode).ToArray())
+                    Assert.Equal("<Sources again/>", File.ReadAllText(sources))
                 Next
             End Sub)
     End Sub
