@@ -32,7 +32,7 @@ Public Class Verifier3_3_2
 				If (TrgTC.TableCellProperties Is Nothing) Xor (AnsTC.TableCellProperties Is Nothing) Then
 					Return False
 				ElseIf TrgTC.TableCellProperties Is Nothing And AnsTC.TableCellProperties Is Nothing Then
-					'Ç«ÇøÇÁÇÃèëéÆÇ‡óLÇËÇ¶Ç»Ç¢èÍçá
+					'どちらの書式も有りえない場合
 					Continue For
 				End If
 
@@ -41,7 +41,7 @@ Public Class Verifier3_3_2
 				If (TrgTC.TableCellProperties.GridSpan Is Nothing) Xor (AnsTC.TableCellProperties.GridSpan Is Nothing) Then
 					Return False
 				ElseIf TrgTC.TableCellProperties.GridSpan Is Nothing And AnsTC.TableCellProperties.GridSpan Is Nothing Then
-					'Ç«ÇøÇÁÇÃèëéÆÇ‡ÉZÉãåãçáÇÕë∂ç›ÇÊÇ¢
+					'どちらの書式もセル結合は存在よい
 				Else
 					If Not Me.IsSameVal_OpenXmlSimpleType(Of Int32Value)(CType(TrgTC.TableCellProperties.GridSpan, DocumentFormat.OpenXml.Wordprocessing.DecimalNumberType).Val, CType(AnsTC.TableCellProperties.GridSpan, DocumentFormat.OpenXml.Wordprocessing.DecimalNumberType).Val, Nothing) Then
 						Return False
@@ -51,7 +51,7 @@ Public Class Verifier3_3_2
 				If (TrgTC.TableCellProperties.TableCellVerticalAlignment Is Nothing) Xor (AnsTC.TableCellProperties.TableCellVerticalAlignment Is Nothing) Then
 					Return False
 				ElseIf TrgTC.TableCellProperties.TableCellVerticalAlignment Is Nothing And AnsTC.TableCellProperties.TableCellVerticalAlignment Is Nothing Then
-					'Ç«ÇøÇÁÇÃèëéÆÇ‡ÉZÉãåãçáÇÕë∂ç›ÇÊÇ¢
+					'どちらの書式もセル結合は存在よい
 				Else
 					If Not Me.IsSameVal_OpenXmlSimpleType(Of EnumValue(Of TableVerticalAlignmentValues))(TrgTC.TableCellProperties.TableCellVerticalAlignment.Val, AnsTC.TableCellProperties.TableCellVerticalAlignment.Val, Nothing) Then
 						Return False
