@@ -8,7 +8,7 @@ Imports Zalrovan.Mos.Mos2016.Core
 Public Class SettingsWorker5_1_4
     Inherits AbstractSettingsWorker
 
-    Const NomalDotFileName As String = "Normal.dotm"
+    Const NormalDotFileName As String = "Normal.dotm"
     Const AclFileName As String = "MSO1033.acl"
 
     ''' <summary>
@@ -96,7 +96,7 @@ Public Class SettingsWorker5_1_4
 
         Try
             Dim backupNormalDotmFile As New FileInfo(
-                                Path.Combine(getBackupPathFunc.Invoke.FullName, NomalDotFileName))
+                                Path.Combine(getBackupPathFunc.Invoke.FullName, NormalDotFileName))
             Dim normalDotmFile As FileInfo = GetNormalDotmInfo()
 
             ' Deleting before copying means the live file is gone afterwards when no backup
@@ -138,7 +138,7 @@ Public Class SettingsWorker5_1_4
     ''' %APPDATA%\Microsoft\Office.
     ''' </summary>
     Friend Shared Function GetNormalDotmInfo() As FileInfo
-        Return New FileInfo(Path.Combine(GetTemplatePath.FullName, NomalDotFileName))
+        Return New FileInfo(Path.Combine(GetTemplatePath.FullName, NormalDotFileName))
     End Function
 
     Friend Shared Function GetMSO1033aclInfo() As FileInfo

@@ -19,7 +19,7 @@ Public Class Verifier1_1_3
     ''' A paragraph with either of these texts that has any indentation element counts as a
     ''' mistake, whatever its values.
     ''' </summary>
-    Private Shared ReadOnly MisstakeTexts As List(Of String) = New List(Of String) From {
+    Private Shared ReadOnly MistakeTexts As List(Of String) = New List(Of String) From {
         "□準備するもの",
         "手編みセーターの作り方"
     }
@@ -64,7 +64,7 @@ Public Class Verifier1_1_3
 
     Protected Overrides Function VerifyInnerMistake() As Boolean
 
-        For Each targetText In MisstakeTexts
+        For Each targetText In MistakeTexts
 
             Dim targetPara = WorkDocument.GetParagraph(targetText, False, False, True)
 

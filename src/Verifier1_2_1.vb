@@ -32,11 +32,11 @@ Public Class Verifier1_2_1
         End If
 
         Dim nextRun = runs(idx + 1)
-        Dim endnoteRerence = nextRun.Elements(Of EndnoteReference)().FirstOrDefault()
-        If endnoteRerence Is Nothing Then
+        Dim endnoteReference = nextRun.Elements(Of EndnoteReference)().FirstOrDefault()
+        If endnoteReference Is Nothing Then
             Return False
         End If
-        Dim id = endnoteRerence.Id.Value
+        Dim id = endnoteReference.Id.Value
 
         Dim foundEndnote = GetEndNote(WorkDocument, CInt(id))
         If foundEndnote Is Nothing Then

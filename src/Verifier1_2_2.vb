@@ -48,14 +48,14 @@ Public Class Verifier1_2_2
                 If ppr Is Nothing Then
                     Continue For
                 End If
-                Dim parammark = ppr.ParagraphMarkRunProperties
-                If parammark Is Nothing Then
+                Dim paramark = ppr.ParagraphMarkRunProperties
+                If paramark Is Nothing Then
                     Continue For
                 End If
-                If parammark.Elements(Of Bold)().Count = 0 Then
+                If paramark.Elements(Of Bold)().Count = 0 Then
                     Continue For
                 End If
-                Dim paraColor As Color = parammark.Elements(Of Color)().FirstOrDefault()
+                Dim paraColor As Color = paramark.Elements(Of Color)().FirstOrDefault()
                 If paraColor Is Nothing AndAlso anscolor Is Nothing Then
                     Continue For
                 End If

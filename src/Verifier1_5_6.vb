@@ -86,14 +86,14 @@ Public Class Verifier1_5_6
             Return False
         End If
 
-        Dim documnetSpecific = toolBar.DocumentSpecificQuickAccessToolbarControls
-        If documnetSpecific Is Nothing Then
+        Dim documentSpecific = toolBar.DocumentSpecificQuickAccessToolbarControls
+        If documentSpecific Is Nothing Then
             Return False
         End If
 
         ' Only the document-specific toolbar controls are searched. Shared toolbar entries are
         ' ignored.
-        Dim control = documnetSpecific.Descendants(Of QuickAccessToolbarControlClone)().Where(Function(c) c.IdQ = "mso:ZoomTwoPages").FirstOrDefault()
+        Dim control = documentSpecific.Descendants(Of QuickAccessToolbarControlClone)().Where(Function(c) c.IdQ = "mso:ZoomTwoPages").FirstOrDefault()
         If control Is Nothing Then
             Return False
         End If
