@@ -86,10 +86,10 @@ Public Class SettingsWorker5_4_3
     ''' Only builds the path. Nothing is created, so Exists may be False.
     ''' </summary>
     Friend Shared Function GetSourceFileInfo() As FileInfo
-        Return New FileInfo(Path.Combine(GetTemplatePath.FullName, SourceFileName))
+        Return New FileInfo(Path.Combine(GetBibliographyPath.FullName, SourceFileName))
     End Function
 
-    Private Shared Function GetTemplatePath() As DirectoryInfo
+    Private Shared Function GetBibliographyPath() As DirectoryInfo
         Dim appData As DirectoryInfo = New DirectoryInfo(
                         Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData))
         Return New DirectoryInfo(Path.Combine(appData.FullName, "Microsoft\Bibliography"))

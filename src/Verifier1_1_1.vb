@@ -53,11 +53,11 @@ Public Class Verifier1_1_1
         Dim answerDocGrid = answerSection.Descendants(Of DocGrid)().FirstOrDefault
 
         Dim answerPageSize = answerSection.Elements(Of PageSize)().FirstOrDefault
-        Dim answerWorkPageMargin = targetSection.Elements(Of PageMargin).FirstOrDefault
-        Dim answerAnswerPageMargin = answerSection.Elements(Of PageMargin).FirstOrDefault
+        Dim workPageMargin = targetSection.Elements(Of PageMargin).FirstOrDefault
+        Dim answerPageMargin = answerSection.Elements(Of PageMargin).FirstOrDefault
 
-        If Not ComparePageMargin(answerWorkPageMargin,
-                                answerAnswerPageMargin,
+        If Not ComparePageMargin(workPageMargin,
+                                answerPageMargin,
                                     0, 0, 0, 0) Then Return False
 
         If Not IsSameVal_OpenXmlSimpleType(workDocGrid.Type,

@@ -40,10 +40,10 @@ Public Class Verifier1_1_4
         Dim targetSecPr = nextPpr.SectionProperties
         If targetSecPr Is Nothing Then Return False
 
-        Dim answerSecPr = nextPpr.SectionProperties
-        If answerSecPr Is Nothing Then Return False
+        Dim nextSecPr = nextPpr.SectionProperties
+        If nextSecPr Is Nothing Then Return False
 
-        Dim targetCols = answerSecPr.Elements(Of Columns)().FirstOrDefault
+        Dim targetCols = nextSecPr.Elements(Of Columns)().FirstOrDefault
         If targetCols Is Nothing Then Return False
 
         ' Exactly 2 columns of unequal width, with the first one wider. Widths 5000 and 3000
@@ -53,10 +53,10 @@ Public Class Verifier1_1_4
 
         Dim targetColumns = targetCols.Elements(Of Column)
 
-        Dim val1 = CInt(targetColumns(0).Width.Value)
-        Dim val2 = CInt(targetColumns(1).Width.Value)
+        Dim firstWidth = CInt(targetColumns(0).Width.Value)
+        Dim secondWidth = CInt(targetColumns(1).Width.Value)
 
-        If val2 >= val1 Then Return False
+        If secondWidth >= firstWidth Then Return False
         ' The separator attribute must be absent or false.
         If Not targetCols.Separator Is Nothing AndAlso
                          targetCols.Separator.Value Then Return False

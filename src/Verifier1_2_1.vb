@@ -95,14 +95,14 @@ Public Class Verifier1_2_1
             Return Nothing
         End If
 
-        Dim documentTemp As Settings = settingsPart.Settings
-        If documentTemp Is Nothing Then
+        Dim documentSettings As Settings = settingsPart.Settings
+        If documentSettings Is Nothing Then
             Return Nothing
         End If
 
 
         ' 脚注のプロパティを取得
-        Return documentTemp.Elements(Of EndnoteDocumentWideProperties)().FirstOrDefault()
+        Return documentSettings.Elements(Of EndnoteDocumentWideProperties)().FirstOrDefault()
 
     End Function
 

@@ -97,11 +97,11 @@ Public Class Verifier1_2_2
         Dim widx = WorkDocument.GetParagraphs().IndexOf(pwork)
         Dim aidx = AnswerDocument.GetParagraphs().IndexOf(panswer)
 
-        ' count takes the offsets -1, 0 and 1 in turn.
-        Dim count As Integer = -1
+        ' offset takes the values -1, 0 and 1 in turn.
+        Dim offset As Integer = -1
         Do
-            Dim wpara = WorkDocument.GetParagraphs()(widx + count)
-            Dim apara = AnswerDocument.GetParagraphs()(aidx + count)
+            Dim wpara = WorkDocument.GetParagraphs()(widx + offset)
+            Dim apara = AnswerDocument.GetParagraphs()(aidx + offset)
             Dim wppr = wpara.ParagraphProperties
             Dim appr = apara.ParagraphProperties
             ' A pair where neither paragraph has properties, or neither has paragraph-mark
@@ -148,8 +148,8 @@ Public Class Verifier1_2_2
                     End If
                 End If
             End If
-            count += 1
-        Loop While (count <= 1)
+            offset += 1
+        Loop While (offset <= 1)
 
         Return True
 

@@ -16,25 +16,25 @@ Public Class Verifier1_2_5
 
     ''' <see cref="AbstractVerifier.VerifyInner()"/>
     Protected Overrides Function VerifyInner() As Boolean
-        Dim targetParas = WorkDocument.GetParagraph(TargetText, False, True, True)
-        If targetParas Is Nothing Then
+        Dim targetPara = WorkDocument.GetParagraph(TargetText, False, True, True)
+        If targetPara Is Nothing Then
             Return False
         End If
         ' The picture is expected in the next paragraph after the one holding the target text;
         ' non-paragraph siblings in between are skipped.
-        Dim nextPara = targetParas.NextSibling(Of Paragraph)
+        Dim nextPara = targetPara.NextSibling(Of Paragraph)
 
         If nextPara Is Nothing Then
             Return False
         End If
 
         ' Only the last run of that paragraph is read, and it must hold exactly one drawing.
-        Dim picPara = nextPara.Elements(Of Run).LastOrDefault
-        If picPara Is Nothing Then
+        Dim picRun = nextPara.Elements(Of Run).LastOrDefault
+        If picRun Is Nothing Then
             Return False
         End If
 
-        Dim drawings = picPara.Elements(Of WordDrawing)
+        Dim drawings = picRun.Elements(Of WordDrawing)
 
         If drawings.Count <> 1 Then
             Return False
@@ -43,10 +43,10 @@ Public Class Verifier1_2_5
         Dim workDrawing = drawings.ElementAtOrDefault(0)
 
         ' The answer picture is located by the same path.
-        targetParas = AnswerDocument.GetParagraph(TargetText, False, True, True)
-        nextPara = targetParas.NextSibling(Of Paragraph)
-        picPara = nextPara.Elements(Of Run).LastOrDefault
-        Dim answerDrawing = picPara.Elements(Of WordDrawing).FirstOrDefault
+        targetPara = AnswerDocument.GetParagraph(TargetText, False, True, True)
+        nextPara = targetPara.NextSibling(Of Paragraph)
+        picRun = nextPara.Elements(Of Run).LastOrDefault
+        Dim answerDrawing = picRun.Elements(Of WordDrawing).FirstOrDefault
 
         Dim workPictureNvPr = workDrawing.Descendants(Of NonVisualDrawingProperties).FirstOrDefault
         If workPictureNvPr Is Nothing Then

@@ -58,12 +58,12 @@ Public Class Verifier1_4_1
         End If
 
         '図の縦位置が同一である許容範囲を設定
-        Dim testVal As Integer = CInt(anchorWork.VerticalPosition.PositionOffset.InnerText)
-        Dim answerVal As Integer = CInt(anchorAnswer.VerticalPosition.PositionOffset.InnerText)
+        Dim workOffset As Integer = CInt(anchorWork.VerticalPosition.PositionOffset.InnerText)
+        Dim answerOffset As Integer = CInt(anchorAnswer.VerticalPosition.PositionOffset.InnerText)
         ' PositionOffset is in EMUs (12,700 per point), so 15000 is about 1.2 pt. With an
         ' answer offset of 500000, work offsets from 485000 through 515000 pass.
-        Dim val = 15000
-        If answerVal - val > testVal OrElse answerVal + val < testVal Then
+        Dim tolerance = 15000
+        If answerOffset - tolerance > workOffset OrElse answerOffset + tolerance < workOffset Then
             Return False
         End If
 

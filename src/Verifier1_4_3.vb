@@ -26,11 +26,11 @@ Public Class Verifier1_4_3
                 If Regex.IsMatch(sdtBlockItem.InnerText, "^PAGE   \\\* MERGEFORMAT\d \| ") Then
                     ' Only the first justification in the block counts. A missing one skips
                     ' the block, and any value other than right fails at once.
-                    Dim right As Justification = sdtBlockItem.Descendants(Of Justification).FirstOrDefault()
-                    If right Is Nothing Then
+                    Dim alignment As Justification = sdtBlockItem.Descendants(Of Justification).FirstOrDefault()
+                    If alignment Is Nothing Then
                         Continue For 'ページ番号の記述ですが右寄せでない場合.
                     End If
-                    If Not "right".Equals(right.Val.InnerText) Then
+                    If Not "right".Equals(alignment.Val.InnerText) Then
                         Return False 'ページ番号の記述で右寄せが無い場合.
                     End If
 

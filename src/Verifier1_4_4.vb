@@ -92,13 +92,13 @@ Public Class Verifier1_4_4
         xmlDocument.XmlResolver = Nothing
         xmlDocument.Load(openXmlPart.GetStream)
         Dim result As New List(Of T)
-        Dim workList As XmlNodeList = xmlDocument.GetElementsByTagName(tagName)
+        Dim nodeList As XmlNodeList = xmlDocument.GetElementsByTagName(tagName)
         ' If T has no public constructor taking a String, ci is Nothing and the Invoke below
         ' throws.
         Dim ci As ConstructorInfo = GetType(T).GetConstructor(New List(Of Type)(New Type() {GetType(String)}).ToArray())
-        For i As Integer = 0 To workList.Count - 1
-            Dim workNode As XmlNode = workList.Item(i)
-            result.Add(ci.Invoke(New List(Of Object)(New Object() {workNode.OuterXml}).ToArray()))
+        For i As Integer = 0 To nodeList.Count - 1
+            Dim node As XmlNode = nodeList.Item(i)
+            result.Add(ci.Invoke(New List(Of Object)(New Object() {node.OuterXml}).ToArray()))
         Next
         Return result
     End Function

@@ -38,10 +38,10 @@ Public Class Verifier1_5_1
         ' The answer document must hold the same diagram parts, because answer-side values are
         ' not null-checked.
         Dim shapeTreeAnswer As ShapeTree = diagramLayoutPartAnswer.RootElement.Elements(Of ShapeTree).FirstOrDefault()
-        Dim lineWorkList As IEnumerable(Of Office.Drawing.Shape) = shapeTreeWork.Elements(Of Office.Drawing.Shape)()
-        Dim lineAnswerList As IEnumerable(Of Office.Drawing.Shape) = shapeTreeAnswer.Elements(Of Office.Drawing.Shape)()
-        Dim cntWork As Integer = lineWorkList.Count
-        Dim cntAnswer As Integer = lineAnswerList.Count
+        Dim shapeWorkList As IEnumerable(Of Office.Drawing.Shape) = shapeTreeWork.Elements(Of Office.Drawing.Shape)()
+        Dim shapeAnswerList As IEnumerable(Of Office.Drawing.Shape) = shapeTreeAnswer.Elements(Of Office.Drawing.Shape)()
+        Dim cntWork As Integer = shapeWorkList.Count
+        Dim cntAnswer As Integer = shapeAnswerList.Count
         'スライドオブジェクトの個数が同一であることを確認
         If cntWork <> cntAnswer Then
             Return False
@@ -50,9 +50,9 @@ Public Class Verifier1_5_1
         For ixObj As Integer = 0 To cntAnswer - 1
             ' Shapes are paired by position and only their text is compared. Swapping the text
             ' of two shapes fails, while formatting changes pass.
-            Dim objWork = lineWorkList(ixObj).InnerText
-            Dim objAnswer = lineAnswerList(ixObj).InnerText
-            If Not objWork.Equals(objAnswer) Then
+            Dim textWork = shapeWorkList(ixObj).InnerText
+            Dim textAnswer = shapeAnswerList(ixObj).InnerText
+            If Not textWork.Equals(textAnswer) Then
                 Return False
             End If
         Next
