@@ -33,11 +33,11 @@ Public Class Verifier1_4_2
             ' Descendants of ParagraphProperties reach the paragraph mark's run properties, so
             ' this reads the character style of the paragraph mark, not of the text runs.
             Dim runStylework As RunStyle = paraWork.ParagraphProperties.Descendants(Of RunStyle).FirstOrDefault()
-            Dim runStylework2 As String = Me.WorkDocument.GetStyleName(runStylework)
+            Dim runStyleNameWork As String = Me.WorkDocument.GetStyleName(runStylework)
             Dim runStyleAnswer As RunStyle = paraAnswer.ParagraphProperties.Descendants(Of RunStyle).FirstOrDefault()
-            Dim runStyleAnswer2 As String = Me.AnswerDocument.GetStyleName(runStyleAnswer)
+            Dim runStyleNameAnswer As String = Me.AnswerDocument.GetStyleName(runStyleAnswer)
 
-            If Not runStylework2.Equals(runStyleAnswer2) Then
+            If Not runStyleNameWork.Equals(runStyleNameAnswer) Then
                 Return False
             End If
 
@@ -69,12 +69,11 @@ Public Class Verifier1_4_2
 
 
         '文字に書式設定
-        Dim styleListNameToBe = Me.WorkDocument.Document.MainDocumentPart.StyleDefinitionsPart.Styles.Elements(Of Style).Where(Function(s) s.StyleName.Val.Value Like TargetStyleNameJa)
+        Dim runTargetStyles = Me.WorkDocument.Document.MainDocumentPart.StyleDefinitionsPart.Styles.Elements(Of Style).Where(Function(s) s.StyleName.Val.Value Like TargetStyleNameJa)
 
         ' The pattern contains no wildcard characters, so Like matches only styles with
         ' exactly this name.
-        For Each townStyleName In styleListNameToBe
-            Dim runTargetStyle = townStyleName
+        For Each runTargetStyle In runTargetStyles
             ' Any run in the body that carries this character style makes the check fail,
             ' whatever its text.
             Dim runPropList = Me.WorkDocument.Document.MainDocumentPart.Document.Descendants(Of RunProperties).Where(Function(r) r.RunStyle IsNot Nothing AndAlso r.RunStyle.Val IsNot Nothing AndAlso r.RunStyle.Val.Value = runTargetStyle.StyleId.Value)
