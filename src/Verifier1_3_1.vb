@@ -85,9 +85,9 @@ Public Class Verifier1_3_1
     End Function
 
     '文字色、影、輪郭が同じかどうかを判定する
-    Private Function Compare(arg0 As Run, arg1 As Run) As Boolean
-        Dim workProp As RunProperties = arg0.Descendants(Of RunProperties)().FirstOrDefault()
-        Dim ansProp As RunProperties = arg1.Descendants(Of RunProperties)().FirstOrDefault()
+    Private Function Compare(workRun As Run, ansRun As Run) As Boolean
+        Dim workProp As RunProperties = workRun.Descendants(Of RunProperties)().FirstOrDefault()
+        Dim ansProp As RunProperties = ansRun.Descendants(Of RunProperties)().FirstOrDefault()
         ' 文字色
         If workProp Is Nothing OrElse ansProp Is Nothing Then
             ' Colour, shadow and outline are all read from these properties, so a run without them
@@ -116,24 +116,24 @@ Public Class Verifier1_3_1
     ''' Two absent shadows count as equal, and one absent shadow fails. Only the attributes listed
     ''' below are compared; any other shadow setting is ignored.
     ''' </summary>
-    Private Function Compare(arg0 As DocumentFormat.OpenXml.Office2010.Word.Shadow, arg1 As DocumentFormat.OpenXml.Office2010.Word.Shadow) As Boolean
-        If arg0 Is Nothing AndAlso arg1 Is Nothing Then
+    Private Function Compare(workShadow As DocumentFormat.OpenXml.Office2010.Word.Shadow, ansShadow As DocumentFormat.OpenXml.Office2010.Word.Shadow) As Boolean
+        If workShadow Is Nothing AndAlso ansShadow Is Nothing Then
             Return True
-        ElseIf arg0 Is Nothing Then
+        ElseIf workShadow Is Nothing Then
             Return False
-        ElseIf arg1 Is Nothing Then
+        ElseIf ansShadow Is Nothing Then
             Return False
-        ElseIf Not arg0.Alignment.Value.Equals(arg1.Alignment.Value) Then
+        ElseIf Not workShadow.Alignment.Value.Equals(ansShadow.Alignment.Value) Then
             Return False
-        ElseIf Not arg0.BlurRadius.Value.Equals(arg1.BlurRadius.Value) Then
+        ElseIf Not workShadow.BlurRadius.Value.Equals(ansShadow.BlurRadius.Value) Then
             Return False
-        ElseIf Not arg0.DistanceFromText.Value.Equals(arg1.DistanceFromText.Value) Then
+        ElseIf Not workShadow.DistanceFromText.Value.Equals(ansShadow.DistanceFromText.Value) Then
             Return False
-        ElseIf Not arg0.DirectionAngle.Value.Equals(arg1.DirectionAngle.Value) Then
+        ElseIf Not workShadow.DirectionAngle.Value.Equals(ansShadow.DirectionAngle.Value) Then
             Return False
-        ElseIf Not arg0.XmlQualifiedName.Equals(arg1.XmlQualifiedName) Then
+        ElseIf Not workShadow.XmlQualifiedName.Equals(ansShadow.XmlQualifiedName) Then
             Return False
-        ElseIf arg0.RgbColorModelHex Is Nothing OrElse Not arg0.RgbColorModelHex.Val.Value.Equals(arg1.RgbColorModelHex.Val.Value) Then
+        ElseIf workShadow.RgbColorModelHex Is Nothing OrElse Not workShadow.RgbColorModelHex.Val.Value.Equals(ansShadow.RgbColorModelHex.Val.Value) Then
             Return False
         End If
         Return True
@@ -143,22 +143,22 @@ Public Class Verifier1_3_1
     ''' Two absent outlines count as equal, and one absent outline fails. Only these attributes are
     ''' compared, not the outline's child elements.
     ''' </summary>
-    Private Function Compare(arg0 As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect, arg1 As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect) As Boolean
-        If arg0 Is Nothing AndAlso arg1 Is Nothing Then
+    Private Function Compare(workOutline As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect, ansOutline As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect) As Boolean
+        If workOutline Is Nothing AndAlso ansOutline Is Nothing Then
             Return True
-        ElseIf arg0 Is Nothing Then
+        ElseIf workOutline Is Nothing Then
             Return False
-        ElseIf arg1 Is Nothing Then
+        ElseIf ansOutline Is Nothing Then
             Return False
-        ElseIf Not arg0.Alignment.Value.Equals(arg1.Alignment.Value) Then
+        ElseIf Not workOutline.Alignment.Value.Equals(ansOutline.Alignment.Value) Then
             Return False
-        ElseIf Not arg0.CapType.Value.Equals(arg1.CapType.Value) Then
+        ElseIf Not workOutline.CapType.Value.Equals(ansOutline.CapType.Value) Then
             Return False
-        ElseIf Not arg0.Compound.Value.Equals(arg1.Compound.Value) Then
+        ElseIf Not workOutline.Compound.Value.Equals(ansOutline.Compound.Value) Then
             Return False
-        ElseIf Not arg0.LineWidth.Value.Equals(arg1.LineWidth.Value) Then
+        ElseIf Not workOutline.LineWidth.Value.Equals(ansOutline.LineWidth.Value) Then
             Return False
-        ElseIf Not arg0.XmlQualifiedName.Equals(arg1.XmlQualifiedName) Then
+        ElseIf Not workOutline.XmlQualifiedName.Equals(ansOutline.XmlQualifiedName) Then
             Return False
         End If
         Return True
