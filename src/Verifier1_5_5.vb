@@ -9,16 +9,16 @@ Public Class Verifier1_5_5
 
     Protected Overrides Function VerifyInner() As Boolean
 
-        Dim letterTarget As String = workDocument.SubTitle
-        Dim letterAnswer As String = answerDocument.SubTitle
+        Dim subTitleTarget As String = workDocument.SubTitle
+        Dim subTitleAnswer As String = answerDocument.SubTitle
 
         ' A work document without a subtitle fails outright.
-        If letterTarget Is Nothing Then
+        If subTitleTarget Is Nothing Then
             Return False
         End If
 
         ' The match is exact and case-sensitive, and a null answer subtitle never matches.
-        Return letterTarget.Equals(letterAnswer)
+        Return subTitleTarget.Equals(subTitleAnswer)
 
     End Function
 End Class
