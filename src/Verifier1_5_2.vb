@@ -20,12 +20,12 @@ Public Class Verifier1_5_2
     ''' </summary>
     Protected Overrides Function VerifyInner() As Boolean
 
-        Dim tStartLocal = GetBookmarkStart(workDocument, MeanBookMarkName)
-        If tStartLocal Is Nothing Then
+        Dim startMark = GetBookmarkStart(workDocument, MeanBookMarkName)
+        If startMark Is Nothing Then
             Return False
         End If
 
-        Dim aParagraphBaseBefore As Paragraph = tStartLocal.Ancestors(Of Paragraph)().FirstOrDefault()
+        Dim aParagraphBaseBefore As Paragraph = startMark.Ancestors(Of Paragraph)().FirstOrDefault()
         If aParagraphBaseBefore Is Nothing Then
             Return False
         End If
@@ -51,8 +51,8 @@ Public Class Verifier1_5_2
         End If
 
         ' The end is found by the start's Id, not by name, so it pairs with this exact bookmark.
-        Dim tEndLocal = GetBookmarkEnd(workDocument, tStartLocal.Id)
-        If tEndLocal Is Nothing Then
+        Dim endMark = GetBookmarkEnd(workDocument, startMark.Id)
+        If endMark Is Nothing Then
             Return False
         End If
 
@@ -60,15 +60,15 @@ Public Class Verifier1_5_2
         '"概要"ブックマークが配置されている段落の下の段落が直接
         '[1.6.1]で使用される表の上にある前提で修正で処理する
         '例）概要段落〜表の間に改ページ段落や空行段落等別段落が存在してない前提
-        Dim bBookmarkEndParagraph As Paragraph = tEndLocal.Ancestors(Of Paragraph)().FirstOrDefault()
+        Dim bBookmarkEndParagraph As Paragraph = endMark.Ancestors(Of Paragraph)().FirstOrDefault()
         If bBookmarkEndParagraph Is Nothing Then
             ' When the bookmark end lies directly in the body rather than in a paragraph, the
             ' nearest earlier sibling paragraph is used. Example: siblings P0, P1, BookmarkEnd
             ' gives P1.
-            bBookmarkEndParagraph = tEndLocal.Parent.Elements(Of Paragraph).Where(Function(p)
-                                                                                      Return (tEndLocal.Parent.Elements().IndexOf(p) < tEndLocal.Parent.Elements().IndexOf(tEndLocal))
+            bBookmarkEndParagraph = endMark.Parent.Elements(Of Paragraph).Where(Function(p)
+                                                                                      Return (endMark.Parent.Elements().IndexOf(p) < endMark.Parent.Elements().IndexOf(endMark))
                                                                                   End Function).OrderByDescending(Function(p)
-                                                                                                                      Return (tEndLocal.Parent.Elements().IndexOf(p))
+                                                                                                                      Return (endMark.Parent.Elements().IndexOf(p))
                                                                                                                   End Function).FirstOrDefault()
             If bBookmarkEndParagraph Is Nothing Then
                 Return False
