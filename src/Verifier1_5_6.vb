@@ -46,12 +46,12 @@ Public Class Verifier1_5_6
         xmlDoc.XmlResolver = Nothing
         xmlDoc.Load(settingFile.FullName)
 
-        Dim memberDatas = xmlDoc.DocumentElement
-        If memberDatas Is Nothing Then
+        Dim rootElement = xmlDoc.DocumentElement
+        If rootElement Is Nothing Then
             Return False
         End If
 
-        For Each control As XmlElement In memberDatas.GetElementsByTagName("mso:control")
+        For Each control As XmlElement In rootElement.GetElementsByTagName("mso:control")
 
             If control.GetAttribute("idQ") = "mso:ZoomTwoPages" Then
                 ' The first matching control decides the result, and later ones are never read.
