@@ -32,11 +32,11 @@ Public Class Verifier1_2_1
         End If
 
         Dim nextRun = runs(idx + 1)
-        Dim endnoteRerence = nextRun.Elements(Of EndnoteReference)().FirstOrDefault()
-        If endnoteRerence Is Nothing Then
+        Dim endnoteReference = nextRun.Elements(Of EndnoteReference)().FirstOrDefault()
+        If endnoteReference Is Nothing Then
             Return False
         End If
-        Dim id = endnoteRerence.Id.Value
+        Dim id = endnoteReference.Id.Value
 
         Dim foundEndnote = GetEndNote(WorkDocument, CInt(id))
         If foundEndnote Is Nothing Then
@@ -95,14 +95,14 @@ Public Class Verifier1_2_1
             Return Nothing
         End If
 
-        Dim documentTemp As Settings = settingsPart.Settings
-        If documentTemp Is Nothing Then
+        Dim documentSettings As Settings = settingsPart.Settings
+        If documentSettings Is Nothing Then
             Return Nothing
         End If
 
 
         ' 脚注のプロパティを取得
-        Return documentTemp.Elements(Of EndnoteDocumentWideProperties)().FirstOrDefault()
+        Return documentSettings.Elements(Of EndnoteDocumentWideProperties)().FirstOrDefault()
 
     End Function
 
