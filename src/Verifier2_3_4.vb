@@ -71,7 +71,7 @@ Public Class Verifier2_3_4
                     Return False
                 End If
 
-                If Not shapeStyleInnerText.Contains(ShapeStyleRotaion) Then
+                If Not shapeStyleInnerText.Contains(ShapeStyleRotation) Then
                     Return False
                 End If
 
@@ -123,7 +123,7 @@ Public Class Verifier2_3_4
     Private ShapeStylePositionHRel As String = "mso-position-horizontal-relative:margin"
     Private ShapeStylePositionV As String = "mso-position-vertical:center"
     Private ShapeStylePositionVRel As String = "mso-position-vertical-relative:margin"
-    Private ShapeStyleRotaion As String = "rotation:315"
+    Private ShapeStyleRotation As String = "rotation:315"
 
     ''' <summary>
     ''' The quotes are included because the style string stores the family name quoted.

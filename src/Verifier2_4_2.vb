@@ -14,11 +14,11 @@ Public Class Verifier2_4_2
         Else
             ' The marker paragraphs themselves are excluded. Only the paragraphs between them are
             ' compared.
-            Dim workParagraphList As IEnumerable(Of Paragraph) = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText)
+            Dim workParagraphList As IEnumerable(Of Paragraph) = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfterText)
             If workParagraphList Is Nothing OrElse workParagraphList.Count = 0 Then
                 Return False
             Else
-                Dim answerParagraphList As IEnumerable(Of Paragraph) = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfeterText)
+                Dim answerParagraphList As IEnumerable(Of Paragraph) = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfterText)
                 ' The pairwise loop below relies on both ranges having the same length and order.
                 If workParagraphList.Count <> answerParagraphList.Count Then
                     Return False
@@ -100,7 +100,7 @@ Public Class Verifier2_4_2
     End Function
 
     Private Const TargetBeforeText As String = "自己管理できているか、下の項目をチェックしてみましょう。"
-    Private Const TargetAfeterText As String = "規則正しい睡眠と休息を！"
+    Private Const TargetAfterText As String = "規則正しい睡眠と休息を！"
 
 
 #End Region

@@ -39,7 +39,7 @@ Public Class Verifier2_5_1
     Inherits AbstractWordprocessingDocumentVerifier
 
     Private Const TargetBeforeText As String = "果物などで、食物繊維やビタミンを摂取します。"
-    Private Const TargetAfeterText As String = "3つの栄養素"
+    Private Const TargetAfterText As String = "3つの栄養素"
 
     Protected Overrides Function VerifyInner() As Boolean
         'Daigramの数を検証
@@ -47,13 +47,13 @@ Public Class Verifier2_5_1
             Return False
         End If
 
-        Dim workParagraphs = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText)
+        Dim workParagraphs = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfterText)
         ' Nothing means one of the marker paragraphs was not found.
         If workParagraphs Is Nothing Then
             Return False
         End If
         Dim workDiagram = workParagraphs.FirstOrDefault(Function(t) t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any())
-        Dim answerParagraphs = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfeterText)
+        Dim answerParagraphs = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfterText)
         Dim answerDiagram = answerParagraphs.FirstOrDefault(Function(t) t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any())
 
         'Daigramがない場合
