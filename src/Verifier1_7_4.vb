@@ -16,75 +16,75 @@ Public Class Verifier1_7_4
     Protected Overrides Function VerifyInner() As Boolean
 
         ' 表紙のコントロールを取得
-        Dim answerControl As Wordprocessing.SdtBlock = WorkDocument.Body.Elements(Of Wordprocessing.SdtBlock)().FirstOrDefault()
+        Dim workControl As Wordprocessing.SdtBlock = WorkDocument.Body.Elements(Of Wordprocessing.SdtBlock)().FirstOrDefault()
 
         ' Only the first block-level content control is examined, and it must be the first
         ' child of the body.
-        If answerControl Is Nothing Then
+        If workControl Is Nothing Then
             Return False
         End If
 
 
         ' 先頭にあるか確認
-        If WorkDocument.Body.ChildElements.IndexOf(answerControl) <> 0 Then
+        If WorkDocument.Body.ChildElements.IndexOf(workControl) <> 0 Then
             Return False
         End If
 
         ' コントロールのプロパティを取得
-        Dim answerProp As Wordprocessing.SdtProperties = answerControl.Elements(Of Wordprocessing.SdtProperties)().FirstOrDefault()
+        Dim workProp As Wordprocessing.SdtProperties = workControl.Elements(Of Wordprocessing.SdtProperties)().FirstOrDefault()
 
         ' ギャラリーの設定があり、ギャラリーで「表紙」が選択されているか確認
-        If answerProp Is Nothing OrElse answerProp.Descendants(Of Wordprocessing.DocPartGallery)().FirstOrDefault() Is Nothing Then
+        If workProp Is Nothing OrElse workProp.Descendants(Of Wordprocessing.DocPartGallery)().FirstOrDefault() Is Nothing Then
             Return False
         End If
-        If Not "Cover Pages".Equals(answerProp.Descendants(Of Wordprocessing.DocPartGallery)().FirstOrDefault().Val.Value) Then
+        If Not "Cover Pages".Equals(workProp.Descendants(Of Wordprocessing.DocPartGallery)().FirstOrDefault().Val.Value) Then
             Return False
         End If
 
         ' ドキュメントパーツが一意に設定されているか
-        If answerProp.Descendants(Of Wordprocessing.DocPartUnique)().FirstOrDefault() Is Nothing Then
+        If workProp.Descendants(Of Wordprocessing.DocPartUnique)().FirstOrDefault() Is Nothing Then
             Return False
         End If
 
         ' 表紙のサイズを取得
-        Dim answerExtent As Drawing.Wordprocessing.Extent = answerControl.Descendants(Of Drawing.Wordprocessing.Extent)().FirstOrDefault()
+        Dim workExtent As Drawing.Wordprocessing.Extent = workControl.Descendants(Of Drawing.Wordprocessing.Extent)().FirstOrDefault()
         ' Extent is in EMUs (914400 per inch). 2797810 is about 3.06 inches wide and 268605
         ' about 0.29 inches high. Only the first extent in the control is read.
-        If Not IsSameVal_OpenXmlSimpleType(answerExtent.Cx, New DocumentFormat.OpenXml.Int64Value(2797810L), 20000) Then
+        If Not IsSameVal_OpenXmlSimpleType(workExtent.Cx, New DocumentFormat.OpenXml.Int64Value(2797810L), 20000) Then
             Return False
         End If
 
-        If Not IsSameVal_OpenXmlSimpleType(answerExtent.Cy, New DocumentFormat.OpenXml.Int64Value(268605L), 20000) Then
+        If Not IsSameVal_OpenXmlSimpleType(workExtent.Cy, New DocumentFormat.OpenXml.Int64Value(268605L), 20000) Then
             Return False
         End If
 
         ' If the document titles already match, the title field is not inspected.
-        Dim currentTitle As String = WorkDocument.Title
+        Dim workTitle As String = WorkDocument.Title
         Dim answerTitle As String = AnswerDocument.Title
 
         ' タイトル文字がNULL、またはアンサーファイルと異なっているか
-        If currentTitle Is Nothing OrElse Not String.Equals(answerTitle, currentTitle) Then
+        If workTitle Is Nothing OrElse Not String.Equals(answerTitle, workTitle) Then
 
             ' タイトル欄を取得
-            Dim answerTextboxContent As Wordprocessing.TextBoxContent = answerControl.Descendants(Of Wordprocessing.TextBoxContent)().Where(Function(txbxContent As Wordprocessing.TextBoxContent) txbxContent.Descendants(Of Wordprocessing.SdtAlias)().Where(Function(alia As Wordprocessing.SdtAlias) alia.Val IsNot Nothing AndAlso String.Equals(alia.Val.Value, "タイトル")).Count = 1).FirstOrDefault()
+            Dim workTextboxContent As Wordprocessing.TextBoxContent = workControl.Descendants(Of Wordprocessing.TextBoxContent)().Where(Function(txbxContent As Wordprocessing.TextBoxContent) txbxContent.Descendants(Of Wordprocessing.SdtAlias)().Where(Function(sdtAlias As Wordprocessing.SdtAlias) sdtAlias.Val IsNot Nothing AndAlso String.Equals(sdtAlias.Val.Value, "タイトル")).Count = 1).FirstOrDefault()
 
             ' The title field is the text box whose content holds exactly one control aliased
             ' "タイトル".
-            If answerTextboxContent Is Nothing Then
+            If workTextboxContent Is Nothing Then
                 Return False
             End If
 
             ' タイトル欄のプロパティを取得
-            Dim answerPprop As Wordprocessing.SdtProperties = answerTextboxContent.Descendants(Of Wordprocessing.SdtAlias)().Where(Function(alia As Wordprocessing.SdtAlias) alia.Val IsNot Nothing AndAlso String.Equals(alia.Val.Value, "タイトル")).FirstOrDefault().Ancestors(Of Wordprocessing.SdtProperties)().FirstOrDefault()
+            Dim workTitleProp As Wordprocessing.SdtProperties = workTextboxContent.Descendants(Of Wordprocessing.SdtAlias)().Where(Function(sdtAlias As Wordprocessing.SdtAlias) sdtAlias.Val IsNot Nothing AndAlso String.Equals(sdtAlias.Val.Value, "タイトル")).FirstOrDefault().Ancestors(Of Wordprocessing.SdtProperties)().FirstOrDefault()
 
             ' The parent of sdtPr is the title control itself, so all text in it is
             ' concatenated.
-            Dim answerTexts As IEnumerable(Of Wordprocessing.Text) = answerPprop.Parent.Descendants(Of Wordprocessing.Text)()
+            Dim workTexts As IEnumerable(Of Wordprocessing.Text) = workTitleProp.Parent.Descendants(Of Wordprocessing.Text)()
 
             Dim actualTitle As String = String.Empty
 
-            For Each answerText As Wordprocessing.Text In answerTexts
-                actualTitle += answerText.Text
+            For Each workText As Wordprocessing.Text In workTexts
+                actualTitle += workText.Text
             Next
 
             ' An empty title field fails even if the answer title is empty.
