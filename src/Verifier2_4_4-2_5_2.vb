@@ -9,22 +9,22 @@ Public Class Verifier2_4_4
     Protected Overrides Function VerifyInner() As Boolean
         ' Reads only section properties that are direct children of the body, which is the final
         ' section. Sections held inside paragraph properties are not checked.
-        Dim workBody = WorkDocument.Body.Elements(Of DocumentFormat.OpenXml.Wordprocessing.SectionProperties)().FirstOrDefault()
-        Dim answerBody = AnswerDocument.Body.Elements(Of DocumentFormat.OpenXml.Wordprocessing.SectionProperties)().FirstOrDefault()
+        Dim workSection = WorkDocument.Body.Elements(Of DocumentFormat.OpenXml.Wordprocessing.SectionProperties)().FirstOrDefault()
+        Dim answerSection = AnswerDocument.Body.Elements(Of DocumentFormat.OpenXml.Wordprocessing.SectionProperties)().FirstOrDefault()
 
-        If workBody Is Nothing Then
+        If workSection Is Nothing Then
             Return False
         End If
 
-        Dim wordFootnotePr = workBody.Elements(Of DocumentFormat.OpenXml.Wordprocessing.FootnoteProperties)().FirstOrDefault()
-        Dim answerFootnotePr = answerBody.Elements(Of DocumentFormat.OpenXml.Wordprocessing.FootnoteProperties)().FirstOrDefault()
+        Dim workFootnotePr = workSection.Elements(Of DocumentFormat.OpenXml.Wordprocessing.FootnoteProperties)().FirstOrDefault()
+        Dim answerFootnotePr = answerSection.Elements(Of DocumentFormat.OpenXml.Wordprocessing.FootnoteProperties)().FirstOrDefault()
 
-        If wordFootnotePr Is Nothing Then
+        If workFootnotePr Is Nothing Then
             Return False
         End If
 
         ' Only the footnote numbering format is compared. Other footnote properties are ignored.
-        If Not IsSameVal_OpenXmlSimpleType(wordFootnotePr.NumberingFormat.Val, answerFootnotePr.NumberingFormat.Val, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workFootnotePr.NumberingFormat.Val, answerFootnotePr.NumberingFormat.Val, Nothing) Then
             Return False
         End If
 
