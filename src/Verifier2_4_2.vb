@@ -43,22 +43,22 @@ Public Class Verifier2_4_2
     Private Function GetTargetParagraphList(document As WordprocessingDocument,
                                             beforeText As String,
                                             afterText As String) As IEnumerable(Of Paragraph)
-        Dim workBeforeParagraph As Paragraph = document.GetParagraph(beforeText, True, False, True)
-        If workBeforeParagraph Is Nothing Then
+        Dim beforeParagraph As Paragraph = document.GetParagraph(beforeText, True, False, True)
+        If beforeParagraph Is Nothing Then
             Return Nothing
         End If
 
-        Dim workBeforeIndex As Integer = document.GetParagraphs.IndexOf(workBeforeParagraph)
-        Dim workAfterParagraph As Paragraph = document.GetParagraph(afterText, True, False, True)
-        If workAfterParagraph Is Nothing Then
+        Dim beforeIndex As Integer = document.GetParagraphs.IndexOf(beforeParagraph)
+        Dim afterParagraph As Paragraph = document.GetParagraph(afterText, True, False, True)
+        If afterParagraph Is Nothing Then
             Return Nothing
         End If
 
-        Dim workAfterIndex As Integer = document.GetParagraphs.IndexOf(workAfterParagraph)
+        Dim afterIndex As Integer = document.GetParagraphs.IndexOf(afterParagraph)
 
         ' If the closing marker comes before the opening one, the range is empty. The query is
         ' lazy and calls GetParagraphs again for each element.
-        Return document.GetParagraphs.Where(Function(t) workBeforeIndex < document.GetParagraphs.IndexOf(t) AndAlso workAfterIndex > document.GetParagraphs.IndexOf(t))
+        Return document.GetParagraphs.Where(Function(t) beforeIndex < document.GetParagraphs.IndexOf(t) AndAlso afterIndex > document.GetParagraphs.IndexOf(t))
     End Function
 
     '''<summary>
