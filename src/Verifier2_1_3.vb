@@ -12,9 +12,9 @@ Public Class Verifier2_1_3
         Dim workParagraph = WorkDocument.GetParagraph(TargetText, True, False, True)
         If workParagraph Is Nothing Then Return False
         '次のセクションを取得
-        Dim nextParagraphIndex = WorkDocument.Body.Elements(Of Paragraph)().IndexOf(workParagraph)
-        Dim nextParagraph = WorkDocument.Body.Elements(Of Paragraph)()(nextParagraphIndex - 1)
-        Dim workSectionProperties = (nextParagraph.Descendants(Of SectionProperties)()).FirstOrDefault()
+        Dim workParagraphIndex = WorkDocument.Body.Elements(Of Paragraph)().IndexOf(workParagraph)
+        Dim previousParagraph = WorkDocument.Body.Elements(Of Paragraph)()(workParagraphIndex - 1)
+        Dim workSectionProperties = (previousParagraph.Descendants(Of SectionProperties)()).FirstOrDefault()
         If (workSectionProperties Is Nothing) Then Return False
         '指定のデータで確認
         Dim workSection2 = WorkDocument.Body.Descendants(Of SectionProperties)() _
