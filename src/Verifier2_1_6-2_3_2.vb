@@ -59,13 +59,13 @@ Public Class Verifier2_1_6
 
         ' Positions count only the paragraph's direct Run children. The footnote reference
         ' must sit in the very next run, not merely somewhere later in the paragraph.
-        Dim wre = workParagraph.Elements(Of Run)().IndexOf(targetWorkRun)
-        Dim are = answerparagraph.Elements(Of Run)().IndexOf(targetAnswerRun)
+        Dim workRunIndex = workParagraph.Elements(Of Run)().IndexOf(targetWorkRun)
+        Dim answerRunIndex = answerparagraph.Elements(Of Run)().IndexOf(targetAnswerRun)
 
 
         ' ElementAtOrDefault yields Nothing when the matched run is the paragraph's last run,
         ' and the check then fails.
-        Dim nextWorkRun = workParagraph.Elements(Of Run)().ElementAtOrDefault(wre + 1)
+        Dim nextWorkRun = workParagraph.Elements(Of Run)().ElementAtOrDefault(workRunIndex + 1)
 
         If nextWorkRun Is Nothing Then
             Return False
@@ -76,7 +76,7 @@ Public Class Verifier2_1_6
             Return False
         End If
 
-        Dim nextAnswerRun = answerparagraph.Elements(Of Run)().ElementAtOrDefault(are + 1)
+        Dim nextAnswerRun = answerparagraph.Elements(Of Run)().ElementAtOrDefault(answerRunIndex + 1)
 
         Dim nextAnswerRef = nextAnswerRun.Elements(Of FootnoteReference)().FirstOrDefault()
 
@@ -145,10 +145,10 @@ Public Class Verifier2_2_1
         If workDrawingByText Is Nothing Then
             Return False
         End If
-        Dim targetDrawingByText As Drawing = AnswerDocument.GetDrawingByText(targetText)
+        Dim answerDrawingByText As Drawing = AnswerDocument.GetDrawingByText(targetText)
 
         Dim workAnchor = workDrawingByText.Anchor
-        Dim answerAnchor = targetDrawingByText.Anchor
+        Dim answerAnchor = answerDrawingByText.Anchor
         If workAnchor Is Nothing Then
             Return False
         End If
@@ -203,8 +203,8 @@ Public Class Verifier2_2_1
                 Return False
             End If
             ' Integer.Parse throws if the offset text is not an integer.
-            Dim top As Integer = Integer.Parse(workHorizontal.PositionOffset.Text)
-            If top < HorizontalOffset - 30000 OrElse HorizontalOffset + 30000 < top Then
+            Dim left As Integer = Integer.Parse(workHorizontal.PositionOffset.Text)
+            If left < HorizontalOffset - 30000 OrElse HorizontalOffset + 30000 < left Then
                 Return False
             End If
         End If
@@ -243,7 +243,7 @@ Public Class Verifier2_2_1
             Return False
         End If
 
-        Dim answerShape = (targetDrawingByText.Parent.Parent.Descendants(Of V.Shape)) _
+        Dim answerShape = (answerDrawingByText.Parent.Parent.Descendants(Of V.Shape)) _
                 .FirstOrDefault()
         If Not IsSameVal_OpenXmlSimpleType(workShape.Id, answerShape.Id, Nothing) Then
             Return False
@@ -270,12 +270,12 @@ Public Class Verifier2_2_2
         If workDrawing Is Nothing Then
             Return False
         End If
-        Dim targetDrawing = AnswerDocument.GetDrawing(TargetImageName)
+        Dim answerDrawing = AnswerDocument.GetDrawing(TargetImageName)
 
-        Dim workPresetGeometory = workDrawing.Descendants(Of D.PresetGeometry).FirstOrDefault()
-        Dim targetPresetGeometory = targetDrawing.Descendants(Of D.PresetGeometry).FirstOrDefault()
+        Dim workPresetGeometry = workDrawing.Descendants(Of D.PresetGeometry).FirstOrDefault()
+        Dim answerPresetGeometry = answerDrawing.Descendants(Of D.PresetGeometry).FirstOrDefault()
 
-        If Not IsSameVal_OpenXmlSimpleType(workPresetGeometory.Preset, targetPresetGeometory.Preset, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workPresetGeometry.Preset, answerPresetGeometry.Preset, Nothing) Then
             Return False
         End If
 
@@ -291,12 +291,12 @@ Public Class Verifier2_2_2
         If workDrawing Is Nothing Then
             Return False
         End If
-        Dim targetDrawing = AnswerDocument.GetDrawing(mistakeImageName)
+        Dim answerDrawing = AnswerDocument.GetDrawing(mistakeImageName)
 
-        Dim workPresetGeometory = workDrawing.Descendants(Of D.PresetGeometry).FirstOrDefault()
-        Dim targetPresetGeometory = targetDrawing.Descendants(Of D.PresetGeometry).FirstOrDefault()
+        Dim workPresetGeometry = workDrawing.Descendants(Of D.PresetGeometry).FirstOrDefault()
+        Dim answerPresetGeometry = answerDrawing.Descendants(Of D.PresetGeometry).FirstOrDefault()
 
-        If Not IsSameVal_OpenXmlSimpleType(workPresetGeometory.Preset, targetPresetGeometory.Preset, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workPresetGeometry.Preset, answerPresetGeometry.Preset, Nothing) Then
             Return False
         End If
 
@@ -317,10 +317,10 @@ Public Class Verifier2_2_3
         If workDrawing Is Nothing Then
             Return False
         End If
-        Dim targetDrawing = GetDrawingbyGroupId(AnswerDocument, TargetGroupName)
+        Dim answerDrawing = GetDrawingbyGroupId(AnswerDocument, TargetGroupName)
 
         Dim workAnchor = workDrawing.Anchor
-        Dim targetAnchor = targetDrawing.Anchor
+        Dim answerAnchor = answerDrawing.Anchor
         If workAnchor Is Nothing Then
             Return False
         End If
@@ -331,8 +331,8 @@ Public Class Verifier2_2_3
             Return False
         End If
 
-        Dim targetWrap_Square As DW.WrapSquare = targetAnchor.Elements(Of DW.WrapSquare).FirstOrDefault()
-        If Not IsSameVal_OpenXmlSimpleType(workWrap_Square.WrapText, targetWrap_Square.WrapText, Nothing) Then
+        Dim answerWrap_Square As DW.WrapSquare = answerAnchor.Elements(Of DW.WrapSquare).FirstOrDefault()
+        If Not IsSameVal_OpenXmlSimpleType(workWrap_Square.WrapText, answerWrap_Square.WrapText, Nothing) Then
             Return False
         End If
 
@@ -406,8 +406,8 @@ Public Class Verifier2_2_4
 
         ' The paragraph list is enumerated twice; the index from the first pass picks the
         ' neighbour in the second.
-        Dim num = WorkDocument.GetParagraphs().IndexOf(workParagraph)
-        Dim nextParagraph = WorkDocument.GetParagraphs().ElementAtOrDefault(num + 1)
+        Dim workParagraphIndex = WorkDocument.GetParagraphs().IndexOf(workParagraph)
+        Dim nextParagraph = WorkDocument.GetParagraphs().ElementAtOrDefault(workParagraphIndex + 1)
         If nextParagraph Is Nothing Then
             Return False
         End If
@@ -438,15 +438,15 @@ Public Class Verifier2_2_4
         If paragraphMarkRunProperties Is Nothing Then
             Return Nothing
         End If
-        Dim headingstylename = paragraphMarkRunProperties.Elements(Of RunStyle)().FirstOrDefault()
-        If headingstylename Is Nothing Then
+        Dim runStyle = paragraphMarkRunProperties.Elements(Of RunStyle)().FirstOrDefault()
+        If runStyle Is Nothing Then
             Return Nothing
         End If
 
         Dim foundStyle = (
         From e In styles.Descendants(Of Style)()
         Where
-          e.StyleId.Value = headingstylename.Val.Value
+          e.StyleId.Value = runStyle.Val.Value
      ).FirstOrDefault()
 
         Return foundStyle
@@ -455,7 +455,7 @@ End Class
 
 Public Class Verifier2_2_5
     Inherits AbstractWordprocessingDocumentVerifier
-    Private Const ColorCodeAqua As String = "FFC000"
+    Private Const ColorCodeGold As String = "FFC000"
 
     ''' <summary>
     ''' All three must hold: colour exactly "FFC000" (case-sensitive), theme colour Accent4, and
@@ -466,7 +466,7 @@ Public Class Verifier2_2_5
 
         If background Is Nothing Then
             Return False
-        ElseIf background.Color Is Nothing OrElse Not ColorCodeAqua.Equals(background.Color.Value) Then
+        ElseIf background.Color Is Nothing OrElse Not ColorCodeGold.Equals(background.Color.Value) Then
             Return False
         ElseIf background.ThemeColor Is Nothing OrElse background.ThemeColor.Value <> W.ThemeColorValues.Accent4 Then
             Return False
