@@ -30,21 +30,21 @@ Public Class Verifier1_6_1
 
     Protected Overrides Function VerifyInner() As Boolean
 
-        Dim tTarget As String = GetText(workDocument)
-        Dim tAnswer As String = GetText(answerDocument)
+        Dim workText As String = GetText(workDocument)
+        Dim answerText As String = GetText(answerDocument)
 
         ' Trailing spaces and newlines are trimmed first so they do not shift the compared window.
-        tTarget = StringUtility.TrimSpaceAndEndNewLine(tTarget)
-        tAnswer = StringUtility.TrimSpaceAndEndNewLine(tAnswer)
+        workText = StringUtility.TrimSpaceAndEndNewLine(workText)
+        answerText = StringUtility.TrimSpaceAndEndNewLine(answerText)
 
         'textの後ろから30文字目以降の20文字一致
-        If Not tTarget.Substring(tTarget.Length - 30, 20).Equals(tAnswer.Substring(tAnswer.Length - 30, 20)) Then
+        If Not workText.Substring(workText.Length - 30, 20).Equals(answerText.Substring(answerText.Length - 30, 20)) Then
             Return False
         End If
 
         '指定文字列の存在確認
-        For Each letter In MeanTexts
-            If tTarget.Contains(letter) Then Continue For
+        For Each meanText In MeanTexts
+            If workText.Contains(meanText) Then Continue For
             Return False
         Next
 
@@ -55,11 +55,11 @@ Public Class Verifier1_6_1
 
         ' The real check does no trimming and no tail comparison. Only the fragments must be
         ' present.
-        Dim letterTarget As String = GetText(workDocument)
+        Dim workText As String = GetText(workDocument)
 
         '指定文字列の存在確認
-        For Each letter In MeanTexts
-            If letterTarget.Contains(letter) Then Continue For
+        For Each meanText In MeanTexts
+            If workText.Contains(meanText) Then Continue For
             Return False
         Next
 
