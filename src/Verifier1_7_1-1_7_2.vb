@@ -45,9 +45,9 @@ Public Class Verifier1_7_1
     If minDrawing Is Nothing AndAlso maxDrawing Is Nothing Then Return False
     Dim drawing As Wordprocessing.Drawing = If(minDrawing Is Nothing, maxDrawing, minDrawing)
     If drawing.Descendants(Of A.NoFill)().FirstOrDefault Is Nothing Then Return False
-    Dim lnF As A.Outline = drawing.Descendants(Of A.Outline)().FirstOrDefault
-    If lnF Is Nothing Then Return False
-    Dim solidFill As A.SolidFill = lnF.Elements(Of A.SolidFill).FirstOrDefault
+    Dim outline As A.Outline = drawing.Descendants(Of A.Outline)().FirstOrDefault
+    If outline Is Nothing Then Return False
+    Dim solidFill As A.SolidFill = outline.Elements(Of A.SolidFill).FirstOrDefault
     If solidFill Is Nothing Then Return False
     Dim rgbColorModelHex As A.RgbColorModelHex = solidFill.Elements(Of A.RgbColorModelHex).FirstOrDefault
     If rgbColorModelHex Is Nothing Then Return False
@@ -135,10 +135,10 @@ Public Class Verifier1_7_2
         .FirstOrDefault
       If run Is Nothing Then Return False
       If run.RunProperties Is Nothing Then Return False
-      Dim hl As Highlight = run.RunProperties.Highlight
-      If hl Is Nothing Then Return False
+      Dim highlight As Highlight = run.RunProperties.Highlight
+      If highlight Is Nothing Then Return False
       ' Every listed word must be highlighted cyan, and one miss fails the whole check.
-      If hl.Val.Value <> HighlightColorValues.Cyan Then Return False
+      If highlight.Val.Value <> HighlightColorValues.Cyan Then Return False
     Next
     Return True
   End Function
