@@ -28,8 +28,7 @@ Public Class Verifier2_1_1
         ' Joined into one pattern, so the name and text records must appear back to back.
         nameBytes.AddRange(bytes)
 
-        Dim isModified As Boolean = aclInfoBytes.Contains(nameBytes.ToArray())
-        Return isModified
+        Return aclInfoBytes.Contains(nameBytes.ToArray())
 
     End Function
 

@@ -77,12 +77,10 @@ Public Class Verifier2_4_1
         End If
         endFieldIndex = runs.IndexOf(endFieldRun)
 
-        Dim runList As IEnumerable(Of Run)
         ' Returns the runs strictly between the markers. For example, with runs begin(0),
         ' instr(1), separate(2), text(3), end(4), runs 1 to 3 are returned. The query is lazy and
         ' recomputes the indexes each time it is enumerated.
-        runList = runs.Where(Function(r) beginFieldIndex < runs.IndexOf(r) AndAlso runs.IndexOf(r) < endFieldIndex)
-        Return runList
+        Return runs.Where(Function(r) beginFieldIndex < runs.IndexOf(r) AndAlso runs.IndexOf(r) < endFieldIndex)
 
     End Function
 
