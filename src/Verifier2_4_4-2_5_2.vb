@@ -52,17 +52,17 @@ Public Class Verifier2_5_1
         If workParagraphs Is Nothing Then
             Return False
         End If
-        Dim workDiagram = workParagraphs.FirstOrDefault(Function(t) t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any())
+        Dim workDiagramParagraph = workParagraphs.FirstOrDefault(Function(t) t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any())
         Dim answerParagraphs = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfterText)
-        Dim answerDiagram = answerParagraphs.FirstOrDefault(Function(t) t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any())
+        Dim answerDiagramParagraph = answerParagraphs.FirstOrDefault(Function(t) t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any())
 
         'Daigramがない場合
-        If workDiagram Is Nothing Then
+        If workDiagramParagraph Is Nothing Then
             Return False
         End If
 
         'インライン図を取得
-        Dim workDiagramObj = workDiagram.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().FirstOrDefault()
+        Dim workDiagramObj = workDiagramParagraph.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().FirstOrDefault()
 
         ' A drawing with no inline element is floating in the text, which fails this task.
         If workDiagramObj.Inline Is Nothing Then
@@ -71,23 +71,23 @@ Public Class Verifier2_5_1
         End If
 
         'SmartArtartのシェイプノードを比較
-        Dim workDiagramShape = WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
-        Dim answerDiagramShape = AnswerDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
+        Dim workLayoutPart = WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
+        Dim answerLayoutPart = AnswerDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
 
-        If workDiagramShape Is Nothing Then
+        If workLayoutPart Is Nothing Then
             Return False
         End If
 
-        Dim workDiagramShapes = workDiagramShape.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree)().FirstOrDefault()
+        Dim workShapeTree = workLayoutPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree)().FirstOrDefault()
 
-        If workDiagramShapes Is Nothing Then
+        If workShapeTree Is Nothing Then
             Return False
         End If
 
-        Dim answerDiagramShapes = answerDiagramShape.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree)().FirstOrDefault()
+        Dim answerShapeTree = answerLayoutPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree)().FirstOrDefault()
 
-        Dim workShapes = workDiagramShapes.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
-        Dim answerShapes = answerDiagramShapes.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
+        Dim workShapes = workShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
+        Dim answerShapes = answerShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
 
         'Daigramの内容を検証
         Dim workShapeCount = workShapes.Count()
