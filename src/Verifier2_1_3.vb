@@ -17,17 +17,17 @@ Public Class Verifier2_1_3
         Dim workSectionProperties = (previousParagraph.Descendants(Of SectionProperties)()).FirstOrDefault()
         If (workSectionProperties Is Nothing) Then Return False
         '指定のデータで確認
-        Dim workSection2 = WorkDocument.Body.Descendants(Of SectionProperties)() _
+        Dim workNextSection = WorkDocument.Body.Descendants(Of SectionProperties)() _
                                         .Where(Function(s) (s.RsidSect.Value = workSectionProperties.RsidR.Value _
                                                                  OrElse s.RsidSect.Value = workSectionProperties.RsidSect.Value) _
                                                                  AndAlso Not s.Equals(workSectionProperties)) _
                                         .LastOrDefault()
 
-        If (workSection2 Is Nothing) Then
-            workSection2 = WorkDocument.Body.Descendants(Of SectionProperties)() _
+        If (workNextSection Is Nothing) Then
+            workNextSection = WorkDocument.Body.Descendants(Of SectionProperties)() _
                                         .LastOrDefault()
         End If
-        Dim workSectionType = (workSection2.Elements(Of SectionType)()).FirstOrDefault()
+        Dim workSectionType = (workNextSection.Elements(Of SectionType)()).FirstOrDefault()
         ' A missing SectionType passes, because WordprocessingML treats an absent type as a
         ' next-page break.
         If (Not (workSectionType) Is Nothing) Then
