@@ -347,18 +347,18 @@ Public Class Verifier2_2_3
         'ファイルの中から対象のEleemntを探す
         Dim alldrawings = document.Body.Descendants(Of Drawing)()
 
-        Dim drawingByText As Drawing = Nothing
+        Dim foundDrawing As Drawing = Nothing
         For Each currentDrawing As Drawing In alldrawings
             Dim docProperties As DW.DocProperties = currentDrawing.Descendants(Of DW.DocProperties)().FirstOrDefault
             If docProperties Is Nothing Then
                 Continue For
             End If
             If groupName.Equals(CStr(docProperties.Name)) Then
-                drawingByText = currentDrawing
+                foundDrawing = currentDrawing
                 Exit For
             End If
         Next
-        Return drawingByText
+        Return foundDrawing
     End Function
 End Class
 
