@@ -12,22 +12,22 @@ Public Class Verifier2_1_3
         Dim workParagraph = WorkDocument.GetParagraph(TargetText, True, False, True)
         If workParagraph Is Nothing Then Return False
         '次のセクションを取得
-        Dim nextParagraphIndex = WorkDocument.Body.Elements(Of Paragraph)().IndexOf(workParagraph)
-        Dim nextParagraph = WorkDocument.Body.Elements(Of Paragraph)()(nextParagraphIndex - 1)
-        Dim workSectionProperties = (nextParagraph.Descendants(Of SectionProperties)()).FirstOrDefault()
+        Dim workParagraphIndex = WorkDocument.Body.Elements(Of Paragraph)().IndexOf(workParagraph)
+        Dim previousParagraph = WorkDocument.Body.Elements(Of Paragraph)()(workParagraphIndex - 1)
+        Dim workSectionProperties = (previousParagraph.Descendants(Of SectionProperties)()).FirstOrDefault()
         If (workSectionProperties Is Nothing) Then Return False
         '指定のデータで確認
-        Dim workSection2 = WorkDocument.Body.Descendants(Of SectionProperties)() _
+        Dim workNextSection = WorkDocument.Body.Descendants(Of SectionProperties)() _
                                         .Where(Function(s) (s.RsidSect.Value = workSectionProperties.RsidR.Value _
                                                                  OrElse s.RsidSect.Value = workSectionProperties.RsidSect.Value) _
                                                                  AndAlso Not s.Equals(workSectionProperties)) _
                                         .LastOrDefault()
 
-        If (workSection2 Is Nothing) Then
-            workSection2 = WorkDocument.Body.Descendants(Of SectionProperties)() _
+        If (workNextSection Is Nothing) Then
+            workNextSection = WorkDocument.Body.Descendants(Of SectionProperties)() _
                                         .LastOrDefault()
         End If
-        Dim workSectionType = (workSection2.Elements(Of SectionType)()).FirstOrDefault()
+        Dim workSectionType = (workNextSection.Elements(Of SectionType)()).FirstOrDefault()
         ' A missing SectionType passes, because WordprocessingML treats an absent type as a
         ' next-page break.
         If (Not (workSectionType) Is Nothing) Then

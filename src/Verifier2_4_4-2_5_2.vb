@@ -9,22 +9,22 @@ Public Class Verifier2_4_4
     Protected Overrides Function VerifyInner() As Boolean
         ' Reads only section properties that are direct children of the body, which is the final
         ' section. Sections held inside paragraph properties are not checked.
-        Dim workBody = WorkDocument.Body.Elements(Of DocumentFormat.OpenXml.Wordprocessing.SectionProperties)().FirstOrDefault()
-        Dim answerBody = AnswerDocument.Body.Elements(Of DocumentFormat.OpenXml.Wordprocessing.SectionProperties)().FirstOrDefault()
+        Dim workSection = WorkDocument.Body.Elements(Of DocumentFormat.OpenXml.Wordprocessing.SectionProperties)().FirstOrDefault()
+        Dim answerSection = AnswerDocument.Body.Elements(Of DocumentFormat.OpenXml.Wordprocessing.SectionProperties)().FirstOrDefault()
 
-        If workBody Is Nothing Then
+        If workSection Is Nothing Then
             Return False
         End If
 
-        Dim wordFootnotePr = workBody.Elements(Of DocumentFormat.OpenXml.Wordprocessing.FootnoteProperties)().FirstOrDefault()
-        Dim answerFootnotePr = answerBody.Elements(Of DocumentFormat.OpenXml.Wordprocessing.FootnoteProperties)().FirstOrDefault()
+        Dim workFootnotePr = workSection.Elements(Of DocumentFormat.OpenXml.Wordprocessing.FootnoteProperties)().FirstOrDefault()
+        Dim answerFootnotePr = answerSection.Elements(Of DocumentFormat.OpenXml.Wordprocessing.FootnoteProperties)().FirstOrDefault()
 
-        If wordFootnotePr Is Nothing Then
+        If workFootnotePr Is Nothing Then
             Return False
         End If
 
         ' Only the footnote numbering format is compared. Other footnote properties are ignored.
-        If Not IsSameVal_OpenXmlSimpleType(wordFootnotePr.NumberingFormat.Val, answerFootnotePr.NumberingFormat.Val, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workFootnotePr.NumberingFormat.Val, answerFootnotePr.NumberingFormat.Val, Nothing) Then
             Return False
         End If
 
@@ -39,7 +39,7 @@ Public Class Verifier2_5_1
     Inherits AbstractWordprocessingDocumentVerifier
 
     Private Const TargetBeforeText As String = "果物などで、食物繊維やビタミンを摂取します。"
-    Private Const TargetAfeterText As String = "3つの栄養素"
+    Private Const TargetAfterText As String = "3つの栄養素"
 
     Protected Overrides Function VerifyInner() As Boolean
         'Daigramの数を検証
@@ -47,22 +47,22 @@ Public Class Verifier2_5_1
             Return False
         End If
 
-        Dim workParagraphs = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText)
+        Dim workParagraphs = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfterText)
         ' Nothing means one of the marker paragraphs was not found.
         If workParagraphs Is Nothing Then
             Return False
         End If
-        Dim workDiagram = workParagraphs.FirstOrDefault(Function(t) t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any())
-        Dim answerParagraphs = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfeterText)
-        Dim answerDiagram = answerParagraphs.FirstOrDefault(Function(t) t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any())
+        Dim workDiagramParagraph = workParagraphs.FirstOrDefault(Function(t) t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any())
+        Dim answerParagraphs = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfterText)
+        Dim answerDiagramParagraph = answerParagraphs.FirstOrDefault(Function(t) t.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().Any())
 
         'Daigramがない場合
-        If workDiagram Is Nothing Then
+        If workDiagramParagraph Is Nothing Then
             Return False
         End If
 
         'インライン図を取得
-        Dim workDiagramObj = workDiagram.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().FirstOrDefault()
+        Dim workDiagramObj = workDiagramParagraph.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)().FirstOrDefault()
 
         ' A drawing with no inline element is floating in the text, which fails this task.
         If workDiagramObj.Inline Is Nothing Then
@@ -71,23 +71,23 @@ Public Class Verifier2_5_1
         End If
 
         'SmartArtartのシェイプノードを比較
-        Dim workDiagramShape = WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
-        Dim answerDiagramShape = AnswerDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
+        Dim workLayoutPart = WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
+        Dim answerLayoutPart = AnswerDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
 
-        If workDiagramShape Is Nothing Then
+        If workLayoutPart Is Nothing Then
             Return False
         End If
 
-        Dim workDiagramShapes = workDiagramShape.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree)().FirstOrDefault()
+        Dim workShapeTree = workLayoutPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree)().FirstOrDefault()
 
-        If workDiagramShapes Is Nothing Then
+        If workShapeTree Is Nothing Then
             Return False
         End If
 
-        Dim answerDiagramShapes = answerDiagramShape.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree)().FirstOrDefault()
+        Dim answerShapeTree = answerLayoutPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree)().FirstOrDefault()
 
-        Dim workShapes = workDiagramShapes.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
-        Dim answerShapes = answerDiagramShapes.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
+        Dim workShapes = workShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
+        Dim answerShapes = answerShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
 
         'Daigramの内容を検証
         Dim workShapeCount = workShapes.Count()
