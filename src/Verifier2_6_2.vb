@@ -93,10 +93,9 @@ Public Class Verifier2_6_2
         Dim workNumberingProp2 As NumberingProperties = WorkDocument.GetParagraph(TargetParagraphTextList(1), True, False, True).ParagraphProperties.Elements(Of NumberingProperties).FirstOrDefault()
         Dim workNumberingProp3 As NumberingProperties = WorkDocument.GetParagraph(TargetParagraphTextList(2), True, False, True).ParagraphProperties.Elements(Of NumberingProperties).FirstOrDefault()
         Dim workNumberingProp4 As NumberingProperties = WorkDocument.GetParagraph(TargetParagraphTextList(3), True, False, True).ParagraphProperties.Elements(Of NumberingProperties).FirstOrDefault()
-        ' Despite the answer prefix, both values come from the work document's paragraphs
-        ' above items 1 and 3.
-        Dim answerNumberingProp1 As NumberingProperties = workAbovedParagraph1?.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
-        Dim answerNumberingProp2 As NumberingProperties = workAbovedParagraph2?.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
+        ' Both values come from the work document's paragraphs above items 1 and 3.
+        Dim workAboveNumberingProp1 As NumberingProperties = workAbovedParagraph1?.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
+        Dim workAboveNumberingProp2 As NumberingProperties = workAbovedParagraph2?.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
 
         ' Items 1 and 2 must share one numbering instance, and items 3 and 4 another.
         If Not IsSameVal_OpenXmlSimpleType(workNumberingProp1.NumberingId.Val, workNumberingProp2.NumberingId.Val, Nothing) Then
@@ -109,7 +108,7 @@ Public Class Verifier2_6_2
 
         ' The two paragraphs above the item groups must share a numbering instance of their
         ' own, or both be unnumbered.
-        If Not IsSameVal_OpenXmlSimpleType(answerNumberingProp1?.NumberingId.Val, answerNumberingProp2?.NumberingId.Val, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workAboveNumberingProp1?.NumberingId.Val, workAboveNumberingProp2?.NumberingId.Val, Nothing) Then
             Return False
         End If
 
@@ -120,11 +119,11 @@ Public Class Verifier2_6_2
             Return False
         End If
 
-        If IsSameVal_OpenXmlSimpleType(answerNumberingProp1?.NumberingId.Val, workNumberingProp1.NumberingId.Val, Nothing) Then
+        If IsSameVal_OpenXmlSimpleType(workAboveNumberingProp1?.NumberingId.Val, workNumberingProp1.NumberingId.Val, Nothing) Then
             Return False
         End If
 
-        If IsSameVal_OpenXmlSimpleType(answerNumberingProp2?.NumberingId.Val, workNumberingProp3.NumberingId.Val, Nothing) Then
+        If IsSameVal_OpenXmlSimpleType(workAboveNumberingProp2?.NumberingId.Val, workNumberingProp3.NumberingId.Val, Nothing) Then
             Return False
         End If
 

@@ -56,10 +56,10 @@ Public Class Verifier2_6_3
         Dim workIndentation As Indentation
         Dim answerPrevPara As PreviousParagraphProperties
         Dim answerIndentation As Indentation
-        Dim workAfterParagraphList As List(Of Paragraph)
-        ' Despite its name, this list holds the paragraphs found for BeforeParagraphTextList.
-        workAfterParagraphList = GetTargetParagraphList(WorkDocument, BeforeParagraphTextList, False)
-        If workAfterParagraphList Is Nothing Then
+        Dim workBeforeParagraphList As List(Of Paragraph)
+        ' Only the work document is searched for the texts of BeforeParagraphTextList.
+        workBeforeParagraphList = GetTargetParagraphList(WorkDocument, BeforeParagraphTextList, False)
+        If workBeforeParagraphList Is Nothing Then
             Return False
         End If
 
@@ -69,10 +69,10 @@ Public Class Verifier2_6_3
 
             ' Each item's numbering instance must differ from every one of these paragraphs'
             ' instances. A shared numId would make the items continue the same list.
-            For Each workAfterParagraph In workAfterParagraphList
+            For Each workBeforeParagraph In workBeforeParagraphList
                 Dim workNumberingProp As NumberingProperties = workParagraph.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
-                Dim AfterNumberingProp As NumberingProperties = workAfterParagraph.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
-                If IsSameVal_OpenXmlSimpleType(workNumberingProp?.NumberingId.Val, AfterNumberingProp?.NumberingId.Val, Nothing) Then
+                Dim workBeforeNumberingProp As NumberingProperties = workBeforeParagraph.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
+                If IsSameVal_OpenXmlSimpleType(workNumberingProp?.NumberingId.Val, workBeforeNumberingProp?.NumberingId.Val, Nothing) Then
                     Return False
                 End If
             Next

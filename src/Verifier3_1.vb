@@ -177,28 +177,28 @@ Public Class Verifier3_1_3
 
         'Shift ＋ Enter 段落区切り前後の段落を取得する
         '1. 段落区切り後の段落を取得
-        Dim wkEndParagraph As Paragraph = WorkDocument.GetParagraph(MeanTextStart, True, False, True)
-        If (wkEndParagraph Is Nothing) Then Return False
+        Dim wkStartParagraph As Paragraph = WorkDocument.GetParagraph(MeanTextStart, True, False, True)
+        If (wkStartParagraph Is Nothing) Then Return False
 
         '2. 段落区切り前の段落を取得
-        Dim wlStartParagraph As Paragraph = WorkDocument.GetParagraph(MeanTextEnd, True, False, True)
-        If (wlStartParagraph Is Nothing) Then Return False
+        Dim wkEndParagraph As Paragraph = WorkDocument.GetParagraph(MeanTextEnd, True, False, True)
+        If (wkEndParagraph Is Nothing) Then Return False
 
         '3. 段落区切り前後の段落の前後の段落を求める
         Dim wkParagraphs = WorkDocument.GetParagraphs()
+        Dim wkStartParagraphIdx = wkParagraphs.IndexOf(wkStartParagraph)
         Dim wkEndParagraphIdx = wkParagraphs.IndexOf(wkEndParagraph)
-        Dim wlStartParagraphIdx = wkParagraphs.IndexOf(wlStartParagraph)
         ' A section break is stored in the sectPr of a section's last paragraph. The paragraph
         ' before the start text therefore closes the preceding section, and the paragraph
         ' after the end text closes the two-column section.
-        Dim wkEndParagraphPreviousParagraph As Paragraph = wkParagraphs(wkEndParagraphIdx - 1)
-        Dim wlStartParagraphNextParagraph As Paragraph = wkParagraphs(wlStartParagraphIdx + 1)
+        Dim wkStartParagraphPreviousParagraph As Paragraph = wkParagraphs(wkStartParagraphIdx - 1)
+        Dim wkEndParagraphNextParagraph As Paragraph = wkParagraphs(wkEndParagraphIdx + 1)
 
         'ドキュメントが2段組みであることを確認する
 
         '  1. 段落区切り前の段落が2段組みか確認する
         Dim wkPreviousParagraphProperties As ParagraphProperties =
-            wkEndParagraphPreviousParagraph.ParagraphProperties
+            wkStartParagraphPreviousParagraph.ParagraphProperties
 
         If wkPreviousParagraphProperties Is Nothing Then _
             Return False
@@ -212,13 +212,13 @@ Public Class Verifier3_1_3
         ' This placeholder is replaced in both branches below before it is read.
         Dim wkColumns As Columns = New Columns
         '  段落区切り後の段落が2段組みか確認する。
-        If wlStartParagraphNextParagraph IsNot Nothing Then
+        If wkEndParagraphNextParagraph IsNot Nothing Then
 
-            Dim wlParagraphProperties As ParagraphProperties = wlStartParagraphNextParagraph.ParagraphProperties
-            If wlParagraphProperties Is Nothing Then _
+            Dim wkNextParagraphProperties As ParagraphProperties = wkEndParagraphNextParagraph.ParagraphProperties
+            If wkNextParagraphProperties Is Nothing Then _
                 Return False
 
-            Dim wkNextSectionProperties = wlParagraphProperties.SectionProperties
+            Dim wkNextSectionProperties = wkNextParagraphProperties.SectionProperties
             If wkNextSectionProperties Is Nothing Then _
                 Return False
 
@@ -237,11 +237,11 @@ Public Class Verifier3_1_3
 
             ' The else branch takes the document's own section properties, which close the
             ' body's last section.
-            Dim wlSectionProperties = WorkDocument.GetSectionProperties()
-            If wlSectionProperties Is Nothing Then _
+            Dim wkLastSectionProperties = WorkDocument.GetSectionProperties()
+            If wkLastSectionProperties Is Nothing Then _
                 Return False
 
-            wkColumns = wlSectionProperties.
+            wkColumns = wkLastSectionProperties.
                             Elements(Of Columns)().
                             FirstOrDefault()
 
