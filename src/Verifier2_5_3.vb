@@ -15,7 +15,7 @@ Public Class Verifier2_5_3
 
     Private Const TargetBeforeText As String = "すべての食品群から偏りなく摂るように心がけましょう。"
 
-    Private Const TargetAfeterText As String = "その他こころがけたいこと"
+    Private Const TargetAfterText As String = "その他こころがけたいこと"
 
     Private Const targetSmartArtInnerText As String = "内臓の働きをよくする"
 
@@ -30,14 +30,14 @@ Public Class Verifier2_5_3
             Return False
         End If
 
-        Dim wtargets = Me.GetTargetParagraphList(Me.WorkDocument, TargetBeforeText, TargetAfeterText)
+        Dim wtargets = Me.GetTargetParagraphList(Me.WorkDocument, TargetBeforeText, TargetAfterText)
         If wtargets Is Nothing Then
             Return False
         End If
         ' Only the first paragraph in the range that holds a drawing is used.
         Dim workTarget = wtargets.FirstOrDefault(Function(t) t.Descendants(Of Wordprocessing.Drawing)().Count() <> 0)
 
-        Dim atargets = Me.GetTargetParagraphList(Me.AnswerDocument, TargetBeforeText, TargetAfeterText)
+        Dim atargets = Me.GetTargetParagraphList(Me.AnswerDocument, TargetBeforeText, TargetAfterText)
         Dim answerTarget = atargets.FirstOrDefault(Function(t) t.Descendants(Of Wordprocessing.Drawing)().Count() <> 0)
 
         If workTarget Is Nothing Then
@@ -111,13 +111,13 @@ Public Class Verifier2_5_3
     ''' Runs the same shape checks as VerifyInner, without comparing the number of layout parts.
     ''' </summary>
     Protected Overloads Overrides Function VerifyRealInner() As Boolean
-        Dim wtargets = Me.GetTargetParagraphList(Me.WorkDocument, TargetBeforeText, TargetAfeterText)
+        Dim wtargets = Me.GetTargetParagraphList(Me.WorkDocument, TargetBeforeText, TargetAfterText)
         If wtargets Is Nothing Then
             Return False
         End If
         Dim workTarget = wtargets.FirstOrDefault(Function(t) t.Descendants(Of Wordprocessing.Drawing)().Count() <> 0)
 
-        Dim atargets = Me.GetTargetParagraphList(Me.AnswerDocument, TargetBeforeText, TargetAfeterText)
+        Dim atargets = Me.GetTargetParagraphList(Me.AnswerDocument, TargetBeforeText, TargetAfterText)
         Dim answerTarget = atargets.FirstOrDefault(Function(t) t.Descendants(Of Wordprocessing.Drawing)().Count() <> 0)
 
         If workTarget Is Nothing Then

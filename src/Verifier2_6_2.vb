@@ -71,20 +71,20 @@ Public Class Verifier2_6_2
         ' IndexOf gives -1 when the item is absent and 0 when it is the first paragraph.
         ' Either way the index below is out of range, ElementAtOrDefault yields Nothing, and
         ' IsSameParagraphLevel treats Nothing as unnumbered.
-        Dim workAbovedParagraph1 As Paragraph = WorkDocument.GetParagraphs().ElementAtOrDefault(workTargetParagraphIndex1 - 1)
-        Dim answerAbovedParagraph1 As Paragraph = AnswerDocument.GetParagraphs().ElementAtOrDefault(answerTargetParagraphIndex1 - 1)
+        Dim workAboveParagraph1 As Paragraph = WorkDocument.GetParagraphs().ElementAtOrDefault(workTargetParagraphIndex1 - 1)
+        Dim answerAboveParagraph1 As Paragraph = AnswerDocument.GetParagraphs().ElementAtOrDefault(answerTargetParagraphIndex1 - 1)
         ' The paragraph directly above the first item must carry the same numbering level as
         ' in the answer.
-        If Not IsSameParagraphLevel(workAbovedParagraph1, answerAbovedParagraph1) Then
+        If Not IsSameParagraphLevel(workAboveParagraph1, answerAboveParagraph1) Then
             Return False
         End If
 
         '「ろくろ挽き」と「手びねり」の段落の先頭番号が間違っていること
         Dim workTargetParagraphIndex2 As Integer = WorkDocument.GetParagraphs().IndexOf(WorkDocument.GetParagraph(TargetParagraphTextList(2), True, False, True))
         Dim answerTargetParagraphIndex2 As Integer = AnswerDocument.GetParagraphs().IndexOf(AnswerDocument.GetParagraph(TargetParagraphTextList(2), True, False, True))
-        Dim workAbovedParagraph2 As Paragraph = WorkDocument.GetParagraphs().ElementAtOrDefault(workTargetParagraphIndex2 - 1)
-        Dim answerAbovedParagraph2 As Paragraph = AnswerDocument.GetParagraphs().ElementAtOrDefault(answerTargetParagraphIndex2 - 1)
-        If Not IsSameParagraphLevel(workAbovedParagraph2, answerAbovedParagraph2) Then
+        Dim workAboveParagraph2 As Paragraph = WorkDocument.GetParagraphs().ElementAtOrDefault(workTargetParagraphIndex2 - 1)
+        Dim answerAboveParagraph2 As Paragraph = AnswerDocument.GetParagraphs().ElementAtOrDefault(answerTargetParagraphIndex2 - 1)
+        If Not IsSameParagraphLevel(workAboveParagraph2, answerAboveParagraph2) Then
             Return False
         End If
 
@@ -94,8 +94,8 @@ Public Class Verifier2_6_2
         Dim workNumberingProp3 As NumberingProperties = WorkDocument.GetParagraph(TargetParagraphTextList(2), True, False, True).ParagraphProperties.Elements(Of NumberingProperties).FirstOrDefault()
         Dim workNumberingProp4 As NumberingProperties = WorkDocument.GetParagraph(TargetParagraphTextList(3), True, False, True).ParagraphProperties.Elements(Of NumberingProperties).FirstOrDefault()
         ' Both values come from the work document's paragraphs above items 1 and 3.
-        Dim workAboveNumberingProp1 As NumberingProperties = workAbovedParagraph1?.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
-        Dim workAboveNumberingProp2 As NumberingProperties = workAbovedParagraph2?.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
+        Dim workAboveNumberingProp1 As NumberingProperties = workAboveParagraph1?.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
+        Dim workAboveNumberingProp2 As NumberingProperties = workAboveParagraph2?.ParagraphProperties?.Elements(Of NumberingProperties).FirstOrDefault()
 
         ' Items 1 and 2 must share one numbering instance, and items 3 and 4 another.
         If Not IsSameVal_OpenXmlSimpleType(workNumberingProp1.NumberingId.Val, workNumberingProp2.NumberingId.Val, Nothing) Then

@@ -53,15 +53,15 @@ Public Class Verifier2_6_4
 
                 ' Only the first paragraph in each cell is compared.
                 Dim workCellParagraph As OpenXml.Wordprocessing.Paragraph = workCell.Descendants(Of OpenXml.Wordprocessing.Paragraph)().FirstOrDefault
-                Dim answerCelllParagraph As OpenXml.Wordprocessing.Paragraph = answerCell.Descendants(Of OpenXml.Wordprocessing.Paragraph)().FirstOrDefault
+                Dim answerCellParagraph As OpenXml.Wordprocessing.Paragraph = answerCell.Descendants(Of OpenXml.Wordprocessing.Paragraph)().FirstOrDefault
 
                 Dim workParagraphAlignment = workCellParagraph.ParagraphProperties?.Justification
-                Dim answerParagraphAlignment = answerCelllParagraph.ParagraphProperties?.Justification
+                Dim answerParagraphAlignment = answerCellParagraph.ParagraphProperties?.Justification
                 ' Justification set on one side only counts as a mismatch.
                 If (workParagraphAlignment Is Nothing) Xor (answerParagraphAlignment Is Nothing) Then Return False
                 ' When neither side sets justification, both use the default, so the cell passes.
                 If workParagraphAlignment Is Nothing AndAlso answerParagraphAlignment Is Nothing Then Continue For
-                If Not IsSameVal_OpenXmlSimpleType(workCellParagraph.ParagraphProperties.Justification.Val, answerCelllParagraph.ParagraphProperties.Justification.Val) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(workCellParagraph.ParagraphProperties.Justification.Val, answerCellParagraph.ParagraphProperties.Justification.Val) Then Return False
             Next
         Next
         Return True

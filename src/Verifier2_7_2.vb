@@ -14,19 +14,19 @@ Public Class Verifier2_7_2
         ' these fails.
         Dim workProperties = GetFrameProperties(WorkDocument, MeanText)
         If workProperties Is Nothing Then Return False
-        Dim answerProperites = GetFrameProperties(AnswerDocument, MeanText)
+        Dim answerProperties = GetFrameProperties(AnswerDocument, MeanText)
 
         ' Lines is the number of lines the drop cap spans, and it must equal the model answer's
         ' value.
-        If Not IsSameVal_OpenXmlSimpleType(Of OpenXml.Int32Value)(workProperties.Lines, answerProperites.Lines) Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(Of OpenXml.Int32Value)(workProperties.Lines, answerProperties.Lines) Then Return False
 
         ' The drop cap placement value must match.
-        If Not IsSameVal_OpenXmlSimpleType(Of OpenXml.EnumValue(Of OpenXml.Wordprocessing.DropCapLocationValues))(workProperties.DropCap, answerProperites.DropCap) Then Return False
+        If Not IsSameVal_OpenXmlSimpleType(Of OpenXml.EnumValue(Of OpenXml.Wordprocessing.DropCapLocationValues))(workProperties.DropCap, answerProperties.DropCap) Then Return False
 
         ' The distance from text is compared only when the learner set one. If it is absent, the
         ' check passes.
         If workProperties.HorizontalSpace IsNot Nothing Then
-            If Not IsSameVal_OpenXmlSimpleType(Of OpenXml.StringValue)(workProperties.HorizontalSpace, answerProperites.HorizontalSpace) Then Return False
+            If Not IsSameVal_OpenXmlSimpleType(Of OpenXml.StringValue)(workProperties.HorizontalSpace, answerProperties.HorizontalSpace) Then Return False
         End If
 
         Return True

@@ -8,12 +8,12 @@ Imports Zalrovan.Mos.Mos2016.Core
 Public Class Verifier2_7_3
     Inherits AbstractWordprocessingDocumentVerifier
     Private Const TargetBeforeText As String = "おおまかには以下の条件を満たすとよいでしょう。"
-    Private Const TargetAfeterText As String = "ワインの飲み頃"
+    Private Const TargetAfterText As String = "ワインの飲み頃"
 
     Protected Overrides Function VerifyInner() As Boolean
-        Dim workTargetParagraphList = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText)
+        Dim workTargetParagraphList = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfterText)
         If workTargetParagraphList Is Nothing Then Return False
-        Dim answerTargetParagraphList = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfeterText)
+        Dim answerTargetParagraphList = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfterText)
 
         ' Paragraphs are paired by position, taking the count from the learner's range; a
         ' paragraph past the end of the answer's range fails.
@@ -47,11 +47,11 @@ Public Class Verifier2_7_3
 
         Dim targetAfterParagraph = document.GetParagraph(afterText, True, True, True)
         If targetAfterParagraph Is Nothing Then Return Nothing
-        Dim targetAfeterParagraphIndex = document.GetParagraphs().IndexOf(targetAfterParagraph)
+        Dim targetAfterParagraphIndex = document.GetParagraphs().IndexOf(targetAfterParagraph)
 
         ' The result is a deferred query. Each Count or indexed access re-runs it, along with an
         ' IndexOf scan per paragraph.
-        Return document.GetParagraphs().Where(Function(t) targetBeforeParagraphIndex <= document.GetParagraphs().IndexOf(t) AndAlso Not document.GetParagraphs().IndexOf(t) > targetAfeterParagraphIndex)
+        Return document.GetParagraphs().Where(Function(t) targetBeforeParagraphIndex <= document.GetParagraphs().IndexOf(t) AndAlso Not document.GetParagraphs().IndexOf(t) > targetAfterParagraphIndex)
     End Function
 
 End Class

@@ -101,16 +101,16 @@ Public Class Verifier3_1_2
         'スタイルの内容を確認
         If wkRunProperties.Underline Is Nothing Then _
              Return False
-        Dim wlUnderline As Underline = wkRunProperties.Underline
+        Dim wkUnderline As Underline = wkRunProperties.Underline
 
         ' The underline colour is compared as an exact string with "FF0000"; a theme colour
         ' alone, with no literal value, fails.
-        If wlUnderline.Color Is Nothing OrElse
-            wlUnderline.Color.Value <> "FF0000" Then _
+        If wkUnderline.Color Is Nothing OrElse
+            wkUnderline.Color.Value <> "FF0000" Then _
               Return False
 
-        If wlUnderline.Val Is Nothing OrElse
-             wlUnderline.Val.Value <> UnderlineValues.Double Then _
+        If wkUnderline.Val Is Nothing OrElse
+             wkUnderline.Val.Value <> UnderlineValues.Double Then _
                Return False
 
         ' Any Italic element fails, whatever its value.
@@ -387,10 +387,10 @@ Public Class Verifier3_1_5
             Return False
 
         Dim wkTable = WorkDocument.GetTables().FirstOrDefault()
-        Dim wkAsnwerTable = AnswerDocument.GetTables().FirstOrDefault()
+        Dim wkAnswerTable = AnswerDocument.GetTables().FirstOrDefault()
 
         Dim wkTableGrid = wkTable.Elements(Of TableGrid)().FirstOrDefault()
-        Dim wkAnswerTableGrid = wkAsnwerTable.Elements(Of TableGrid)().FirstOrDefault()
+        Dim wkAnswerTableGrid = wkAnswerTable.Elements(Of TableGrid)().FirstOrDefault()
 
         ' Column counts are compared first so the indexed loop stays within both grids.
         If wkTableGrid.Elements(Of GridColumn)().Count <>
