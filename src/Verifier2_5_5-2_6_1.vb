@@ -119,8 +119,8 @@ Public Class Verifier2_5_6
     End Function
 
     Private Function GetParagraphByBookmarkName(ByVal document As WordprocessingDocument, ByVal bookmarkName As String) As Paragraph
-        Dim tg As IEnumerable(Of Paragraph) = document.GetParagraphs
-        Return tg.FirstOrDefault(Function(t) t.Elements(Of BookmarkStart)().Where(Function(i) i.Name.Value.ToString = bookmarkName).Count <> 0)
+        Dim paragraphs As IEnumerable(Of Paragraph) = document.GetParagraphs
+        Return paragraphs.FirstOrDefault(Function(t) t.Elements(Of BookmarkStart)().Where(Function(bookmark) bookmark.Name.Value.ToString = bookmarkName).Count <> 0)
     End Function
 End Class
 

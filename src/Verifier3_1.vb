@@ -21,14 +21,14 @@ Public Class Verifier3_1_1
            .Count <> 1 Then _
                Return False
 
-        Dim wkDp = WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
-        Dim ansDp = AnswerDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
+        Dim wkLayoutPart = WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
+        Dim ansLayoutPart = AnswerDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
 
-        If wkDp Is Nothing Then Return False
+        If wkLayoutPart Is Nothing Then Return False
 
-        Dim wkShapeTree = wkDp.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree).FirstOrDefault()
+        Dim wkShapeTree = wkLayoutPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree).FirstOrDefault()
         If wkShapeTree Is Nothing Then Return False
-        Dim ansShapeTree = ansDp.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree).FirstOrDefault()
+        Dim ansShapeTree = ansLayoutPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree).FirstOrDefault()
 
         Dim wkShapes = wkShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
         Dim ansShapes = ansShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
@@ -493,24 +493,24 @@ Public Class Verifier3_1_6
             Return False
 
         '下線色は「緑、アクセント6、黒＋基本色25％」
-        Dim color1 As Color = workRunPros.Elements(Of Color)().FirstOrDefault()
+        Dim workColor As Color = workRunPros.Elements(Of Color)().FirstOrDefault()
 
-        Dim color2 As Color = answerRunPros.Elements(Of Color)().FirstOrDefault()
+        Dim answerColor As Color = answerRunPros.Elements(Of Color)().FirstOrDefault()
 
-        If (color1 Is Nothing) Xor (color2 Is Nothing) Then _
+        If (workColor Is Nothing) Xor (answerColor Is Nothing) Then _
             Return False
 
         ' The empty branch lets runs without a colour on both sides pass.
-        If (color1 Is Nothing) AndAlso (color2 Is Nothing) Then
+        If (workColor Is Nothing) AndAlso (answerColor Is Nothing) Then
         Else
             ' Theme colour, tint and literal value must all match the answer.
-            If Not IsSameVal_OpenXmlSimpleType(color1.ThemeColor, color2.ThemeColor) Then _
+            If Not IsSameVal_OpenXmlSimpleType(workColor.ThemeColor, answerColor.ThemeColor) Then _
                 Return False
 
-            If Not IsSameVal_OpenXmlSimpleType(color1.ThemeTint, color2.ThemeTint) Then _
+            If Not IsSameVal_OpenXmlSimpleType(workColor.ThemeTint, answerColor.ThemeTint) Then _
                 Return False
 
-            If Not IsSameVal_OpenXmlSimpleType(color1.Val, color2.Val) Then _
+            If Not IsSameVal_OpenXmlSimpleType(workColor.Val, answerColor.Val) Then _
                Return False
         End If
 
