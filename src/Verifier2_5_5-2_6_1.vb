@@ -162,7 +162,7 @@ Public Class Verifier2_6_1
 
         '置換対象が見つからない
         'ここでは、置換する前の文書での置換対象データが必要(変わっていると面倒)
-        Dim targetRun As Run = paragraph.Elements(Of Run)().FirstOrDefault(Function(t) CType(t.Descendants(Of Text)().FirstOrDefault, Text)?.Text = TargetText)
+        Dim targetRun As Run = paragraph.Elements(Of Run)().FirstOrDefault(Function(t) t.Descendants(Of Text)().FirstOrDefault?.Text = TargetText)
         If targetRun Is Nothing Then
            Return False
         End If

@@ -16,14 +16,14 @@ Public Class Verifier2_6_4
 
     Protected Overrides Function VerifyInner() As Boolean
         '文字列「刺身盛や宴会料理に使う。」が含まれる表を取得する
-        Dim workTable = CType(WorkDocument.Document.MainDocumentPart.Document, OpenXml.Wordprocessing.Document).Descendants(Of OpenXml.Wordprocessing.Table)() _
+        Dim workTable = WorkDocument.Document.MainDocumentPart.Document.Descendants(Of OpenXml.Wordprocessing.Table)() _
                           .FirstOrDefault(Function(t) t.Descendants(Of OpenXml.Wordprocessing.Text)().FirstOrDefault(Function(k) k.Text.Contains(TargetText)) IsNot Nothing)
         ' If the learner's document no longer has the table, the check fails.
         If workTable Is Nothing Then Return False
 
         ' The model answer must contain the table, because its result is used below without a
         ' Nothing check.
-        Dim answerTable = CType(AnswerDocument.Document.MainDocumentPart.Document, OpenXml.Wordprocessing.Document).Descendants(Of OpenXml.Wordprocessing.Table)() _
+        Dim answerTable = AnswerDocument.Document.MainDocumentPart.Document.Descendants(Of OpenXml.Wordprocessing.Table)() _
                         .FirstOrDefault(Function(t) t.Descendants(Of OpenXml.Wordprocessing.Text)().FirstOrDefault(Function(k) k.Text.Contains(TargetText)) IsNot Nothing)
 
         Dim workRowList = workTable.Elements(Of OpenXml.Wordprocessing.TableRow)()
