@@ -188,9 +188,7 @@ Public Class Verifier2_5_4
             Return Nothing
         End If
 
-        Dim targetLevel = abstractNum.Elements(Of Level)().FirstOrDefault(Function(l) Me.IsSameVal_OpenXmlSimpleType(l.LevelIndex, numberingProperty.NumberingLevelReference.Val, Nothing))
-
-        Return targetLevel
+        Return abstractNum.Elements(Of Level)().FirstOrDefault(Function(l) Me.IsSameVal_OpenXmlSimpleType(l.LevelIndex, numberingProperty.NumberingLevelReference.Val, Nothing))
     End Function
 
 End Class
