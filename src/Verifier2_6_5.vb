@@ -77,63 +77,63 @@ Public Class Verifier2_6_5
 
 
     ''' <summary>
-    ''' Only properties that arg1 defines are compared, so formatting that arg1 leaves unset may
+    ''' Only properties that answerStyle defines are compared, so formatting that answerStyle leaves unset may
     ''' differ freely.
     ''' </summary>
-    Protected Overloads Function IsSameStyle(ByVal arg0 As Style, ByVal arg1 As Style) As Boolean
+    Protected Overloads Function IsSameStyle(ByVal workStyle As Style, ByVal answerStyle As Style) As Boolean
         ' An unlisted style always counts as matching, so custom or unrelated styles never cause a
         ' failure.
-        If Not StyleNames.Contains(arg0.StyleName.Val.Value) Then Return True
+        If Not StyleNames.Contains(workStyle.StyleName.Val.Value) Then Return True
 
-        ' The names must match exactly, because the exceptions below are keyed on arg0's name.
-        If Not arg0.StyleName.Val.Value = arg1.StyleName.Val.Value Then Return False
-        If Not IsSameVal_OpenXmlLeafElement(Of BasedOn)(arg0.BasedOn, arg1.BasedOn) Then Return False
-        If Not IsSameVal_OpenXmlLeafElement(Of UIPriority)(arg0.UIPriority, arg1.UIPriority) Then Return False
+        ' The names must match exactly, because the exceptions below are keyed on workStyle's name.
+        If Not workStyle.StyleName.Val.Value = answerStyle.StyleName.Val.Value Then Return False
+        If Not IsSameVal_OpenXmlLeafElement(Of BasedOn)(workStyle.BasedOn, answerStyle.BasedOn) Then Return False
+        If Not IsSameVal_OpenXmlLeafElement(Of UIPriority)(workStyle.UIPriority, answerStyle.UIPriority) Then Return False
 
-        ' Paragraph-level properties are checked only when arg1 has a paragraph properties
+        ' Paragraph-level properties are checked only when answerStyle has a paragraph properties
         ' element.
-        If arg1.StyleParagraphProperties IsNot Nothing Then
-            If Not IsSameVal_OpenXmlLeafElement(Of KeepNext)(arg0.StyleParagraphProperties?.KeepNext, arg1.StyleParagraphProperties.KeepNext) Then Return False
-            If Not IsSameVal_OpenXmlLeafElement(Of KeepLines)(arg0.StyleParagraphProperties?.KeepLines, arg1.StyleParagraphProperties.KeepLines) Then Return False
-            If arg1.StyleParagraphProperties.SpacingBetweenLines IsNot Nothing Then
-                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleParagraphProperties?.SpacingBetweenLines?.After, arg1.StyleParagraphProperties.SpacingBetweenLines.After) Then Return False
+        If answerStyle.StyleParagraphProperties IsNot Nothing Then
+            If Not IsSameVal_OpenXmlLeafElement(Of KeepNext)(workStyle.StyleParagraphProperties?.KeepNext, answerStyle.StyleParagraphProperties.KeepNext) Then Return False
+            If Not IsSameVal_OpenXmlLeafElement(Of KeepLines)(workStyle.StyleParagraphProperties?.KeepLines, answerStyle.StyleParagraphProperties.KeepLines) Then Return False
+            If answerStyle.StyleParagraphProperties.SpacingBetweenLines IsNot Nothing Then
+                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workStyle.StyleParagraphProperties?.SpacingBetweenLines?.After, answerStyle.StyleParagraphProperties.SpacingBetweenLines.After) Then Return False
                 ' A different space-before is tolerated for heading 1 only. Any other listed style
                 ' fails on it.
-                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleParagraphProperties?.SpacingBetweenLines?.Before, arg1.StyleParagraphProperties.SpacingBetweenLines.Before) Then
-                    If Not "heading 1".Equals(arg0.StyleName.Val.Value) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workStyle.StyleParagraphProperties?.SpacingBetweenLines?.Before, answerStyle.StyleParagraphProperties.SpacingBetweenLines.Before) Then
+                    If Not "heading 1".Equals(workStyle.StyleName.Val.Value) Then Return False
                 End If
                 ' Line and LineRule are compared separately, because the same Line value means
                 ' different spacing under different rules.
-                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleParagraphProperties?.SpacingBetweenLines?.Line, arg1.StyleParagraphProperties.SpacingBetweenLines.Line) Then Return False
-                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of LineSpacingRuleValues))(arg0.StyleParagraphProperties?.SpacingBetweenLines?.LineRule, arg1.StyleParagraphProperties.SpacingBetweenLines.LineRule) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workStyle.StyleParagraphProperties?.SpacingBetweenLines?.Line, answerStyle.StyleParagraphProperties.SpacingBetweenLines.Line) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of LineSpacingRuleValues))(workStyle.StyleParagraphProperties?.SpacingBetweenLines?.LineRule, answerStyle.StyleParagraphProperties.SpacingBetweenLines.LineRule) Then Return False
             End If
             ' The outline level is what makes a style appear in a table of contents, so it must
             ' match.
-            If Not IsSameVal_OpenXmlLeafElement(Of OutlineLevel)(arg0.StyleParagraphProperties?.OutlineLevel, arg1.StyleParagraphProperties.OutlineLevel) Then Return False
+            If Not IsSameVal_OpenXmlLeafElement(Of OutlineLevel)(workStyle.StyleParagraphProperties?.OutlineLevel, answerStyle.StyleParagraphProperties.OutlineLevel) Then Return False
         End If
-        If arg1.StyleRunProperties IsNot Nothing Then
-            If arg1.StyleRunProperties.RunFonts IsNot Nothing Then
+        If answerStyle.StyleRunProperties IsNot Nothing Then
+            If answerStyle.StyleRunProperties.RunFonts IsNot Nothing Then
                 ' Only the theme font slots are compared. Explicit font names are not checked.
-                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(arg0.StyleRunProperties?.RunFonts?.AsciiTheme, arg1.StyleRunProperties.RunFonts.AsciiTheme) Then Return False
-                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(arg0.StyleRunProperties?.RunFonts?.ComplexScriptTheme, arg1.StyleRunProperties.RunFonts.ComplexScriptTheme) Then Return False
-                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(arg0.StyleRunProperties?.RunFonts?.EastAsiaTheme, arg1.StyleRunProperties.RunFonts.EastAsiaTheme) Then Return False
-                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(arg0.StyleRunProperties?.RunFonts?.HighAnsiTheme, arg1.StyleRunProperties.RunFonts.HighAnsiTheme) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(workStyle.StyleRunProperties?.RunFonts?.AsciiTheme, answerStyle.StyleRunProperties.RunFonts.AsciiTheme) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(workStyle.StyleRunProperties?.RunFonts?.ComplexScriptTheme, answerStyle.StyleRunProperties.RunFonts.ComplexScriptTheme) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(workStyle.StyleRunProperties?.RunFonts?.EastAsiaTheme, answerStyle.StyleRunProperties.RunFonts.EastAsiaTheme) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeFontValues))(workStyle.StyleRunProperties?.RunFonts?.HighAnsiTheme, answerStyle.StyleRunProperties.RunFonts.HighAnsiTheme) Then Return False
             End If
-            If arg1.StyleRunProperties.Color IsNot Nothing Then
-                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeColorValues))(arg0.StyleRunProperties?.Color?.ThemeColor, arg1.StyleRunProperties.Color.ThemeColor) Then Return False
+            If answerStyle.StyleRunProperties.Color IsNot Nothing Then
+                If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of ThemeColorValues))(workStyle.StyleRunProperties?.Color?.ThemeColor, answerStyle.StyleRunProperties.Color.ThemeColor) Then Return False
                 ' ThemeShade and Val are compared along with ThemeColor, so the same theme colour
                 ' with a different shade fails.
-                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleRunProperties?.Color?.ThemeShade, arg1.StyleRunProperties.Color.ThemeShade) Then Return False
-                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(arg0.StyleRunProperties?.Color?.Val, arg1.StyleRunProperties.Color.Val) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workStyle.StyleRunProperties?.Color?.ThemeShade, answerStyle.StyleRunProperties.Color.ThemeShade) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workStyle.StyleRunProperties?.Color?.Val, answerStyle.StyleRunProperties.Color.Val) Then Return False
             End If
             ' A font size difference is tolerated only for heading 3 and its localized linked
             ' style.
-            If Not IsSameVal_OpenXmlLeafElement(Of FontSize)(arg0.StyleRunProperties?.FontSize, arg1.StyleRunProperties.FontSize) Then
-                If Not "heading 3".Equals(arg0.StyleName.Val.Value) AndAlso Not "見出し 3 (文字)".Equals(arg0.StyleName.Val.Value) Then Return False
+            If Not IsSameVal_OpenXmlLeafElement(Of FontSize)(workStyle.StyleRunProperties?.FontSize, answerStyle.StyleRunProperties.FontSize) Then
+                If Not "heading 3".Equals(workStyle.StyleName.Val.Value) AndAlso Not "見出し 3 (文字)".Equals(workStyle.StyleName.Val.Value) Then Return False
             End If
             ' The complex-script size has the same heading 3 exception as FontSize above.
-            If Not IsSameVal_OpenXmlLeafElement(Of FontSizeComplexScript)(arg0.StyleRunProperties?.FontSizeComplexScript, arg1.StyleRunProperties.FontSizeComplexScript) Then
-                If Not "heading 3".Equals(arg0.StyleName.Val.Value) AndAlso Not "見出し 3 (文字)".Equals(arg0.StyleName.Val.Value) Then Return False
+            If Not IsSameVal_OpenXmlLeafElement(Of FontSizeComplexScript)(workStyle.StyleRunProperties?.FontSizeComplexScript, answerStyle.StyleRunProperties.FontSizeComplexScript) Then
+                If Not "heading 3".Equals(workStyle.StyleName.Val.Value) AndAlso Not "見出し 3 (文字)".Equals(workStyle.StyleName.Val.Value) Then Return False
             End If
         End If
 
