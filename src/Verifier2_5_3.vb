@@ -81,13 +81,13 @@ Public Class Verifier2_5_3
             Dim workShape = workShapes(i)
             Dim answerShape = answerShapes(i)
 
-            Dim wScene3dCamera = workShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
-            Dim aScene3dCamera = answerShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
+            Dim wScene3d = workShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
+            Dim aScene3d = answerShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
             ' Fails when only one of the pair has a 3D scene.
-            If wScene3dCamera Is Nothing Xor aScene3dCamera Is Nothing Then
+            If wScene3d Is Nothing Xor aScene3d Is Nothing Then
                 Return False
             End If
-            If Not Me.IsSameVal_OpenXmlSimpleType(wScene3dCamera?.Camera.Preset, aScene3dCamera?.Camera.Preset, Nothing) Then
+            If Not Me.IsSameVal_OpenXmlSimpleType(wScene3d?.Camera.Preset, aScene3d?.Camera.Preset, Nothing) Then
                 Return False
             End If
 
@@ -155,12 +155,12 @@ Public Class Verifier2_5_3
             Dim workShape = workShapes(i)
             Dim answerShape = answerShapes(i)
 
-            Dim wScene3dCamera = workShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
-            Dim aScene3dCamera = answerShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
-            If wScene3dCamera Is Nothing Xor aScene3dCamera Is Nothing Then
+            Dim wScene3d = workShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
+            Dim aScene3d = answerShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
+            If wScene3d Is Nothing Xor aScene3d Is Nothing Then
                 Return False
             End If
-            If Not Me.IsSameVal_OpenXmlSimpleType(wScene3dCamera?.Camera.Preset, aScene3dCamera?.Camera.Preset, Nothing) Then
+            If Not Me.IsSameVal_OpenXmlSimpleType(wScene3d?.Camera.Preset, aScene3d?.Camera.Preset, Nothing) Then
                 Return False
             End If
 

@@ -173,7 +173,7 @@ Public Class Verifier3_1_3
 
     Protected Overrides Function VerifyInner() As Boolean
 
-        Const DefaultColumnCount As Int16 = 2
+        Const RequiredColumnCount As Int16 = 2
 
         'Shift ＋ Enter 段落区切り前後の段落を取得する
         '1. 段落区切り後の段落を取得
@@ -230,7 +230,7 @@ Public Class Verifier3_1_3
                 Return False
 
             ' Exactly two columns pass; any other count fails.
-            If wkColumns.ColumnCount Is Nothing OrElse Not DefaultColumnCount = wkColumns.ColumnCount.Value Then _
+            If wkColumns.ColumnCount Is Nothing OrElse Not RequiredColumnCount = wkColumns.ColumnCount.Value Then _
                 Return False
 
         Else
@@ -248,7 +248,7 @@ Public Class Verifier3_1_3
             If wkColumns Is Nothing Then _
                 Return False
 
-            If wkColumns.ColumnCount Is Nothing OrElse Not DefaultColumnCount = wkColumns.ColumnCount.Value Then _
+            If wkColumns.ColumnCount Is Nothing OrElse Not RequiredColumnCount = wkColumns.ColumnCount.Value Then _
                 Return False
 
 
