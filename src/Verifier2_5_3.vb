@@ -15,7 +15,7 @@ Public Class Verifier2_5_3
 
     Private Const TargetBeforeText As String = "すべての食品群から偏りなく摂るように心がけましょう。"
 
-    Private Const TargetAfeterText As String = "その他こころがけたいこと"
+    Private Const TargetAfterText As String = "その他こころがけたいこと"
 
     Private Const targetSmartArtInnerText As String = "内臓の働きをよくする"
 
@@ -30,14 +30,14 @@ Public Class Verifier2_5_3
             Return False
         End If
 
-        Dim wtargets = Me.GetTargetParagraphList(Me.WorkDocument, TargetBeforeText, TargetAfeterText)
+        Dim wtargets = Me.GetTargetParagraphList(Me.WorkDocument, TargetBeforeText, TargetAfterText)
         If wtargets Is Nothing Then
             Return False
         End If
         ' Only the first paragraph in the range that holds a drawing is used.
         Dim workTarget = wtargets.FirstOrDefault(Function(t) t.Descendants(Of Wordprocessing.Drawing)().Count() <> 0)
 
-        Dim atargets = Me.GetTargetParagraphList(Me.AnswerDocument, TargetBeforeText, TargetAfeterText)
+        Dim atargets = Me.GetTargetParagraphList(Me.AnswerDocument, TargetBeforeText, TargetAfterText)
         Dim answerTarget = atargets.FirstOrDefault(Function(t) t.Descendants(Of Wordprocessing.Drawing)().Count() <> 0)
 
         If workTarget Is Nothing Then
@@ -81,13 +81,13 @@ Public Class Verifier2_5_3
             Dim workShape = workShapes(i)
             Dim answerShape = answerShapes(i)
 
-            Dim wScene3dCamera = workShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
-            Dim aScene3dCamera = answerShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
+            Dim wScene3d = workShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
+            Dim aScene3d = answerShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
             ' Fails when only one of the pair has a 3D scene.
-            If wScene3dCamera Is Nothing Xor aScene3dCamera Is Nothing Then
+            If wScene3d Is Nothing Xor aScene3d Is Nothing Then
                 Return False
             End If
-            If Not Me.IsSameVal_OpenXmlSimpleType(wScene3dCamera?.Camera.Preset, aScene3dCamera?.Camera.Preset, Nothing) Then
+            If Not Me.IsSameVal_OpenXmlSimpleType(wScene3d?.Camera.Preset, aScene3d?.Camera.Preset, Nothing) Then
                 Return False
             End If
 
@@ -111,13 +111,13 @@ Public Class Verifier2_5_3
     ''' Runs the same shape checks as VerifyInner, without comparing the number of layout parts.
     ''' </summary>
     Protected Overloads Overrides Function VerifyRealInner() As Boolean
-        Dim wtargets = Me.GetTargetParagraphList(Me.WorkDocument, TargetBeforeText, TargetAfeterText)
+        Dim wtargets = Me.GetTargetParagraphList(Me.WorkDocument, TargetBeforeText, TargetAfterText)
         If wtargets Is Nothing Then
             Return False
         End If
         Dim workTarget = wtargets.FirstOrDefault(Function(t) t.Descendants(Of Wordprocessing.Drawing)().Count() <> 0)
 
-        Dim atargets = Me.GetTargetParagraphList(Me.AnswerDocument, TargetBeforeText, TargetAfeterText)
+        Dim atargets = Me.GetTargetParagraphList(Me.AnswerDocument, TargetBeforeText, TargetAfterText)
         Dim answerTarget = atargets.FirstOrDefault(Function(t) t.Descendants(Of Wordprocessing.Drawing)().Count() <> 0)
 
         If workTarget Is Nothing Then
@@ -155,12 +155,12 @@ Public Class Verifier2_5_3
             Dim workShape = workShapes(i)
             Dim answerShape = answerShapes(i)
 
-            Dim wScene3dCamera = workShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
-            Dim aScene3dCamera = answerShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
-            If wScene3dCamera Is Nothing Xor aScene3dCamera Is Nothing Then
+            Dim wScene3d = workShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
+            Dim aScene3d = answerShape.ShapeProperties.Elements(Of DrawingML.Scene3DType)().FirstOrDefault
+            If wScene3d Is Nothing Xor aScene3d Is Nothing Then
                 Return False
             End If
-            If Not Me.IsSameVal_OpenXmlSimpleType(wScene3dCamera?.Camera.Preset, aScene3dCamera?.Camera.Preset, Nothing) Then
+            If Not Me.IsSameVal_OpenXmlSimpleType(wScene3d?.Camera.Preset, aScene3d?.Camera.Preset, Nothing) Then
                 Return False
             End If
 

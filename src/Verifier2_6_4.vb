@@ -16,14 +16,14 @@ Public Class Verifier2_6_4
 
     Protected Overrides Function VerifyInner() As Boolean
         '文字列「刺身盛や宴会料理に使う。」が含まれる表を取得する
-        Dim workTable = CType(WorkDocument.Document.MainDocumentPart.Document, OpenXml.Wordprocessing.Document).Descendants(Of OpenXml.Wordprocessing.Table)() _
+        Dim workTable = WorkDocument.Document.MainDocumentPart.Document.Descendants(Of OpenXml.Wordprocessing.Table)() _
                           .FirstOrDefault(Function(t) t.Descendants(Of OpenXml.Wordprocessing.Text)().FirstOrDefault(Function(k) k.Text.Contains(TargetText)) IsNot Nothing)
         ' If the learner's document no longer has the table, the check fails.
         If workTable Is Nothing Then Return False
 
         ' The model answer must contain the table, because its result is used below without a
         ' Nothing check.
-        Dim answerTable = CType(AnswerDocument.Document.MainDocumentPart.Document, OpenXml.Wordprocessing.Document).Descendants(Of OpenXml.Wordprocessing.Table)() _
+        Dim answerTable = AnswerDocument.Document.MainDocumentPart.Document.Descendants(Of OpenXml.Wordprocessing.Table)() _
                         .FirstOrDefault(Function(t) t.Descendants(Of OpenXml.Wordprocessing.Text)().FirstOrDefault(Function(k) k.Text.Contains(TargetText)) IsNot Nothing)
 
         Dim workRowList = workTable.Elements(Of OpenXml.Wordprocessing.TableRow)()
@@ -53,15 +53,15 @@ Public Class Verifier2_6_4
 
                 ' Only the first paragraph in each cell is compared.
                 Dim workCellParagraph As OpenXml.Wordprocessing.Paragraph = workCell.Descendants(Of OpenXml.Wordprocessing.Paragraph)().FirstOrDefault
-                Dim answerCelllParagraph As OpenXml.Wordprocessing.Paragraph = answerCell.Descendants(Of OpenXml.Wordprocessing.Paragraph)().FirstOrDefault
+                Dim answerCellParagraph As OpenXml.Wordprocessing.Paragraph = answerCell.Descendants(Of OpenXml.Wordprocessing.Paragraph)().FirstOrDefault
 
                 Dim workParagraphAlignment = workCellParagraph.ParagraphProperties?.Justification
-                Dim answerParagraphAlignment = answerCelllParagraph.ParagraphProperties?.Justification
+                Dim answerParagraphAlignment = answerCellParagraph.ParagraphProperties?.Justification
                 ' Justification set on one side only counts as a mismatch.
                 If (workParagraphAlignment Is Nothing) Xor (answerParagraphAlignment Is Nothing) Then Return False
                 ' When neither side sets justification, both use the default, so the cell passes.
                 If workParagraphAlignment Is Nothing AndAlso answerParagraphAlignment Is Nothing Then Continue For
-                If Not IsSameVal_OpenXmlSimpleType(workCellParagraph.ParagraphProperties.Justification.Val, answerCelllParagraph.ParagraphProperties.Justification.Val) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(workCellParagraph.ParagraphProperties.Justification.Val, answerCellParagraph.ParagraphProperties.Justification.Val) Then Return False
             Next
         Next
         Return True

@@ -21,14 +21,14 @@ Public Class Verifier3_1_1
            .Count <> 1 Then _
                Return False
 
-        Dim wkDp = WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
-        Dim ansDp = AnswerDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
+        Dim wkLayoutPart = WorkDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
+        Dim ansLayoutPart = AnswerDocument.Document.MainDocumentPart.DiagramPersistLayoutParts.FirstOrDefault()
 
-        If wkDp Is Nothing Then Return False
+        If wkLayoutPart Is Nothing Then Return False
 
-        Dim wkShapeTree = wkDp.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree).FirstOrDefault()
+        Dim wkShapeTree = wkLayoutPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree).FirstOrDefault()
         If wkShapeTree Is Nothing Then Return False
-        Dim ansShapeTree = ansDp.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree).FirstOrDefault()
+        Dim ansShapeTree = ansLayoutPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree).FirstOrDefault()
 
         Dim wkShapes = wkShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
         Dim ansShapes = ansShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)()
@@ -101,16 +101,16 @@ Public Class Verifier3_1_2
         'スタイルの内容を確認
         If wkRunProperties.Underline Is Nothing Then _
              Return False
-        Dim wlUnderline As Underline = wkRunProperties.Underline
+        Dim wkUnderline As Underline = wkRunProperties.Underline
 
         ' The underline colour is compared as an exact string with "FF0000"; a theme colour
         ' alone, with no literal value, fails.
-        If wlUnderline.Color Is Nothing OrElse
-            wlUnderline.Color.Value <> "FF0000" Then _
+        If wkUnderline.Color Is Nothing OrElse
+            wkUnderline.Color.Value <> "FF0000" Then _
               Return False
 
-        If wlUnderline.Val Is Nothing OrElse
-             wlUnderline.Val.Value <> UnderlineValues.Double Then _
+        If wkUnderline.Val Is Nothing OrElse
+             wkUnderline.Val.Value <> UnderlineValues.Double Then _
                Return False
 
         ' Any Italic element fails, whatever its value.
@@ -173,32 +173,32 @@ Public Class Verifier3_1_3
 
     Protected Overrides Function VerifyInner() As Boolean
 
-        Const DefaultColumnCount As Int16 = 2
+        Const RequiredColumnCount As Int16 = 2
 
         'Shift ＋ Enter 段落区切り前後の段落を取得する
         '1. 段落区切り後の段落を取得
-        Dim wkEndParagraph As Paragraph = WorkDocument.GetParagraph(MeanTextStart, True, False, True)
-        If (wkEndParagraph Is Nothing) Then Return False
+        Dim wkStartParagraph As Paragraph = WorkDocument.GetParagraph(MeanTextStart, True, False, True)
+        If (wkStartParagraph Is Nothing) Then Return False
 
         '2. 段落区切り前の段落を取得
-        Dim wlStartParagraph As Paragraph = WorkDocument.GetParagraph(MeanTextEnd, True, False, True)
-        If (wlStartParagraph Is Nothing) Then Return False
+        Dim wkEndParagraph As Paragraph = WorkDocument.GetParagraph(MeanTextEnd, True, False, True)
+        If (wkEndParagraph Is Nothing) Then Return False
 
         '3. 段落区切り前後の段落の前後の段落を求める
         Dim wkParagraphs = WorkDocument.GetParagraphs()
+        Dim wkStartParagraphIdx = wkParagraphs.IndexOf(wkStartParagraph)
         Dim wkEndParagraphIdx = wkParagraphs.IndexOf(wkEndParagraph)
-        Dim wlStartParagraphIdx = wkParagraphs.IndexOf(wlStartParagraph)
         ' A section break is stored in the sectPr of a section's last paragraph. The paragraph
         ' before the start text therefore closes the preceding section, and the paragraph
         ' after the end text closes the two-column section.
-        Dim wkEndParagraphPreviousParagraph As Paragraph = wkParagraphs(wkEndParagraphIdx - 1)
-        Dim wlStartParagraphNextParagraph As Paragraph = wkParagraphs(wlStartParagraphIdx + 1)
+        Dim wkStartParagraphPreviousParagraph As Paragraph = wkParagraphs(wkStartParagraphIdx - 1)
+        Dim wkEndParagraphNextParagraph As Paragraph = wkParagraphs(wkEndParagraphIdx + 1)
 
         'ドキュメントが2段組みであることを確認する
 
         '  1. 段落区切り前の段落が2段組みか確認する
         Dim wkPreviousParagraphProperties As ParagraphProperties =
-            wkEndParagraphPreviousParagraph.ParagraphProperties
+            wkStartParagraphPreviousParagraph.ParagraphProperties
 
         If wkPreviousParagraphProperties Is Nothing Then _
             Return False
@@ -212,13 +212,13 @@ Public Class Verifier3_1_3
         ' This placeholder is replaced in both branches below before it is read.
         Dim wkColumns As Columns = New Columns
         '  段落区切り後の段落が2段組みか確認する。
-        If wlStartParagraphNextParagraph IsNot Nothing Then
+        If wkEndParagraphNextParagraph IsNot Nothing Then
 
-            Dim wlParagraphProperties As ParagraphProperties = wlStartParagraphNextParagraph.ParagraphProperties
-            If wlParagraphProperties Is Nothing Then _
+            Dim wkNextParagraphProperties As ParagraphProperties = wkEndParagraphNextParagraph.ParagraphProperties
+            If wkNextParagraphProperties Is Nothing Then _
                 Return False
 
-            Dim wkNextSectionProperties = wlParagraphProperties.SectionProperties
+            Dim wkNextSectionProperties = wkNextParagraphProperties.SectionProperties
             If wkNextSectionProperties Is Nothing Then _
                 Return False
 
@@ -230,25 +230,25 @@ Public Class Verifier3_1_3
                 Return False
 
             ' Exactly two columns pass; any other count fails.
-            If wkColumns.ColumnCount Is Nothing OrElse Not DefaultColumnCount = wkColumns.ColumnCount.Value Then _
+            If wkColumns.ColumnCount Is Nothing OrElse Not RequiredColumnCount = wkColumns.ColumnCount.Value Then _
                 Return False
 
         Else
 
             ' The else branch takes the document's own section properties, which close the
             ' body's last section.
-            Dim wlSectionProperties = WorkDocument.GetSectionProperties()
-            If wlSectionProperties Is Nothing Then _
+            Dim wkLastSectionProperties = WorkDocument.GetSectionProperties()
+            If wkLastSectionProperties Is Nothing Then _
                 Return False
 
-            wkColumns = wlSectionProperties.
+            wkColumns = wkLastSectionProperties.
                             Elements(Of Columns)().
                             FirstOrDefault()
 
             If wkColumns Is Nothing Then _
                 Return False
 
-            If wkColumns.ColumnCount Is Nothing OrElse Not DefaultColumnCount = wkColumns.ColumnCount.Value Then _
+            If wkColumns.ColumnCount Is Nothing OrElse Not RequiredColumnCount = wkColumns.ColumnCount.Value Then _
                 Return False
 
 
@@ -387,10 +387,10 @@ Public Class Verifier3_1_5
             Return False
 
         Dim wkTable = WorkDocument.GetTables().FirstOrDefault()
-        Dim wkAsnwerTable = AnswerDocument.GetTables().FirstOrDefault()
+        Dim wkAnswerTable = AnswerDocument.GetTables().FirstOrDefault()
 
         Dim wkTableGrid = wkTable.Elements(Of TableGrid)().FirstOrDefault()
-        Dim wkAnswerTableGrid = wkAsnwerTable.Elements(Of TableGrid)().FirstOrDefault()
+        Dim wkAnswerTableGrid = wkAnswerTable.Elements(Of TableGrid)().FirstOrDefault()
 
         ' Column counts are compared first so the indexed loop stays within both grids.
         If wkTableGrid.Elements(Of GridColumn)().Count <>
@@ -493,24 +493,24 @@ Public Class Verifier3_1_6
             Return False
 
         '下線色は「緑、アクセント6、黒＋基本色25％」
-        Dim color1 As Color = workRunPros.Elements(Of Color)().FirstOrDefault()
+        Dim workColor As Color = workRunPros.Elements(Of Color)().FirstOrDefault()
 
-        Dim color2 As Color = answerRunPros.Elements(Of Color)().FirstOrDefault()
+        Dim answerColor As Color = answerRunPros.Elements(Of Color)().FirstOrDefault()
 
-        If (color1 Is Nothing) Xor (color2 Is Nothing) Then _
+        If (workColor Is Nothing) Xor (answerColor Is Nothing) Then _
             Return False
 
         ' The empty branch lets runs without a colour on both sides pass.
-        If (color1 Is Nothing) AndAlso (color2 Is Nothing) Then
+        If (workColor Is Nothing) AndAlso (answerColor Is Nothing) Then
         Else
             ' Theme colour, tint and literal value must all match the answer.
-            If Not IsSameVal_OpenXmlSimpleType(color1.ThemeColor, color2.ThemeColor) Then _
+            If Not IsSameVal_OpenXmlSimpleType(workColor.ThemeColor, answerColor.ThemeColor) Then _
                 Return False
 
-            If Not IsSameVal_OpenXmlSimpleType(color1.ThemeTint, color2.ThemeTint) Then _
+            If Not IsSameVal_OpenXmlSimpleType(workColor.ThemeTint, answerColor.ThemeTint) Then _
                 Return False
 
-            If Not IsSameVal_OpenXmlSimpleType(color1.Val, color2.Val) Then _
+            If Not IsSameVal_OpenXmlSimpleType(workColor.Val, answerColor.Val) Then _
                Return False
         End If
 
