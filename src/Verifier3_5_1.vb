@@ -64,7 +64,7 @@ Public Class Verifier3_5_1
         Dim paragraphs = Me.WorkDocument.GetParagraphs()
         ' A diagram is recognised by its graphic data URI, and other graphics in the
         ' paragraphs are ignored.
-        Dim firstBackColorParagraph = paragraphs.Where(Function(p) p.Descendants(Of DocumentFormat.OpenXml.Drawing.GraphicData)().FirstOrDefault() IsNot Nothing AndAlso p.Descendants(Of DocumentFormat.OpenXml.Drawing.GraphicData)().FirstOrDefault().Uri.Value.Equals(GraphicDataUri)).FirstOrDefault()
+        Dim firstDiagramParagraph = paragraphs.Where(Function(p) p.Descendants(Of DocumentFormat.OpenXml.Drawing.GraphicData)().FirstOrDefault() IsNot Nothing AndAlso p.Descendants(Of DocumentFormat.OpenXml.Drawing.GraphicData)().FirstOrDefault().Uri.Value.Equals(GraphicDataUri)).FirstOrDefault()
 
         'アンカーの比較
         Dim anchor As Paragraph = Me.WorkDocument.GetParagraph(AnchorParagraphText, True, False, True)
@@ -77,13 +77,13 @@ Public Class Verifier3_5_1
         Dim afterParagraph As Paragraph = Me.WorkDocument.GetParagraph(AfterParagraphText, True, False, True)
 
         'SmartArtを含む段落のインデックス
-        Dim firstBackColorParagraphIndex As Integer = paragraphs.IndexOf(firstBackColorParagraph)
+        Dim firstDiagramParagraphIndex As Integer = paragraphs.IndexOf(firstDiagramParagraph)
         Dim beforeParagraphIndex As Integer = paragraphs.IndexOf(beforeParagraph)
         Dim afterParagraphIndex As Integer = paragraphs.IndexOf(afterParagraph)
         ' Both inequalities are strict. For example, a heading at 10, a diagram at 11 and a
         ' description at 12 pass, while a diagram at 10 or 12 fails.
-        If firstBackColorParagraphIndex <= beforeParagraphIndex OrElse _
-           afterParagraphIndex <= firstBackColorParagraphIndex Then
+        If firstDiagramParagraphIndex <= beforeParagraphIndex OrElse _
+           afterParagraphIndex <= firstDiagramParagraphIndex Then
             Return False
         End If
 

@@ -62,12 +62,12 @@ Public Class Verifier3_5_2
         End If
         '「3～4時間程度（初心者はガイドブックの所要時間の約1.5倍を目安）に目的のコースを選び、」の段落の位置と
         '「高山植物」を挿入した段落の位置が一致する
-        Dim answerWorkInsertParagraph As Paragraph = WorkDocument.GetParagraph(TargetParagraphText, True, False, True)
-        If answerWorkInsertParagraph Is Nothing Then
+        Dim workTargetParagraph As Paragraph = WorkDocument.GetParagraph(TargetParagraphText, True, False, True)
+        If workTargetParagraph Is Nothing Then
             Return False
         End If
-        Dim answerWorkInsertParagraphIndex As Integer = WorkDocument.Body.ChildElements.IndexOf(answerWorkInsertParagraph)
-        If Not (workInsertParagraphIndex = answerWorkInsertParagraphIndex) Then
+        Dim workTargetParagraphIndex As Integer = WorkDocument.Body.ChildElements.IndexOf(workTargetParagraph)
+        If Not (workInsertParagraphIndex = workTargetParagraphIndex) Then
             Return False
         End If
         Return True
@@ -93,10 +93,10 @@ Public Class Verifier3_5_2
         If (endFieldChar Is Nothing) Then
             Return Nothing
         End If
-        Dim separateFieldCharIndex = runsInParagaraph.IndexOf(endFieldChar)
-        ' Deferred query, so it is evaluated only when enumerated. separateFieldCharIndex holds
+        Dim endFieldCharIndex = runsInParagaraph.IndexOf(endFieldChar)
+        ' Deferred query, so it is evaluated only when enumerated. endFieldCharIndex holds
         ' the End run's index, and both boundary runs are excluded.
-        Dim rtn As IEnumerable(Of Run) = runsInParagaraph.Where(Function(r As Run) startFieldCharIndex < runsInParagaraph.IndexOf(r) AndAlso runsInParagaraph.IndexOf(r) < separateFieldCharIndex)
+        Dim rtn As IEnumerable(Of Run) = runsInParagaraph.Where(Function(r As Run) startFieldCharIndex < runsInParagaraph.IndexOf(r) AndAlso runsInParagaraph.IndexOf(r) < endFieldCharIndex)
         Return rtn
     End Function
 

@@ -35,13 +35,13 @@ Public Class Verifier3_5_3
         End If
 
         '図形の枠線の色
-        Dim redFill As DocumentFormat.OpenXml.Drawing.SolidFill = workDocumentDrawingOutLine.Elements(Of DocumentFormat.OpenXml.Drawing.SolidFill).FirstOrDefault
-        Dim answerRedFill As DocumentFormat.OpenXml.Drawing.SolidFill = answerDocumentDrawingOutLine.Elements(Of DocumentFormat.OpenXml.Drawing.SolidFill).FirstOrDefault
-        'redFill.RgbColorModelHexがnullではないこと
-        If redFill Is Nothing OrElse redFill.RgbColorModelHex Is Nothing Then
+        Dim workSolidFill As DocumentFormat.OpenXml.Drawing.SolidFill = workDocumentDrawingOutLine.Elements(Of DocumentFormat.OpenXml.Drawing.SolidFill).FirstOrDefault
+        Dim answerSolidFill As DocumentFormat.OpenXml.Drawing.SolidFill = answerDocumentDrawingOutLine.Elements(Of DocumentFormat.OpenXml.Drawing.SolidFill).FirstOrDefault
+        'workSolidFill.RgbColorModelHexがnullではないこと
+        If workSolidFill Is Nothing OrElse workSolidFill.RgbColorModelHex Is Nothing Then
             Return False
         End If
-        If Not IsSameVal_OpenXmlSimpleType(redFill.RgbColorModelHex.Val, answerRedFill.RgbColorModelHex.Val, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workSolidFill.RgbColorModelHex.Val, answerSolidFill.RgbColorModelHex.Val, Nothing) Then
             Return False
         End If
 
@@ -53,10 +53,10 @@ Public Class Verifier3_5_3
     ''' Drawings without DocProperties are skipped.
     ''' </summary>
     Public Function GetDrawingbyName(ByVal document As Zalrovan.Mos.Mos2016.Core.WordprocessingDocument, ByVal name As String) As Wordprocessing.Drawing
-        Dim drawingsText As IEnumerable(Of Wordprocessing.Drawing) = document.Body.Descendants(Of Wordprocessing.Drawing)
+        Dim drawings As IEnumerable(Of Wordprocessing.Drawing) = document.Body.Descendants(Of Wordprocessing.Drawing)
 
         Dim rtnDrawing As Wordprocessing.Drawing = Nothing
-        For Each item In drawingsText
+        For Each item In drawings
             Dim docProperty As DocProperties = item.Descendants(Of DocProperties).FirstOrDefault
             If docProperty Is Nothing Then
                 Continue For

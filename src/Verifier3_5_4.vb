@@ -23,8 +23,8 @@ Public Class Verifier3_5_4
     End Property
 
     Protected Overrides Function VerifyInner() As Boolean
-        Dim customizeWorkDocument As Boolean = GetSpellingAndGrammar(WorkDocument)
-        Dim customizeAnswerDocument As Boolean = GetSpellingAndGrammar(AnswerDocument)
+        Dim customizeWorkDocument As Boolean = HasVisiblePrintPreviewAndPrint(WorkDocument)
+        Dim customizeAnswerDocument As Boolean = HasVisiblePrintPreviewAndPrint(AnswerDocument)
         ' Both False also counts as a match, e.g. when neither document has the customization
         ' part.
         If Not customizeWorkDocument = customizeAnswerDocument Then
@@ -75,7 +75,7 @@ Public Class Verifier3_5_4
     ''' </summary>
     ''' <param name="document"></param>
     ''' <returns></returns>
-    Private Function GetSpellingAndGrammar(ByVal document As Zalrovan.Mos.Mos2016.Core.WordprocessingDocument) As Boolean
+    Private Function HasVisiblePrintPreviewAndPrint(ByVal document As Zalrovan.Mos.Mos2016.Core.WordprocessingDocument) As Boolean
         'WordprocessingDocument.QuickAccessToolbarCustomizationsPartを利用する
         Dim part As QuickAccessToolbarCustomizationsPart = document.Document.QuickAccessToolbarCustomizationsPart
         If part Is Nothing Then
@@ -94,17 +94,17 @@ Public Class Verifier3_5_4
         If qat Is Nothing Then
             Return False
         End If
-        Dim dsqatc As DocumentSpecificQuickAccessToolbarControls = qat.DocumentSpecificQuickAccessToolbarControls
-        If dsqatc Is Nothing Then
+        Dim documentControls As DocumentSpecificQuickAccessToolbarControls = qat.DocumentSpecificQuickAccessToolbarControls
+        If documentControls Is Nothing Then
             Return False
         End If
         'スペルチェックと文章校正の要素は ""mso:PrintPreviewAndPrint""であることで検索する
         'スペルチェックと文章校正の要素(QuickAccessToolbarControlClone)が存在するか
-        Dim qatc As QuickAccessToolbarControlClone = dsqatc.Descendants(Of QuickAccessToolbarControlClone)().Where(Function(c As QuickAccessToolbarControlClone) CStr(c.IdQ) = "mso:PrintPreviewAndPrint").FirstOrDefault
-        If qatc Is Nothing Then
+        Dim printPreviewControl As QuickAccessToolbarControlClone = documentControls.Descendants(Of QuickAccessToolbarControlClone)().Where(Function(c As QuickAccessToolbarControlClone) CStr(c.IdQ) = "mso:PrintPreviewAndPrint").FirstOrDefault
+        If printPreviewControl Is Nothing Then
             Return False
         End If
         '表示が可能か
-        Return qatc.Visible.Value
+        Return printPreviewControl.Visible.Value
     End Function
 End Class

@@ -37,13 +37,13 @@ Public Class Verifier3_5_7
 
     Protected Overrides Function VerifyInner() As Boolean
         ' The work document fails outright when no shape qualifies.
-        Dim workStar10Drawing As DocumentFormat.OpenXml.Wordprocessing.Drawing = GetStar10Drawing(WorkDocument)
-        If workStar10Drawing Is Nothing Then Return False
-        Dim answerStar10Drawing As DocumentFormat.OpenXml.Wordprocessing.Drawing = GetStar10Drawing(AnswerDocument)
+        Dim workEllipseDrawing As DocumentFormat.OpenXml.Wordprocessing.Drawing = GetEllipseDrawing(WorkDocument)
+        If workEllipseDrawing Is Nothing Then Return False
+        Dim answerEllipseDrawing As DocumentFormat.OpenXml.Wordprocessing.Drawing = GetEllipseDrawing(AnswerDocument)
 
-        Dim workAnchor As Anchor = workStar10Drawing.Descendants(Of Anchor)().FirstOrDefault()
+        Dim workAnchor As Anchor = workEllipseDrawing.Descendants(Of Anchor)().FirstOrDefault()
         If workAnchor Is Nothing Then Return False
-        Dim answerAnchor As Anchor = answerStar10Drawing.Descendants(Of Anchor)().FirstOrDefault()
+        Dim answerAnchor As Anchor = answerEllipseDrawing.Descendants(Of Anchor)().FirstOrDefault()
 
         ' Both shapes must have WrapNone, or neither may; having it on only one side fails.
         Dim workWrapnone As WrapNone = workAnchor.Elements(Of WrapNone)().FirstOrDefault()
@@ -73,10 +73,10 @@ Public Class Verifier3_5_7
 
         ' The position is tested against this fixed region rather than the answer's own offsets,
         ' so small drags still pass.
-        Dim answerCoordinateList As List(Of System.Drawing.Point) = CoordinateList
+        Dim regionCoordinateList As List(Of System.Drawing.Point) = CoordinateList
 
         ' 座標が正しくない場合
-        If Not IsInsideGeometry(workPoint, answerCoordinateList) Then Return False
+        If Not IsInsideGeometry(workPoint, regionCoordinateList) Then Return False
 
 
         ' Unlike position, width and height must equal the answer's exactly.
@@ -86,9 +86,9 @@ Public Class Verifier3_5_7
         If Not IsSameVal_OpenXmlSimpleType(workExtent.Cy, answerExtent.Cy, Nothing) Then Return False
 
         ' The graphic is chosen by its exact whole text, so added spaces or other characters fail.
-        Dim workGraphic As Graphic = workStar10Drawing.Descendants(Of Graphic)().FirstOrDefault(Function(t) t.InnerText.Equals(TargetMeanText))
+        Dim workGraphic As Graphic = workEllipseDrawing.Descendants(Of Graphic)().FirstOrDefault(Function(t) t.InnerText.Equals(TargetMeanText))
         If workGraphic Is Nothing Then Return False
-        Dim answerGraphic As Graphic = answerStar10Drawing.Descendants(Of Graphic)().FirstOrDefault(Function(t) t.InnerText.Equals(TargetMeanText))
+        Dim answerGraphic As Graphic = answerEllipseDrawing.Descendants(Of Graphic)().FirstOrDefault(Function(t) t.InnerText.Equals(TargetMeanText))
 
         If Not workGraphic.InnerText.Equals(answerGraphic.InnerText) Then Return False
 
@@ -99,7 +99,7 @@ Public Class Verifier3_5_7
     ''' Returns the first drawing in body order that has an ellipse preset geometry, or Nothing.
     ''' Drawings in headers and footers are not searched.
     ''' </summary>
-    Private Function GetStar10Drawing(ByVal document As Mos2016.Core.WordprocessingDocument) As DocumentFormat.OpenXml.Wordprocessing.Drawing
+    Private Function GetEllipseDrawing(ByVal document As Mos2016.Core.WordprocessingDocument) As DocumentFormat.OpenXml.Wordprocessing.Drawing
         For Each drawing As DocumentFormat.OpenXml.Wordprocessing.Drawing In document.Body.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.Drawing)()
             Dim presetGeometry As PresetGeometry = drawing.Descendants(Of PresetGeometry)().Where(Function(p) p.Preset.Value = ShapeTypeValues.Ellipse).FirstOrDefault()
 

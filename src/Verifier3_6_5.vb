@@ -43,12 +43,12 @@ Public Class Verifier3_6_5
             Return False
         End If
 
-        Dim workBody As String =
+        Dim workText As String =
             target.Text
 
         ' Only the first Text element is tested, and only its start. Text after the sentence still
         ' passes, but a sentence split across runs fails.
-        If Not workBody.StartsWith(MeanText) Then
+        If Not workText.StartsWith(MeanText) Then
             Return False
         End If
         Return True
