@@ -61,11 +61,11 @@ Public Class Verifier3_2_3
         Dim workIndex = workRuns.IndexOf(workRun)
         Dim answerIndex = answerRuns.IndexOf(answerRun)
         If workRuns.ElementAtOrDefault(workIndex + 1) Is Nothing Then Return False
-        Dim workfootNoteRef = workRuns.ElementAtOrDefault(workIndex + 1)
-        Dim workFootnoteReference = workfootNoteRef.Elements(Of FootnoteReference).FirstOrDefault
+        Dim workNextRun = workRuns.ElementAtOrDefault(workIndex + 1)
+        Dim workFootnoteReference = workNextRun.Elements(Of FootnoteReference).FirstOrDefault
         If workFootnoteReference Is Nothing Then Return False
-        Dim answerfootNoteRef = answerRuns.ElementAtOrDefault(answerIndex + 1)
-        Dim answerfootNoteReference = answerfootNoteRef.Elements(Of FootnoteReference).FirstOrDefault
+        Dim answerNextRun = answerRuns.ElementAtOrDefault(answerIndex + 1)
+        Dim answerfootNoteReference = answerNextRun.Elements(Of FootnoteReference).FirstOrDefault
         ' CInt throws OverflowException for a reference id outside the Int32 range.
         Dim workFootnote = GetFootnote(WorkDocument, CInt(workFootnoteReference.Id.Value))
         Dim answerFootnote = GetFootnote(AnswerDocument, CInt(answerfootNoteReference.Id.Value))

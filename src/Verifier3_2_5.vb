@@ -130,14 +130,14 @@ Public Class Verifier3_2_5
         End If
 
         '段落の配置の存在有無
-        Dim workParagraphertical = workParagraphProperties.Justification
-        Dim answerParagraphertical = answerParagraphProperties.Justification
-        If (workParagraphertical Is Nothing) Xor (answerParagraphertical Is Nothing) Then Return False
+        Dim workJustification = workParagraphProperties.Justification
+        Dim answerJustification = answerParagraphProperties.Justification
+        If (workJustification Is Nothing) Xor (answerJustification Is Nothing) Then Return False
 
-        If (Not workParagraphertical Is Nothing AndAlso Not answerParagraphertical Is Nothing) Then
+        If (Not workJustification Is Nothing AndAlso Not answerJustification Is Nothing) Then
 
             '段落の配置の内容比較
-            If Not IsSameVal_OpenXmlSimpleType(workParagraphertical.Val, answerParagraphertical.Val) Then Return False
+            If Not IsSameVal_OpenXmlSimpleType(workJustification.Val, answerJustification.Val) Then Return False
 
         End If
 

@@ -106,13 +106,13 @@ Public Class Verifier3_3_1
         '段落の配置設定
         Dim workTableRow = workTable.Elements(Of TableRow).FirstOrDefault()
         Dim answerTableRow = answerTable.Elements(Of TableRow).FirstOrDefault
-        Dim workTableRowProoperties = workTableRow.TableRowProperties?.Elements(Of TableJustification).FirstOrDefault()
-        Dim answerTableRowProoperties = answerTableRow.TableRowProperties?.Elements(Of TableJustification).FirstOrDefault
-        If (workTableRowProoperties Is Nothing) Xor (answerTableRowProoperties Is Nothing) Then Return False
+        Dim workRowJustification = workTableRow.TableRowProperties?.Elements(Of TableJustification).FirstOrDefault()
+        Dim answerRowJustification = answerTableRow.TableRowProperties?.Elements(Of TableJustification).FirstOrDefault
+        If (workRowJustification Is Nothing) Xor (answerRowJustification Is Nothing) Then Return False
         ' Row-level alignment missing on both sides counts as equal.
-        If (workTableRowProoperties Is Nothing) AndAlso (answerTableRowProoperties Is Nothing) Then
+        If (workRowJustification Is Nothing) AndAlso (answerRowJustification Is Nothing) Then
         Else
-            If Not IsSameVal_OpenXmlSimpleType(workTableRowProoperties.Val, answerTableRowProoperties.Val) Then Return False
+            If Not IsSameVal_OpenXmlSimpleType(workRowJustification.Val, answerRowJustification.Val) Then Return False
         End If
 
         '段落の配置と Italic ビットの確認
