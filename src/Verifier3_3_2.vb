@@ -19,49 +19,49 @@ Public Class Verifier3_3_2
 		' Rows and cells are paired by position, so differing counts fail before any indexing.
 		If TargetTableisRow.Count <> AnswerTableisRow.Count Then Return False
 		For idx As Integer = 0 To TargetTableisRow.Count - 1
-			Dim TrgTR As TableRow = TargetTableisRow(idx)
-			Dim AnsTR As TableRow = AnswerTableisRow(idx)
-			Dim TargetTableisCell As IEnumerable(Of TableCell) = TrgTR.Elements(Of TableCell)()
-			Dim AnswerTableisCell As IEnumerable(Of TableCell) = AnsTR.Elements(Of TableCell)()
+			Dim TargetRow As TableRow = TargetTableisRow(idx)
+			Dim AnswerRow As TableRow = AnswerTableisRow(idx)
+			Dim TargetTableisCell As IEnumerable(Of TableCell) = TargetRow.Elements(Of TableCell)()
+			Dim AnswerTableisCell As IEnumerable(Of TableCell) = AnswerRow.Elements(Of TableCell)()
 			If TargetTableisCell.Count <> AnswerTableisCell.Count Then Return False
 			For cidx As Integer = 0 To TargetTableisCell.Count - 1
-				Dim TrgTC As TableCell = TargetTableisCell(cidx)
-				Dim AnsTC As TableCell = AnswerTableisCell(cidx)
+				Dim TargetCell As TableCell = TargetTableisCell(cidx)
+				Dim AnswerCell As TableCell = AnswerTableisCell(cidx)
 				' Fails when only one cell has properties; when neither does, the cell counts
 				' as matching and its alignment and text are not compared.
-				If (TrgTC.TableCellProperties Is Nothing) Xor (AnsTC.TableCellProperties Is Nothing) Then
+				If (TargetCell.TableCellProperties Is Nothing) Xor (AnswerCell.TableCellProperties Is Nothing) Then
 					Return False
-				ElseIf TrgTC.TableCellProperties Is Nothing And AnsTC.TableCellProperties Is Nothing Then
+				ElseIf TargetCell.TableCellProperties Is Nothing And AnswerCell.TableCellProperties Is Nothing Then
 					'どちらの書式も有りえない場合
 					Continue For
 				End If
 
 				' The grid span, which records a horizontal merge, must be absent in both
 				' cells or equal in both.
-				If (TrgTC.TableCellProperties.GridSpan Is Nothing) Xor (AnsTC.TableCellProperties.GridSpan Is Nothing) Then
+				If (TargetCell.TableCellProperties.GridSpan Is Nothing) Xor (AnswerCell.TableCellProperties.GridSpan Is Nothing) Then
 					Return False
-				ElseIf TrgTC.TableCellProperties.GridSpan Is Nothing And AnsTC.TableCellProperties.GridSpan Is Nothing Then
+				ElseIf TargetCell.TableCellProperties.GridSpan Is Nothing And AnswerCell.TableCellProperties.GridSpan Is Nothing Then
 					'どちらの書式もセル結合は存在よい
 				Else
-					If Not Me.IsSameVal_OpenXmlSimpleType(Of Int32Value)(CType(TrgTC.TableCellProperties.GridSpan, DocumentFormat.OpenXml.Wordprocessing.DecimalNumberType).Val, CType(AnsTC.TableCellProperties.GridSpan, DocumentFormat.OpenXml.Wordprocessing.DecimalNumberType).Val, Nothing) Then
+					If Not Me.IsSameVal_OpenXmlSimpleType(Of Int32Value)(CType(TargetCell.TableCellProperties.GridSpan, DocumentFormat.OpenXml.Wordprocessing.DecimalNumberType).Val, CType(AnswerCell.TableCellProperties.GridSpan, DocumentFormat.OpenXml.Wordprocessing.DecimalNumberType).Val, Nothing) Then
 						Return False
 					End If
 				End If
 
-				If (TrgTC.TableCellProperties.TableCellVerticalAlignment Is Nothing) Xor (AnsTC.TableCellProperties.TableCellVerticalAlignment Is Nothing) Then
+				If (TargetCell.TableCellProperties.TableCellVerticalAlignment Is Nothing) Xor (AnswerCell.TableCellProperties.TableCellVerticalAlignment Is Nothing) Then
 					Return False
-				ElseIf TrgTC.TableCellProperties.TableCellVerticalAlignment Is Nothing And AnsTC.TableCellProperties.TableCellVerticalAlignment Is Nothing Then
+				ElseIf TargetCell.TableCellProperties.TableCellVerticalAlignment Is Nothing And AnswerCell.TableCellProperties.TableCellVerticalAlignment Is Nothing Then
 					'どちらの書式もセル結合は存在よい
 				Else
-					If Not Me.IsSameVal_OpenXmlSimpleType(Of EnumValue(Of TableVerticalAlignmentValues))(TrgTC.TableCellProperties.TableCellVerticalAlignment.Val, AnsTC.TableCellProperties.TableCellVerticalAlignment.Val, Nothing) Then
+					If Not Me.IsSameVal_OpenXmlSimpleType(Of EnumValue(Of TableVerticalAlignmentValues))(TargetCell.TableCellProperties.TableCellVerticalAlignment.Val, AnswerCell.TableCellProperties.TableCellVerticalAlignment.Val, Nothing) Then
 						Return False
 					End If
 				End If
 
 				' Only the first Justification anywhere in the cell is compared, so alignment
 				' of later paragraphs in the cell is ignored.
-				Dim TargetParaProperty As Justification = TrgTC.Descendants(Of Justification)().FirstOrDefault
-				Dim AnswerParaProperty As Justification = AnsTC.Descendants(Of Justification)().FirstOrDefault
+				Dim TargetParaProperty As Justification = TargetCell.Descendants(Of Justification)().FirstOrDefault
+				Dim AnswerParaProperty As Justification = AnswerCell.Descendants(Of Justification)().FirstOrDefault
 				If (TargetParaProperty Is Nothing) Xor (AnswerParaProperty Is Nothing) Then
 					Return False
 				ElseIf TargetParaProperty IsNot Nothing AndAlso AnswerParaProperty IsNot Nothing Then
@@ -72,7 +72,7 @@ Public Class Verifier3_3_2
 
 				' InnerText joins all runs without paragraph breaks, so the same text split
 				' differently across paragraphs in a cell still matches.
-				If Not TrgTC.InnerText.Equals(AnsTC.InnerText) Then Return False
+				If Not TargetCell.InnerText.Equals(AnswerCell.InnerText) Then Return False
 			Next
 		Next
 

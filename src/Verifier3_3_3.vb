@@ -17,11 +17,11 @@ Public Class Verifier3_3_3
 		' table is compared.
 		If TargetTableList.Count <> AnswerTableList.Count Then Return False
 
-		Dim TrgTA As Table = TargetTableList.FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(u) u.Text.Equals(TargetTableText)).Count > 0)
-		Dim AnsTA As Table = AnswerTableList.FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(u) u.Text.Equals(TargetTableText)).Count > 0)
+		Dim TargetTable As Table = TargetTableList.FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(u) u.Text.Equals(TargetTableText)).Count > 0)
+		Dim AnswerTable As Table = AnswerTableList.FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(u) u.Text.Equals(TargetTableText)).Count > 0)
 
 		' Only the row count is checked here; cell contents and formatting are not.
-		If TrgTA.Elements(Of TableRow).Count <> AnsTA.Elements(Of TableRow).Count Then Return False
+		If TargetTable.Elements(Of TableRow).Count <> AnswerTable.Elements(Of TableRow).Count Then Return False
 
 		Return True
 	End Function

@@ -18,17 +18,17 @@ Public Class Verifier3_3_4
 		' compared further.
 		If TargetDrawPara.Count <> AnswerDrawPara.Count Then Return False
 
-		Dim TrgDP As Paragraph = TargetDrawPara(0)
-		Dim AnsDP As Paragraph = AnswerDrawPara(0)
+		Dim TargetPicturePara As Paragraph = TargetDrawPara(0)
+		Dim AnswerPicturePara As Paragraph = AnswerDrawPara(0)
 
 		' The picture's paragraph must be the last paragraph of the learner's document.
-		If TargetParaList.IndexOf(TrgDP) <> TargetParaList.IndexOf(TargetParaList.Last) Then Return False
-		If Not Me.IsSameVal_OpenXmlSimpleType(Of EnumValue(Of JustificationValues))(TrgDP.ParagraphProperties?.Justification?.Val, AnsDP.ParagraphProperties?.Justification?.Val, Nothing) Then Return False
+		If TargetParaList.IndexOf(TargetPicturePara) <> TargetParaList.IndexOf(TargetParaList.Last) Then Return False
+		If Not Me.IsSameVal_OpenXmlSimpleType(Of EnumValue(Of JustificationValues))(TargetPicturePara.ParagraphProperties?.Justification?.Val, AnswerPicturePara.ParagraphProperties?.Justification?.Val, Nothing) Then Return False
 		' Each effect only has to be present in the learner's paragraph, whatever its settings;
 		' the answer's effects are not compared.
-		If Not TrgDP.Descendants(Of DocumentFormat.OpenXml.Drawing.EffectList).Count > 0 Then Return False
-		If Not TrgDP.Descendants(Of DocumentFormat.OpenXml.Drawing.Scene3DType).Count > 0 Then Return False
-		If Not TrgDP.Descendants(Of DocumentFormat.OpenXml.Drawing.Shape3DType).Count > 0 Then Return False
+		If Not TargetPicturePara.Descendants(Of DocumentFormat.OpenXml.Drawing.EffectList).Count > 0 Then Return False
+		If Not TargetPicturePara.Descendants(Of DocumentFormat.OpenXml.Drawing.Scene3DType).Count > 0 Then Return False
+		If Not TargetPicturePara.Descendants(Of DocumentFormat.OpenXml.Drawing.Shape3DType).Count > 0 Then Return False
 
 		Return True
 	End Function
