@@ -36,19 +36,19 @@ Public Class Verifier3_5_1
         Dim answerShapeTree As DocumentFormat.OpenXml.Office.Drawing.ShapeTree = answerDiagramPersistLayoutPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree)().FirstOrDefault()
 
         ' Only direct child shapes of the tree are compared, in document order.
-        Dim shapes0 As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = workShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
-        Dim shapes1 As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = answerShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
-        Dim count0 As Integer = shapes0.Count()
-        Dim count1 As Integer = shapes1.Count()
-        If count0 <> count1 Then
+        Dim workShapes As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = workShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
+        Dim answerShapes As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = answerShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
+        Dim workCount As Integer = workShapes.Count()
+        Dim answerCount As Integer = answerShapes.Count()
+        If workCount <> answerCount Then
             Return False
         End If
 
         'SmartArt
-        For i As Integer = 0 To count1 - 1
-            Dim text0 As String = shapes0(i).InnerText
-            Dim text1 As String = shapes1(i).InnerText
-            If Not text0.Equals(text1) Then
+        For i As Integer = 0 To answerCount - 1
+            Dim workText As String = workShapes(i).InnerText
+            Dim answerText As String = answerShapes(i).InnerText
+            If Not workText.Equals(answerText) Then
                 Return False
             End If
         Next

@@ -28,8 +28,8 @@ Public Class Verifier3_6_2
             For Each sdtBlock As SdtBlock In footerPart.Footer.Descendants(Of SdtBlock)()
 
                 ' フッターの内容がコンテンツコントロール（ページ番号）であるか
-                Dim flg = Regex.IsMatch(sdtBlock.InnerText, "^\[PAGE   \\\* MERGEFORMAT\d+\]")
-                If Not flg Then Return False
+                Dim isPageNumber = Regex.IsMatch(sdtBlock.InnerText, "^\[PAGE   \\\* MERGEFORMAT\d+\]")
+                If Not isPageNumber Then Return False
 
                 ' フッターが中央揃えであるか
                 Dim justification As Justification = sdtBlock.Descendants(Of Justification)().FirstOrDefault()

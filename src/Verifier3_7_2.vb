@@ -29,13 +29,13 @@ Public Class Verifier3_7_2
         ' Elements returns only direct child runs, so runs nested inside other containers are not
         ' checked.
         Dim workRuns As IEnumerable(Of Run) = targetParagraph.Elements(Of Run)()
-        Dim workIT As Run =
+        Dim workCitationRun As Run =
             workRuns?.FirstOrDefault(Function(r) r.InnerText.Contains(TargetAfterText))
-        If workIT Is Nothing Then
+        If workCitationRun Is Nothing Then
             Return False
         End If
         ' The citation run must have no style of its own, which shows the style stopped before it.
-        If WorkDocument.GetStyleByRun(workIT) IsNot Nothing Then
+        If WorkDocument.GetStyleByRun(workCitationRun) IsNot Nothing Then
             Return False
         End If
 
@@ -47,7 +47,7 @@ Public Class Verifier3_7_2
             AnswerDocument.GetStyleByRun(expectedTarget)
 
         '0から数えて、ターゲットの一つ前まで
-        Dim insertIdx As Integer = workRuns.IndexOf(workIT) - 1
+        Dim insertIdx As Integer = workRuns.IndexOf(workCitationRun) - 1
         ' Example: a citation run at index 3 gives insertIdx 2, and runs 0 to 2 are checked. At
         ' index 0 it gives -1, leaving no quotation run to check.
         If insertIdx = -1 Then
