@@ -43,7 +43,7 @@ Public Class Verifier3_3_2
 				ElseIf TargetCell.TableCellProperties.GridSpan Is Nothing And AnswerCell.TableCellProperties.GridSpan Is Nothing Then
 					'どちらの書式もセル結合は存在よい
 				Else
-					If Not Me.IsSameVal_OpenXmlSimpleType(Of Int32Value)(CType(TargetCell.TableCellProperties.GridSpan, DocumentFormat.OpenXml.Wordprocessing.DecimalNumberType).Val, CType(AnswerCell.TableCellProperties.GridSpan, DocumentFormat.OpenXml.Wordprocessing.DecimalNumberType).Val, Nothing) Then
+					If Not Me.IsSameVal_OpenXmlSimpleType(Of Int32Value)(TargetCell.TableCellProperties.GridSpan.Val, AnswerCell.TableCellProperties.GridSpan.Val, Nothing) Then
 						Return False
 					End If
 				End If
