@@ -181,15 +181,15 @@ Public Class Verifier3_2_1
         If Not markedArea.Contains(OuterRectangle) Then Return False
 
         ' 座標の検証を実行
-        For Each forgroundMark In backgroundRemovalWork.Elements(Of ForegroundMark)()
+        For Each foregroundMark In backgroundRemovalWork.Elements(Of ForegroundMark)()
             ' Only foreground marks are checked; background marks are ignored. With no
             ' foreground marks, the marquee test alone decides the result.
             Dim firstCoordinate As New Point()
-            firstCoordinate.X = forgroundMark.FirstXCoordinate.Value
-            firstCoordinate.Y = forgroundMark.FirstYCoordinate.Value
+            firstCoordinate.X = foregroundMark.FirstXCoordinate.Value
+            firstCoordinate.Y = foregroundMark.FirstYCoordinate.Value
             Dim secondCoordinate As New Point()
-            secondCoordinate.X = forgroundMark.SecondXCoordinate.Value
-            secondCoordinate.Y = forgroundMark.SecondYCoordinate.Value
+            secondCoordinate.X = foregroundMark.SecondXCoordinate.Value
+            secondCoordinate.Y = foregroundMark.SecondYCoordinate.Value
 
             ' Both end points of a mark go to IsPointInsideGeometry with the shared point
             ' list. One failing mark fails the whole check.

@@ -79,24 +79,24 @@ Public Class Verifier3_5_2
     ''' <param name="paragraph">検証対象のParagraph</param>
     ''' <returns></returns>
     Private Function GetRuns(ByVal paragraph As Paragraph) As IEnumerable(Of Run)
-        Dim runsInParagaraph As IEnumerable(Of Run) = paragraph.Descendants(Of Run)
-        Dim startFieldChar As Run = runsInParagaraph.FirstOrDefault(
+        Dim runsInParagraph As IEnumerable(Of Run) = paragraph.Descendants(Of Run)
+        Dim startFieldChar As Run = runsInParagraph.FirstOrDefault(
             Function(r As Run) (r.Descendants(Of FieldChar)().FirstOrDefault IsNot Nothing) _
             AndAlso (r.Descendants(Of FieldChar)().FirstOrDefault.FieldCharType.Value = FieldCharValues.Begin))
         If (startFieldChar Is Nothing) Then
             Return Nothing
         End If
-        Dim startFieldCharIndex As Integer = runsInParagaraph.IndexOf(startFieldChar)
+        Dim startFieldCharIndex As Integer = runsInParagraph.IndexOf(startFieldChar)
         Dim endFieldChar As Run = paragraph.Descendants(Of Run).FirstOrDefault(
             Function(r As Run) (r.Descendants(Of FieldChar)().FirstOrDefault IsNot Nothing) _
             AndAlso (r.Descendants(Of FieldChar)().FirstOrDefault.FieldCharType.Value = FieldCharValues.End))
         If (endFieldChar Is Nothing) Then
             Return Nothing
         End If
-        Dim endFieldCharIndex = runsInParagaraph.IndexOf(endFieldChar)
+        Dim endFieldCharIndex = runsInParagraph.IndexOf(endFieldChar)
         ' Deferred query, so it is evaluated only when enumerated. endFieldCharIndex holds
         ' the End run's index, and both boundary runs are excluded.
-        Dim rtn As IEnumerable(Of Run) = runsInParagaraph.Where(Function(r As Run) startFieldCharIndex < runsInParagaraph.IndexOf(r) AndAlso runsInParagaraph.IndexOf(r) < endFieldCharIndex)
+        Dim rtn As IEnumerable(Of Run) = runsInParagraph.Where(Function(r As Run) startFieldCharIndex < runsInParagraph.IndexOf(r) AndAlso runsInParagraph.IndexOf(r) < endFieldCharIndex)
         Return rtn
     End Function
 

@@ -18,8 +18,8 @@ Public Class Verifier3_5_6
         Dim corePart As CoreFilePropertiesPart = WorkDocument.Document.CoreFilePropertiesPart
         ' The tag is matched by prefixed name, so the same element under another prefix is not
         ' found.
-        Dim workCreater As String = GetFirstInnerTextByTagName(corePart, "dc:creator")
-        If (Not String.IsNullOrEmpty(workCreater)) Then
+        Dim workCreator As String = GetFirstInnerTextByTagName(corePart, "dc:creator")
+        If (Not String.IsNullOrEmpty(workCreator)) Then
             Return False
         End If
 
