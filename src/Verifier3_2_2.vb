@@ -30,7 +30,6 @@ Public Class Verifier3_2_2
 		If pic Is Nothing Then Return Nothing
 		Dim imgEffect = pic.Descendants(Of ImageEffect)().FirstOrDefault()
 		If imgEffect Is Nothing Then Return Nothing
-		Dim foundMarker = imgEffect.Descendants(Of ArtisticMarker)().FirstOrDefault()
-		Return foundMarker
+		Return imgEffect.Descendants(Of ArtisticMarker)().FirstOrDefault()
 	End Function
 End Class

@@ -96,8 +96,7 @@ Public Class Verifier3_5_2
         Dim endFieldCharIndex = runsInParagraph.IndexOf(endFieldChar)
         ' Deferred query, so it is evaluated only when enumerated. endFieldCharIndex holds
         ' the End run's index, and both boundary runs are excluded.
-        Dim rtn As IEnumerable(Of Run) = runsInParagraph.Where(Function(r As Run) startFieldCharIndex < runsInParagraph.IndexOf(r) AndAlso runsInParagraph.IndexOf(r) < endFieldCharIndex)
-        Return rtn
+        Return runsInParagraph.Where(Function(r As Run) startFieldCharIndex < runsInParagraph.IndexOf(r) AndAlso runsInParagraph.IndexOf(r) < endFieldCharIndex)
     End Function
 
     ''' <summary>
