@@ -36,19 +36,19 @@ Public Class Verifier3_5_1
         Dim answerShapeTree As DocumentFormat.OpenXml.Office.Drawing.ShapeTree = answerDiagramPersistLayoutPart.RootElement.Elements(Of DocumentFormat.OpenXml.Office.Drawing.ShapeTree)().FirstOrDefault()
 
         ' Only direct child shapes of the tree are compared, in document order.
-        Dim shapes0 As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = workShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
-        Dim shapes1 As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = answerShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
-        Dim count0 As Integer = shapes0.Count()
-        Dim count1 As Integer = shapes1.Count()
-        If count0 <> count1 Then
+        Dim workShapes As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = workShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
+        Dim answerShapes As IEnumerable(Of DocumentFormat.OpenXml.Office.Drawing.Shape) = answerShapeTree.Elements(Of DocumentFormat.OpenXml.Office.Drawing.Shape)
+        Dim workCount As Integer = workShapes.Count()
+        Dim answerCount As Integer = answerShapes.Count()
+        If workCount <> answerCount Then
             Return False
         End If
 
         'SmartArt
-        For i As Integer = 0 To count1 - 1
-            Dim text0 As String = shapes0(i).InnerText
-            Dim text1 As String = shapes1(i).InnerText
-            If Not text0.Equals(text1) Then
+        For i As Integer = 0 To answerCount - 1
+            Dim workText As String = workShapes(i).InnerText
+            Dim answerText As String = answerShapes(i).InnerText
+            If Not workText.Equals(answerText) Then
                 Return False
             End If
         Next
@@ -64,7 +64,7 @@ Public Class Verifier3_5_1
         Dim paragraphs = Me.WorkDocument.GetParagraphs()
         ' A diagram is recognised by its graphic data URI, and other graphics in the
         ' paragraphs are ignored.
-        Dim firstBackColorParagraph = paragraphs.Where(Function(p) p.Descendants(Of DocumentFormat.OpenXml.Drawing.GraphicData)().FirstOrDefault() IsNot Nothing AndAlso p.Descendants(Of DocumentFormat.OpenXml.Drawing.GraphicData)().FirstOrDefault().Uri.Value.Equals(GraphicDataUri)).FirstOrDefault()
+        Dim firstDiagramParagraph = paragraphs.Where(Function(p) p.Descendants(Of DocumentFormat.OpenXml.Drawing.GraphicData)().FirstOrDefault() IsNot Nothing AndAlso p.Descendants(Of DocumentFormat.OpenXml.Drawing.GraphicData)().FirstOrDefault().Uri.Value.Equals(GraphicDataUri)).FirstOrDefault()
 
         'アンカーの比較
         Dim anchor As Paragraph = Me.WorkDocument.GetParagraph(AnchorParagraphText, True, False, True)
@@ -77,13 +77,13 @@ Public Class Verifier3_5_1
         Dim afterParagraph As Paragraph = Me.WorkDocument.GetParagraph(AfterParagraphText, True, False, True)
 
         'SmartArtを含む段落のインデックス
-        Dim firstBackColorParagraphIndex As Integer = paragraphs.IndexOf(firstBackColorParagraph)
+        Dim firstDiagramParagraphIndex As Integer = paragraphs.IndexOf(firstDiagramParagraph)
         Dim beforeParagraphIndex As Integer = paragraphs.IndexOf(beforeParagraph)
         Dim afterParagraphIndex As Integer = paragraphs.IndexOf(afterParagraph)
         ' Both inequalities are strict. For example, a heading at 10, a diagram at 11 and a
         ' description at 12 pass, while a diagram at 10 or 12 fails.
-        If firstBackColorParagraphIndex <= beforeParagraphIndex OrElse _
-           afterParagraphIndex <= firstBackColorParagraphIndex Then
+        If firstDiagramParagraphIndex <= beforeParagraphIndex OrElse _
+           afterParagraphIndex <= firstDiagramParagraphIndex Then
             Return False
         End If
 
