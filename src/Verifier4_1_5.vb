@@ -169,7 +169,7 @@ Public Class Verifier4_1_5
     End Function
 
     ''' <summary>図の位置が指定範囲内かをチェックする</summary>
-    Private Function IsCheckedDrawingPosition(drawing As DocumentFormat.OpenXml.Wordprocessing.Drawing, outerRectangle As System.Drawing.Rectangle, innerRectangle As System.Drawing.Rectangle, leftPositionRange As List(Of Integer)) As Boolean
+    Private Function IsCheckedDrawingPosition(drawing As DocumentFormat.OpenXml.Wordprocessing.Drawing, outerRectangle As System.Drawing.Rectangle, innerRectangle As System.Drawing.Rectangle, positionVRange As List(Of Integer)) As Boolean
         ' Works in two modes. With a horizontal alignment, it must be exactly "left" and only the
         ' vertical offset is tested against the range. Otherwise both offsets form a point that
         ' must lie in either rectangle.
@@ -191,12 +191,12 @@ Public Class Verifier4_1_5
             End If
             ' Text that is not a whole Int32 makes Parse throw instead of returning False.
             Dim positionV = Integer.Parse(vPosition.PositionOffset.Text)
-            If leftPositionRange(0) < leftPositionRange(1) Then
-                If positionV < leftPositionRange(0) OrElse leftPositionRange(1) < positionV Then
+            If positionVRange(0) < positionVRange(1) Then
+                If positionV < positionVRange(0) OrElse positionVRange(1) < positionV Then
                     Return False
                 End If
             Else
-                If leftPositionRange(1) < positionV OrElse positionV < leftPositionRange(0) Then
+                If positionVRange(1) < positionV OrElse positionV < positionVRange(0) Then
                     Return False
                 End If
             End If

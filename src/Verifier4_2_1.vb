@@ -104,29 +104,29 @@ Public Class Verifier4_2_1
 
             ' 段落前書式
             Dim pppW As PreviousParagraphProperties = levelW.Descendants(Of PreviousParagraphProperties)().FirstOrDefault()
-            Dim wW As Indentation = pppW.Indentation
+            Dim indentationW As Indentation = pppW.Indentation
 
             Dim pppA As PreviousParagraphProperties = levelA.Descendants(Of PreviousParagraphProperties)().FirstOrDefault()
-            Dim wA As Indentation = pppA.Indentation
+            Dim indentationA As Indentation = pppA.Indentation
 
             ' Only a missing indent in the learner's level fails here. The answer's level is
             ' assumed to carry one.
-            If wW Is Nothing Then
+            If indentationW Is Nothing Then
                 Return False
             End If
 
             ' 左インデント量
-            If Not IsSameVal_OpenXmlSimpleType(wW.Left, wA.Left, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(indentationW.Left, indentationA.Left, Nothing) Then
                 Return False
             End If
 
             ' 右インデント量
-            If Not IsSameVal_OpenXmlSimpleType(wW.Right, wA.Right, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(indentationW.Right, indentationA.Right, Nothing) Then
                 Return False
             End If
 
             ' ぶら下げインデント量
-            If Not IsSameVal_OpenXmlSimpleType(wW.Hanging, wA.Hanging, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(indentationW.Hanging, indentationA.Hanging, Nothing) Then
                 Return False
             End If
 

@@ -30,12 +30,12 @@ Public Class Verifier4_2_3
 
         ' The heading is looked up in the learner's document too. Both indexes therefore come
         ' from the same paragraph list.
-        Dim answerParagraph As Paragraph = WorkDocument.GetParagraph(AfterParagraphText, True, False, True)
-        Dim answerIndex As Integer = WorkDocument.GetParagraphs().IndexOf(answerParagraph)
+        Dim afterParagraph As Paragraph = WorkDocument.GetParagraph(AfterParagraphText, True, False, True)
+        Dim afterIndex As Integer = WorkDocument.GetParagraphs().IndexOf(afterParagraph)
 
         ' The picture may be anchored in the heading paragraph itself or anywhere before it,
         ' but not after it.
-        If answerIndex < workIndex Then
+        If afterIndex < workIndex Then
             Return False
         End If
 

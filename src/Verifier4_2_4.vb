@@ -14,8 +14,8 @@ Public Class Verifier4_2_4
     ''' <summary>
     ''' Vertical posOffset bounds in EMUs, kept as text like the offset's text.
     ''' </summary>
-    Private Const HeightMin As String = "100965"
-    Private Const HeightMax As String = "114935"
+    Private Const PositionOffsetMin As String = "100965"
+    Private Const PositionOffsetMax As String = "114935"
 
     Protected Overrides Function VerifyInner() As Boolean
 
@@ -81,7 +81,7 @@ Public Class Verifier4_2_4
         End If
 
         ' The offsets are compared as numbers, so "105000" passes and "120000" or "1100000" fails.
-        If CLng(workText) < CLng(HeightMin) OrElse CLng(HeightMax) < CLng(workText) Then
+        If CLng(workText) < CLng(PositionOffsetMin) OrElse CLng(PositionOffsetMax) < CLng(workText) Then
             Return False
         End If
 

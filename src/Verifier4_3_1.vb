@@ -21,22 +21,22 @@ Public Class Verifier4_3_1
 
         ' Only the first paragraph between the two headings that holds a Drawing is used. The
         ' diagram has to sit there, not in a heading.
-        Dim workTitleBefore As Paragraph = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText)?.FirstOrDefault(
+        Dim workDrawingParagraph As Paragraph = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText)?.FirstOrDefault(
             Function(t) t.Descendants(Of Drawing)().Any())
-        Dim answerTitleBefore As Paragraph = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfeterText).FirstOrDefault(
+        Dim answerDrawingParagraph As Paragraph = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfeterText).FirstOrDefault(
             Function(t) t.Descendants(Of Drawing)().Any())
 
-        If workTitleBefore Is Nothing Then
+        If workDrawingParagraph Is Nothing Then
             Return False
         End If
 
-        Dim workDrawing As Drawing = workTitleBefore.Descendants(Of Drawing)().FirstOrDefault()
+        Dim workDrawing As Drawing = workDrawingParagraph.Descendants(Of Drawing)().FirstOrDefault()
         ' A floating (anchored) drawing has no Inline, so only a diagram placed in line with the
         ' text can pass.
         If workDrawing.Inline Is Nothing Then
             Return False
         End If
-        Dim answerDrawing As Drawing = answerTitleBefore.Descendants(Of Drawing)().FirstOrDefault()
+        Dim answerDrawing As Drawing = answerDrawingParagraph.Descendants(Of Drawing)().FirstOrDefault()
 
         ' sizeを取得
         If IsNothing(workDrawing.Inline.Extent) Then

@@ -47,16 +47,16 @@ Public Class Verifier4_4_3
 
         ' The anchor is looked up under the mc:AlternateContent wrapper, so a drawing without
         ' that wrapper fails here.
-        Dim workDrawings = workGraphicData.Ancestors(Of AlternateContent)()
-        If workDrawings.Count = 0 Then Return False
-        Dim workDrawing = workDrawings.ElementAtOrDefault(0)
-        Dim ansDrawing = answerGraphicData.Ancestors(Of AlternateContent)().FirstOrDefault()
+        Dim workAlternateContents = workGraphicData.Ancestors(Of AlternateContent)()
+        If workAlternateContents.Count = 0 Then Return False
+        Dim workAlternateContent = workAlternateContents.ElementAtOrDefault(0)
+        Dim ansAlternateContent = answerGraphicData.Ancestors(Of AlternateContent)().FirstOrDefault()
 
         ' Only the first anchor on each side is compared.
-        Dim workAnchors = workDrawing.Descendants(Of Anchor)()
+        Dim workAnchors = workAlternateContent.Descendants(Of Anchor)()
         If workAnchors.Count = 0 Then Return False
         Dim workAnchor = workAnchors.FirstOrDefault()
-        Dim ansAnchor = ansDrawing.Descendants(Of Anchor)().FirstOrDefault()
+        Dim ansAnchor = ansAlternateContent.Descendants(Of Anchor)().FirstOrDefault()
         Dim workAnchorHorizontalPosition = workAnchor.HorizontalPosition
         If workAnchorHorizontalPosition Is Nothing Then Return False
         Dim ansAnchorHorizontalPosition = ansAnchor.HorizontalPosition
@@ -213,27 +213,27 @@ Public Class Verifier4_4_3
     Private Function IsSameAustinTextBox(workTextBoxInfo2 As TextBoxInfo2, answerTextBoxInfo2 As TextBoxInfo2) As Boolean
         ' Only the first ParagraphBorders in each text box is used. The work fails without one;
         ' the answer's is assumed present.
-        Dim workConseptAustinTextBox = workTextBoxInfo2.Descendants(Of ParagraphBorders)().FirstOrDefault()
-        If workConseptAustinTextBox Is Nothing Then Return False
-        Dim ansConseptAustinTextBox = answerTextBoxInfo2.Descendants(Of ParagraphBorders)().FirstOrDefault()
+        Dim workParagraphBorders = workTextBoxInfo2.Descendants(Of ParagraphBorders)().FirstOrDefault()
+        If workParagraphBorders Is Nothing Then Return False
+        Dim ansParagraphBorders = answerTextBoxInfo2.Descendants(Of ParagraphBorders)().FirstOrDefault()
 
         ' A border present on one side only fails. When both exist, style, size, spacing,
         ' colour and theme colour must all be equal.
-        If (workConseptAustinTextBox.TopBorder Is Nothing) Xor (ansConseptAustinTextBox.TopBorder Is Nothing) Then Return False
-        If workConseptAustinTextBox.TopBorder IsNot Nothing AndAlso ansConseptAustinTextBox.TopBorder IsNot Nothing Then
-            If IsSameVal_OpenXmlSimpleType(workConseptAustinTextBox.TopBorder.Val, ansConseptAustinTextBox.TopBorder.Val, Nothing) = False Then Return False
-            If IsSameVal_OpenXmlSimpleType(workConseptAustinTextBox.TopBorder.Size, ansConseptAustinTextBox.TopBorder.Size, Nothing) = False Then Return False
-            If IsSameVal_OpenXmlSimpleType(workConseptAustinTextBox.TopBorder.Space, ansConseptAustinTextBox.TopBorder.Space, Nothing) = False Then Return False
-            If IsSameVal_OpenXmlSimpleType(workConseptAustinTextBox.TopBorder.Color, ansConseptAustinTextBox.TopBorder.Color, Nothing) = False Then Return False
-            If IsSameVal_OpenXmlSimpleType(workConseptAustinTextBox.TopBorder.ThemeColor, ansConseptAustinTextBox.TopBorder.ThemeColor, Nothing) = False Then Return False
+        If (workParagraphBorders.TopBorder Is Nothing) Xor (ansParagraphBorders.TopBorder Is Nothing) Then Return False
+        If workParagraphBorders.TopBorder IsNot Nothing AndAlso ansParagraphBorders.TopBorder IsNot Nothing Then
+            If IsSameVal_OpenXmlSimpleType(workParagraphBorders.TopBorder.Val, ansParagraphBorders.TopBorder.Val, Nothing) = False Then Return False
+            If IsSameVal_OpenXmlSimpleType(workParagraphBorders.TopBorder.Size, ansParagraphBorders.TopBorder.Size, Nothing) = False Then Return False
+            If IsSameVal_OpenXmlSimpleType(workParagraphBorders.TopBorder.Space, ansParagraphBorders.TopBorder.Space, Nothing) = False Then Return False
+            If IsSameVal_OpenXmlSimpleType(workParagraphBorders.TopBorder.Color, ansParagraphBorders.TopBorder.Color, Nothing) = False Then Return False
+            If IsSameVal_OpenXmlSimpleType(workParagraphBorders.TopBorder.ThemeColor, ansParagraphBorders.TopBorder.ThemeColor, Nothing) = False Then Return False
         End If
-        If (workConseptAustinTextBox.BottomBorder Is Nothing) Xor (ansConseptAustinTextBox.BottomBorder Is Nothing) Then Return False
-        If workConseptAustinTextBox.BottomBorder IsNot Nothing AndAlso ansConseptAustinTextBox.BottomBorder IsNot Nothing Then
-            If IsSameVal_OpenXmlSimpleType(workConseptAustinTextBox.BottomBorder.Val, ansConseptAustinTextBox.BottomBorder.Val, Nothing) = False Then Return False
-            If IsSameVal_OpenXmlSimpleType(workConseptAustinTextBox.BottomBorder.Size, ansConseptAustinTextBox.BottomBorder.Size, Nothing) = False Then Return False
-            If IsSameVal_OpenXmlSimpleType(workConseptAustinTextBox.BottomBorder.Space, ansConseptAustinTextBox.BottomBorder.Space, Nothing) = False Then Return False
-            If IsSameVal_OpenXmlSimpleType(workConseptAustinTextBox.BottomBorder.Color, ansConseptAustinTextBox.BottomBorder.Color, Nothing) = False Then Return False
-            If IsSameVal_OpenXmlSimpleType(workConseptAustinTextBox.BottomBorder.ThemeColor, ansConseptAustinTextBox.BottomBorder.ThemeColor, Nothing) = False Then Return False
+        If (workParagraphBorders.BottomBorder Is Nothing) Xor (ansParagraphBorders.BottomBorder Is Nothing) Then Return False
+        If workParagraphBorders.BottomBorder IsNot Nothing AndAlso ansParagraphBorders.BottomBorder IsNot Nothing Then
+            If IsSameVal_OpenXmlSimpleType(workParagraphBorders.BottomBorder.Val, ansParagraphBorders.BottomBorder.Val, Nothing) = False Then Return False
+            If IsSameVal_OpenXmlSimpleType(workParagraphBorders.BottomBorder.Size, ansParagraphBorders.BottomBorder.Size, Nothing) = False Then Return False
+            If IsSameVal_OpenXmlSimpleType(workParagraphBorders.BottomBorder.Space, ansParagraphBorders.BottomBorder.Space, Nothing) = False Then Return False
+            If IsSameVal_OpenXmlSimpleType(workParagraphBorders.BottomBorder.Color, ansParagraphBorders.BottomBorder.Color, Nothing) = False Then Return False
+            If IsSameVal_OpenXmlSimpleType(workParagraphBorders.BottomBorder.ThemeColor, ansParagraphBorders.BottomBorder.ThemeColor, Nothing) = False Then Return False
         End If
 
         ' Read from the first paragraph mark's run properties only; the presence of Italic is

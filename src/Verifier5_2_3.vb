@@ -231,9 +231,9 @@ Public Class Verifier5_2_3
 
         ' Bookmark start and end markers are left out, so bookmarks alone do not change the
         ' child count.
-        Dim workChildElms = workTxBxContent.ChildElements.Where(Function(c) TypeOf c IsNot BookmarkEnd AndAlso TypeOf c IsNot BookmarkStart).Count()
-        Dim answerChildElms = answerTxBxContent.ChildElements.Where(Function(c) TypeOf c IsNot BookmarkEnd AndAlso TypeOf c IsNot BookmarkStart).Count()
-        If workChildElms <> answerChildElms Then
+        Dim workChildCount = workTxBxContent.ChildElements.Where(Function(c) TypeOf c IsNot BookmarkEnd AndAlso TypeOf c IsNot BookmarkStart).Count()
+        Dim answerChildCount = answerTxBxContent.ChildElements.Where(Function(c) TypeOf c IsNot BookmarkEnd AndAlso TypeOf c IsNot BookmarkStart).Count()
+        If workChildCount <> answerChildCount Then
             Return False
         End If
 
