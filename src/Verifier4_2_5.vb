@@ -8,14 +8,14 @@ Imports Zalrovan.Mos.Mos2016.Core
 Public Class Verifier4_2_5
     Inherits AbstractWordprocessingDocumentVerifier
 
-    Private Const TargeText As String = "一本の編み糸から時間をかけて作り上げる手編みのセーターは市販のものにない上質な温もりがあります。お好きな色の編み糸を選んで、世界でひとつだけのオリジナルセーターを編んでみませんか。"
+    Private Const TargetText As String = "一本の編み糸から時間をかけて作り上げる手編みのセーターは市販のものにない上質な温もりがあります。お好きな色の編み糸を選んで、世界でひとつだけのオリジナルセーターを編んでみませんか。"
     Private Const TargetBeforeText As String = "手編みセーターの作り方"
     Private Const TargetAfterText As String = "準備するもの"
 
     Protected Overrides Function VerifyInner() As Boolean
 
         ' The body text is looked up with isLike False, while the two headings use True.
-        Dim targetParagraph As Paragraph = WorkDocument.GetParagraph(TargeText, False, False, True)
+        Dim targetParagraph As Paragraph = WorkDocument.GetParagraph(TargetText, False, False, True)
         If targetParagraph Is Nothing Then
             Return False
         End If

@@ -6,7 +6,7 @@ Public Class Verifier4_3_1
     Inherits AbstractWordprocessingDocumentVerifier
 
     Private Const TargetBeforeText As String = "フランスの格付け"
-    Private Const TargetAfeterText As String = "フランスは世界有数のワインの生産地です。"
+    Private Const TargetAfterText As String = "フランスは世界有数のワインの生産地です。"
 
     Public Sub New()
 
@@ -21,9 +21,9 @@ Public Class Verifier4_3_1
 
         ' Only the first paragraph between the two headings that holds a Drawing is used. The
         ' diagram has to sit there, not in a heading.
-        Dim workDrawingParagraph As Paragraph = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfeterText)?.FirstOrDefault(
+        Dim workDrawingParagraph As Paragraph = GetTargetParagraphList(WorkDocument, TargetBeforeText, TargetAfterText)?.FirstOrDefault(
             Function(t) t.Descendants(Of Drawing)().Any())
-        Dim answerDrawingParagraph As Paragraph = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfeterText).FirstOrDefault(
+        Dim answerDrawingParagraph As Paragraph = GetTargetParagraphList(AnswerDocument, TargetBeforeText, TargetAfterText).FirstOrDefault(
             Function(t) t.Descendants(Of Drawing)().Any())
 
         If workDrawingParagraph Is Nothing Then

@@ -25,12 +25,12 @@ Public Class Verifier4_3_2
         End If
 
         Dim workTable As Table = DirectCast(targetTable, Table)
-        Dim tablePorperty As TableProperties = workTable.Elements(Of TableProperties).FirstOrDefault
-        If tablePorperty Is Nothing Then
+        Dim tableProperty As TableProperties = workTable.Elements(Of TableProperties).FirstOrDefault
+        If tableProperty Is Nothing Then
             Return False
         End If
 
-        Dim tableStyle As TableStyle = tablePorperty.TableStyle
+        Dim tableStyle As TableStyle = tableProperty.TableStyle
         If tableStyle Is Nothing Then
             Return False
         End If
@@ -52,16 +52,16 @@ Public Class Verifier4_3_2
             Return False
         End If
 
-        Dim workSectionPropaties As SectionProperties = WorkDocument.GetSectionProperties
-        Dim workEndSectionPropatiesIndex As Integer = WorkDocument.Body.IndexOf(workSectionPropaties)
+        Dim workSectionProperties As SectionProperties = WorkDocument.GetSectionProperties
+        Dim workEndSectionPropertiesIndex As Integer = WorkDocument.Body.IndexOf(workSectionProperties)
         Dim workTableIndex As Integer = WorkDocument.Body.IndexOf(workTable)
         ' Only paragraphs between the table and the final section properties are counted. At most
         ' one is allowed, so extra empty paragraphs after the table fail. Other element types
         ' there are not counted.
-        Dim workPragraphs As IEnumerable(Of Paragraph) = WorkDocument.Body.Elements(Of Paragraph).Where(
+        Dim workParagraphs As IEnumerable(Of Paragraph) = WorkDocument.Body.Elements(Of Paragraph).Where(
             Function(t) workTableIndex < WorkDocument.Body.IndexOf(t) AndAlso
-                        WorkDocument.Body.IndexOf(t) < workEndSectionPropatiesIndex)
-        If workPragraphs.Count > 1 Then
+                        WorkDocument.Body.IndexOf(t) < workEndSectionPropertiesIndex)
+        If workParagraphs.Count > 1 Then
             Return False
         End If
 
