@@ -19,34 +19,34 @@ Public Class Verifier5_2_4
     ''' </summary>
     Protected Overrides Function VerifyInner() As Boolean
 
-        Dim wh = WorkDocument.getHyperLink(TargetText, True)
-        If wh IsNot Nothing Then
+        Dim workHyperlink = WorkDocument.getHyperLink(TargetText, True)
+        If workHyperlink IsNot Nothing Then
 
-            Dim ah = AnswerDocument.getHyperLink(TargetText, True)
+            Dim answerHyperlink = AnswerDocument.getHyperLink(TargetText, True)
 
             ' The hyperlink element holds only a relationship id. The URI lives in the part's
             ' hyperlink relationships, so an id with no matching relationship fails.
-            Dim whr = (From h In WorkDocument.Document.MainDocumentPart.HyperlinkRelationships
-                       Where h.Id.Equals(wh.Id.Value)).FirstOrDefault()
+            Dim workRelationship = (From h In WorkDocument.Document.MainDocumentPart.HyperlinkRelationships
+                       Where h.Id.Equals(workHyperlink.Id.Value)).FirstOrDefault()
 
-            If whr Is Nothing Then
+            If workRelationship Is Nothing Then
                 Return False
             End If
 
 
-            Dim ahr = (From h In AnswerDocument.Document.MainDocumentPart.HyperlinkRelationships
-                       Where h.Id.Equals(ah.Id.Value)).FirstOrDefault()
+            Dim answerRelationship = (From h In AnswerDocument.Document.MainDocumentPart.HyperlinkRelationships
+                       Where h.Id.Equals(answerHyperlink.Id.Value)).FirstOrDefault()
 
             ' Compares AbsoluteUri, so the work and answer URIs must match in their absolute form.
-            If Not whr.Uri.AbsoluteUri.Equals(ahr.Uri.AbsoluteUri) Then
+            If Not workRelationship.Uri.AbsoluteUri.Equals(answerRelationship.Uri.AbsoluteUri) Then
                 Return False               'URLがちがいます
             End If
 
-            Dim wpg = wh.Ancestors(Of Paragraph).FirstOrDefault
-            Dim wnp = wpg.NextSibling(Of Paragraph)
+            Dim workParagraph = workHyperlink.Ancestors(Of Paragraph).FirstOrDefault
+            Dim workNextParagraph = workParagraph.NextSibling(Of Paragraph)
             ' The paragraph right after the link must still hold the domain text. This ties the
             ' link to its original paragraph.
-            If Not wnp.InnerText.Contains(NextParagraphText) Then
+            If Not workNextParagraph.InnerText.Contains(NextParagraphText) Then
                 Return False                '元ファイルの段落と一致しません
             End If
 
@@ -54,27 +54,27 @@ Public Class Verifier5_2_4
 
             ' Field form: find the paragraph by the text that follows it, then check the paragraph
             ' just before it.
-            Dim wpg = WorkDocument.GetParagraph(NextParagraphText, False, False, True)
-            Dim rpg = wpg.PreviousSibling(Of Paragraph)
+            Dim workNextParagraph = WorkDocument.GetParagraph(NextParagraphText, False, False, True)
+            Dim workParagraph = workNextParagraph.PreviousSibling(Of Paragraph)
 
-            Dim wrs = GetRuns(rpg)
-            If wrs Is Nothing Then
+            Dim workRuns = GetRuns(workParagraph)
+            If workRuns Is Nothing Then
                 Return False            'モックファイルではフィールド(HYPERLINK)のRunを認識できません
             End If
 
-            Dim wst = GetRunsText(wrs)
-            If Not wst.Equals(TargetText) Then
+            Dim workRunsText = GetRunsText(workRuns)
+            If Not workRunsText.Equals(TargetText) Then
                 Return False            '段落とRun配列のテキストが一致しません
             End If
 
-            Dim wfc = rpg.Descendants(Of FieldCode).FirstOrDefault()
-            If wfc Is Nothing Then
+            Dim workFieldCode = workParagraph.Descendants(Of FieldCode).FirstOrDefault()
+            If workFieldCode Is Nothing Then
                 Return False            '段落に指定のフィールド(HYPERLINK)が定義されていません
             End If
 
             ' Exact match, including the leading and trailing spaces, so added switches or
             ' different spacing fail.
-            If Not wfc.Text.Equals(FieldCodeText) Then
+            If Not workFieldCode.Text.Equals(FieldCodeText) Then
                 Return False
             End If
 
@@ -93,19 +93,19 @@ Public Class Verifier5_2_4
 
         Dim runs = targetParagraph.Descendants(Of Run)
 
-        Dim fdrRun = targetParagraph.Descendants(Of Run)().
+        Dim beginRun = targetParagraph.Descendants(Of Run)().
     FirstOrDefault(Function(r) r.Descendants(Of FieldChar).FirstOrDefault() IsNot Nothing AndAlso r.Descendants(Of FieldChar).FirstOrDefault().FieldCharType.Value = FieldCharValues.Begin)
-        If fdrRun Is Nothing Then
+        If beginRun Is Nothing Then
             Return Nothing
         Else
-            Dim num1 = runs.IndexOf(fdrRun)
-            Dim sdrRun = targetParagraph.Descendants(Of Run)().
+            Dim beginIndex = runs.IndexOf(beginRun)
+            Dim endRun = targetParagraph.Descendants(Of Run)().
         FirstOrDefault(Function(r) r.Descendants(Of FieldChar).FirstOrDefault() IsNot Nothing AndAlso r.Descendants(Of FieldChar).FirstOrDefault().FieldCharType.Value = FieldCharValues.End)
-            If sdrRun Is Nothing Then
+            If endRun Is Nothing Then
                 Return Nothing
             Else
-                Dim num2 = runs.IndexOf(sdrRun)
-                Dim resultRuns = runs.Where(Function(r) num1 < runs.IndexOf(r) AndAlso runs.IndexOf(r) < num2)
+                Dim endIndex = runs.IndexOf(endRun)
+                Dim resultRuns = runs.Where(Function(r) beginIndex < runs.IndexOf(r) AndAlso runs.IndexOf(r) < endIndex)
                 Return resultRuns
             End If
         End If
