@@ -105,8 +105,7 @@ Public Class Verifier5_2_4
                 Return Nothing
             Else
                 Dim endIndex = runs.IndexOf(endRun)
-                Dim resultRuns = runs.Where(Function(r) beginIndex < runs.IndexOf(r) AndAlso runs.IndexOf(r) < endIndex)
-                Return resultRuns
+                Return runs.Where(Function(r) beginIndex < runs.IndexOf(r) AndAlso runs.IndexOf(r) < endIndex)
             End If
         End If
 
