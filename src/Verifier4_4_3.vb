@@ -129,15 +129,15 @@ Public Class Verifier4_4_3
     ''' is none.
     ''' </summary>
     Private Function GetGraphicDataWithTextBox(document As WordprocessingDocument) As GraphicData
-        Dim workGraphicDatas = document.GetGraphicDatas()
-        Dim workGraphicData As GraphicData = Nothing
-        For Each workGraphicDataLoop In workGraphicDatas
-            If workGraphicDataLoop.Descendants(Of TextBoxInfo2).Count = 0 Then Continue For
-            Dim workTextBoxInfo2 = workGraphicDataLoop.Descendants(Of TextBoxInfo2).FirstOrDefault()
-            workGraphicData = workGraphicDataLoop
+        Dim graphicDatas = document.GetGraphicDatas()
+        Dim textBoxGraphicData As GraphicData = Nothing
+        For Each candidate In graphicDatas
+            If candidate.Descendants(Of TextBoxInfo2).Count = 0 Then Continue For
+            Dim candidateTextBoxInfo2 = candidate.Descendants(Of TextBoxInfo2).FirstOrDefault()
+            textBoxGraphicData = candidate
         Next
 
-        Return workGraphicData
+        Return textBoxGraphicData
     End Function
 
     ''' <summary>
