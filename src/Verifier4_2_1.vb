@@ -75,12 +75,12 @@ Public Class Verifier4_2_1
 
             ' 前の行と同じ番号リストではない
             For Each beforeParagraph As Paragraph In workBeforeParagraphList
-                Dim nW As NumberingProperties = pW.ParagraphProperties?.Elements(Of NumberingProperties)().FirstOrDefault()
-                Dim beforeN As NumberingProperties = beforeParagraph.ParagraphProperties?.Elements(Of NumberingProperties)().FirstOrDefault()
+                Dim numPrW As NumberingProperties = pW.ParagraphProperties?.Elements(Of NumberingProperties)().FirstOrDefault()
+                Dim beforeNumPr As NumberingProperties = beforeParagraph.ParagraphProperties?.Elements(Of NumberingProperties)().FirstOrDefault()
 
                 ' A shared numId would mean the item continues the earlier list instead of
                 ' starting its own, so any match fails.
-                If IsSameVal_OpenXmlSimpleType(nW?.NumberingId.Val, beforeN?.NumberingId.Val, Nothing) Then
+                If IsSameVal_OpenXmlSimpleType(numPrW?.NumberingId.Val, beforeNumPr?.NumberingId.Val, Nothing) Then
                     Return False
                 End If
             Next

@@ -23,29 +23,29 @@ Public Class Verifier5_2_5
             Return False
         End If
 
-        Dim wTCont As TextBoxContent = wDrawing.Descendants(Of TextBoxContent).FirstOrDefault()
-        If wTCont Is Nothing Then
+        Dim wTextBoxContent As TextBoxContent = wDrawing.Descendants(Of TextBoxContent).FirstOrDefault()
+        If wTextBoxContent Is Nothing Then
             Return False
         End If
 
-        Dim aTCont As TextBoxContent = aDrawing.Descendants(Of TextBoxContent).FirstOrDefault()
+        Dim aTextBoxContent As TextBoxContent = aDrawing.Descendants(Of TextBoxContent).FirstOrDefault()
 
         ' The picture is found by its drawing name property, anywhere inside the paragraph.
-        Dim wPara As Paragraph = wTCont.Descendants(Of Paragraph).FirstOrDefault(Function(p) p.Descendants(Of NonVisualDrawingProperties).FirstOrDefault(Function(n) n.Name.Value.Equals(PictureName)) IsNot Nothing)
+        Dim wPara As Paragraph = wTextBoxContent.Descendants(Of Paragraph).FirstOrDefault(Function(p) p.Descendants(Of NonVisualDrawingProperties).FirstOrDefault(Function(n) n.Name.Value.Equals(PictureName)) IsNot Nothing)
         If wPara Is Nothing Then
             Return False
         End If
 
-        Dim aPara As Paragraph = aTCont.Descendants(Of Paragraph).FirstOrDefault(Function(p) p.Descendants(Of NonVisualDrawingProperties).FirstOrDefault(Function(n) n.Name.Value.Equals(PictureName)) IsNot Nothing)
+        Dim aPara As Paragraph = aTextBoxContent.Descendants(Of Paragraph).FirstOrDefault(Function(p) p.Descendants(Of NonVisualDrawingProperties).FirstOrDefault(Function(n) n.Name.Value.Equals(PictureName)) IsNot Nothing)
 
-        Dim wps = wTCont.Elements(Of Paragraph)
-        Dim aps = aTCont.Elements(Of Paragraph)
+        Dim wParagraphs = wTextBoxContent.Elements(Of Paragraph)
+        Dim aParagraphs = aTextBoxContent.Elements(Of Paragraph)
 
-        If Not wps.Count = aps.Count Then
+        If Not wParagraphs.Count = aParagraphs.Count Then
             Return False
         End If
 
-        If Not wps.IndexOf(wPara) = aps.IndexOf(aPara) Then
+        If Not wParagraphs.IndexOf(wPara) = aParagraphs.IndexOf(aPara) Then
             Return False
         End If
 
