@@ -50,10 +50,10 @@ Public Class Verifier4_5_1
             ' Paragraphs are paired by order, and only their plain text is compared, so
             ' formatting is ignored. A shape with no paragraphs on either side passes.
             For m As Integer = 0 To work_Count2 - 1
-                Dim workXml As String = work_ParagraphList(m).InnerText
-                Dim answerXml As String = answer_ParagraphList(m).InnerText
+                Dim workText As String = work_ParagraphList(m).InnerText
+                Dim answerText As String = answer_ParagraphList(m).InnerText
 
-                If Not workXml.Equals(answerXml) Then Return False
+                If Not workText.Equals(answerText) Then Return False
             Next
         Next
 

@@ -100,11 +100,11 @@ Public Class Verifier4_5_3
 
         '図が含まれている段落の次ページの段落より前にあるかチェック
         Dim workParagraph As Paragraph = workDrawing.Ancestors(Of Paragraph)().FirstOrDefault()
-        Dim secondParagraph As Paragraph = Me.WorkDocument.GetParagraph(NextPageStartText, True, False, True)
+        Dim nextPageParagraph As Paragraph = Me.WorkDocument.GetParagraph(NextPageStartText, True, False, True)
 
         ' The drawing's paragraph may sit at the same index as the next-page paragraph or
         ' before it, but not after it.
-        If Me.WorkDocument.Body.IndexOf(secondParagraph) < Me.WorkDocument.Body.IndexOf(workParagraph) Then Return False
+        If Me.WorkDocument.Body.IndexOf(nextPageParagraph) < Me.WorkDocument.Body.IndexOf(workParagraph) Then Return False
 
         Return True
     End Function

@@ -31,7 +31,7 @@ Public Class Verifier4_5_6
     ''' Returns the first drawing, in document order, whose first DocProperties has exactly this
     ''' name, or Nothing if none does. Drawings without DocProperties are skipped.
     ''' </summary>
-    Public Function GetDrawingByName(document As WordprocessingDocument, fileName As String) As Drawing
+    Public Function GetDrawingByName(document As WordprocessingDocument, drawingName As String) As Drawing
         Dim drawingList = document.Document.MainDocumentPart.Document.Descendants(Of Drawing)()
 
         Dim drawing As Drawing = Nothing
@@ -40,7 +40,7 @@ Public Class Verifier4_5_6
             If docProperties Is Nothing Then
                 Continue For
             End If
-            If fileName.Equals(CStr(docProperties.Name)) Then
+            If drawingName.Equals(CStr(docProperties.Name)) Then
                 drawing = d
                 Exit For
             End If

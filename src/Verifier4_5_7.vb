@@ -23,7 +23,7 @@ Public Class Verifier4_5_7
         End If
 
         'Docuwmentの中での位置を取得
-        Dim WorkParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(TargetparagraphWork)
+        Dim TargetParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(TargetparagraphWork)
         'ブックマークを取得
         Dim BookmarkStartWork As BookmarkStart = TargetparagraphWork.Descendants(Of BookmarkStart).Where(Function(b) b.Name IsNot Nothing AndAlso b.Name.Value.Equals(BookmarkName)).FirstOrDefault
 
@@ -61,15 +61,15 @@ Public Class Verifier4_5_7
         End If
 
         'ブックマークより『簿記の五大要素とは』のテキストを含む段落のほうが前であること
-        Dim Work_ParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(NextParagraphWork)
+        Dim BookmarkEndParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(NextParagraphWork)
 
         'ブックマークより図のほうがあとであること
         ' A missing figure gives index -1, which comes before the bookmark and fails.
-        Dim Work_SentenceParagraph As Paragraph = GetDrawingByTitle(WorkDocument, Drawingtitle)?.Ancestors(Of Paragraph).FirstOrDefault
-        Dim Work_SentenceParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(Work_SentenceParagraph)
+        Dim DrawingParagraph As Paragraph = GetDrawingByTitle(WorkDocument, Drawingtitle)?.Ancestors(Of Paragraph).FirstOrDefault
+        Dim DrawingParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(DrawingParagraph)
 
         ' Equal indexes pass, so the bookmark may end in the figure's own paragraph.
-        If Work_ParagraphIndex < WorkParagraphIndex OrElse Work_SentenceParagraphIndex < Work_ParagraphIndex Then
+        If BookmarkEndParagraphIndex < TargetParagraphIndex OrElse DrawingParagraphIndex < BookmarkEndParagraphIndex Then
             Return False
         Else
             Return True

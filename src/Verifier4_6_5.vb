@@ -10,21 +10,21 @@ Imports W = DocumentFormat.OpenXml.Wordprocessing
 Public Class Verifier4_6_5 : Inherits AbstractWordprocessingDocumentVerifier
 
     Protected Overrides Function VerifyInner() As Boolean
-        Dim newSetting As Settings = Me.WorkDocument.Settings.Base
+        Dim workSettings As Settings = Me.WorkDocument.Settings.Base
 
         'Check the even and odd headers setting are added for the document  
-        If newSetting.Elements(Of EvenAndOddHeaders)().Count > 0 Then
+        If workSettings.Elements(Of EvenAndOddHeaders)().Count > 0 Then
             ' Any w:evenAndOddHeaders element fails the check, even one whose value turns the
             ' setting off, because only its presence is counted.
             Return False
         End If
 
         'Check the first page of all sectoin, header and footer have different for each page 
-        Dim newTitlePage As TitlePage
+        Dim workTitlePage As TitlePage
         ' Searches every section's properties in the body, so a w:titlePg in any section fails,
         ' whatever its value.
-        newTitlePage = Me.WorkDocument.Body.Descendants(Of TitlePage)().FirstOrDefault()
-        If newTitlePage IsNot Nothing Then
+        workTitlePage = Me.WorkDocument.Body.Descendants(Of TitlePage)().FirstOrDefault()
+        If workTitlePage IsNot Nothing Then
             Return False
         End If
 
@@ -359,31 +359,31 @@ Public Class Verifier4_6_5 : Inherits AbstractWordprocessingDocumentVerifier
         End If
 
         'Check the Caps setting 
-        Dim workBold As RunProperties = workSdtProperties.Elements(Of RunProperties).FirstOrDefault()
-        Dim answerBold As RunProperties = answerSdtProperties.Elements(Of RunProperties).FirstOrDefault()
+        Dim workRunProperties As RunProperties = workSdtProperties.Elements(Of RunProperties).FirstOrDefault()
+        Dim answerRunProperties As RunProperties = answerSdtProperties.Elements(Of RunProperties).FirstOrDefault()
         ' Caps is compared only as present or absent, so w:caps with value off still matches a set
         ' caps. The color must agree in both theme color and explicit value.
-        If (workBold?.Caps Is Nothing Xor answerBold?.Caps Is Nothing) Then
+        If (workRunProperties?.Caps Is Nothing Xor answerRunProperties?.Caps Is Nothing) Then
             Return False
         End If
 
         'Check the Color  
-        If Not IsSameVal_OpenXmlSimpleType(workBold?.Color?.ThemeColor, answerBold?.Color?.ThemeColor, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workRunProperties?.Color?.ThemeColor, answerRunProperties?.Color?.ThemeColor, Nothing) Then
             Return False
-        ElseIf Not IsSameVal_OpenXmlSimpleType(workBold?.Color?.Val, answerBold?.Color?.Val, Nothing) Then
+        ElseIf Not IsSameVal_OpenXmlSimpleType(workRunProperties?.Color?.Val, answerRunProperties?.Color?.Val, Nothing) Then
             Return False
         End If
 
         'Check the Alias   
-        Dim workTag As SdtAlias = workSdtProperties.Elements(Of SdtAlias)().FirstOrDefault()
+        Dim workAlias As SdtAlias = workSdtProperties.Elements(Of SdtAlias)().FirstOrDefault()
         ' The control's display name (w:alias) must match. w:tag is not read.
-        Dim answerTag As SdtAlias = answerSdtProperties.Elements(Of SdtAlias)().FirstOrDefault()
-        If (workTag Is Nothing Xor answerTag Is Nothing) Then
+        Dim answerAlias As SdtAlias = answerSdtProperties.Elements(Of SdtAlias)().FirstOrDefault()
+        If (workAlias Is Nothing Xor answerAlias Is Nothing) Then
             Return False
         End If
 
-        If (workTag IsNot Nothing AndAlso answerTag IsNot Nothing) Then
-            If Not IsSameVal_OpenXmlSimpleType(workTag.Val, answerTag.Val, Nothing) Then
+        If (workAlias IsNot Nothing AndAlso answerAlias IsNot Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workAlias.Val, answerAlias.Val, Nothing) Then
                 Return False
             End If
         End If

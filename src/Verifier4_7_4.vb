@@ -55,12 +55,12 @@ Public Class Verifier4_7_4
 		'テーブルのBody上のインデックスを取得
 		Dim workTableBodyIndex As Integer = WorkDocument.Body.IndexOf(workTable)
 		'「屋内施設」p要素のindexを取得
-		Dim workBeforeText As Paragraph = workDoc.GetParagraph(TargetBeforeText, False, False, True)
-		Dim workBeforeTextIndex As Integer = WorkDocument.Body.IndexOf(workBeforeText)
+		Dim workBeforeParagraph As Paragraph = workDoc.GetParagraph(TargetBeforeText, False, False, True)
+		Dim workBeforeParagraphIndex As Integer = WorkDocument.Body.IndexOf(workBeforeParagraph)
 
 		' Passes only when the TargetBeforeText paragraph is at or before the heading and the
 		' table is at or after it. For example, 5, 8, 9 passes, while a heading at 4 fails.
-		If workParagraphIndex < workBeforeTextIndex OrElse workTableBodyIndex < workParagraphIndex Then
+		If workParagraphIndex < workBeforeParagraphIndex OrElse workTableBodyIndex < workParagraphIndex Then
 			Return False
 		End If
 

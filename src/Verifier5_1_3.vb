@@ -35,9 +35,9 @@ Public Class Verifier5_1_3
 		Dim beforeSectionParagraph = paragraphs(beforeSectionIndex)
 		Dim afterSectionParagraph = paragraphs(afterSectionIndex)
 
-		Dim beforeSecPropaties = beforeSectionParagraph.ParagraphProperties
-		If beforeSecPropaties Is Nothing Then Return False
-		Dim beforeSectionProperties = beforeSecPropaties.SectionProperties
+		Dim beforeParagraphProperties = beforeSectionParagraph.ParagraphProperties
+		If beforeParagraphProperties Is Nothing Then Return False
+		Dim beforeSectionProperties = beforeParagraphProperties.SectionProperties
 		If beforeSectionProperties Is Nothing Then Return False
 
            Dim ansStartParagraph = Me.AnswerDocument.GetParagraphs().FirstOrDefault(Function(p) p.InnerText.Equals(MeanTextStart) And p.Descendants(Of NumberingProperties).FirstOrDefault IsNot Nothing)
@@ -51,19 +51,19 @@ Public Class Verifier5_1_3
            Dim ansBeforeSectionProperties = ansBeforeSectionParagraph.ParagraphProperties.SectionProperties
 
            Dim ansAfterSectionParagraph = ansParagraphs(ansAfterSectionIndex)
-           Dim ansAfterSectionProperties As New ParagraphProperties
-           Dim ansAfterSectionProperties2 As New SectionProperties
+           Dim ansAfterParagraphProperties As New ParagraphProperties
+           Dim ansAfterSectionProperties As New SectionProperties
 
            If ansAfterSectionParagraph IsNot Nothing Then
-               ansAfterSectionProperties = ansAfterSectionParagraph.ParagraphProperties
-               ansAfterSectionProperties2 = ansAfterSectionProperties.SectionProperties
+               ansAfterParagraphProperties = ansAfterSectionParagraph.ParagraphProperties
+               ansAfterSectionProperties = ansAfterParagraphProperties.SectionProperties
            Else
                ' With no paragraph after the range, the body-level section properties describe
                ' the answer's last section.
-               ansAfterSectionProperties2 = Me.AnswerDocument.GetSectionProperties
+               ansAfterSectionProperties = Me.AnswerDocument.GetSectionProperties
            End If
 
-           Dim ansAfterSectionColumns = ansAfterSectionProperties2.Elements(Of Columns).FirstOrDefault
+           Dim ansAfterSectionColumns = ansAfterSectionProperties.Elements(Of Columns).FirstOrDefault
 
            Dim afterSectionColumns As New Columns
 

@@ -57,11 +57,11 @@ Public Class Verifier5_1_6
        ''' the list. Any missing one gives False.
        ''' </summary>
        Protected Overrides Function VerifyInnerMistake() As Boolean
-           Dim wordSdtBlock = WorkDocument.Body.Elements(Of SdtBlock).FirstOrDefault
-           If wordSdtBlock Is Nothing Then Return False
+           Dim workSdtBlock = WorkDocument.Body.Elements(Of SdtBlock).FirstOrDefault
+           If workSdtBlock Is Nothing Then Return False
            For Each aliasVal In AliasValList
-               Dim wordTextBoxCount = wordSdtBlock.Descendants(Of TextBoxContent).FirstOrDefault(Function(t) t.Descendants(Of SdtAlias).FirstOrDefault(Function(s) s.Val.Value.Equals(aliasVal)) IsNot Nothing)
-               If wordTextBoxCount Is Nothing Then Return False
+               Dim workTextBoxContent = workSdtBlock.Descendants(Of TextBoxContent).FirstOrDefault(Function(t) t.Descendants(Of SdtAlias).FirstOrDefault(Function(s) s.Val.Value.Equals(aliasVal)) IsNot Nothing)
+               If workTextBoxContent Is Nothing Then Return False
            Next
            Return True
        End Function
