@@ -6,16 +6,16 @@ Public Class Verifier4_5_4
     Inherits AbstractWordprocessingDocumentVerifier
 
     Private Const TargetBeforeText As String = "それぞれの要素を理解しましょう。"
-    Private Const TargetAfeterText As String = "これを式で表すと、資産－負債＝資本になります。"
+    Private Const TargetAfterText As String = "これを式で表すと、資産－負債＝資本になります。"
 
     Protected Overrides Function VerifyInner() As Boolean
         ' A different number of tables fails the check before any paragraph text is compared.
         If Not Me.WorkDocument.GetTables().Count = Me.AnswerDocument.GetTables().Count Then Return False
 
-        Dim workParagraphList = GetTargetParagraphList(Me.WorkDocument, TargetBeforeText, TargetAfeterText)
+        Dim workParagraphList = GetTargetParagraphList(Me.WorkDocument, TargetBeforeText, TargetAfterText)
         ' A missing marker paragraph, or an empty range between the two, fails the check.
         If workParagraphList Is Nothing OrElse workParagraphList.Count = 0 Then Return False
-        Dim answerParagraphList = GetTargetParagraphList(Me.AnswerDocument, TargetBeforeText, TargetAfeterText)
+        Dim answerParagraphList = GetTargetParagraphList(Me.AnswerDocument, TargetBeforeText, TargetAfterText)
 
         Dim workCount = workParagraphList.Count
         Dim answerCount = answerParagraphList.Count

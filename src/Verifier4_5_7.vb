@@ -9,7 +9,7 @@ Public Class Verifier4_5_7
     Inherits Zalrovan.Mos.Mos2016.Core.AbstractWordprocessingDocumentVerifier
 
     '検定でチェックするの文字列
-    Private Const TaargetparagraphText As String = "簿記の五大要素とは"
+    Private Const TargetParagraphText As String = "簿記の五大要素とは"
     '検定でチェックする図の代替テキスト
     Private Const Drawingtitle As String = "簿記の五大要素"
     Private Const BookmarkName As String = "要確認"
@@ -17,7 +17,7 @@ Public Class Verifier4_5_7
     Protected Overrides Function VerifyInner() As Boolean
 
         '検定でチェックする段落を指定する
-        Dim TargetparagraphWork As Paragraph = WorkDocument.GetParagraph(TaargetparagraphText, True, False, True)
+        Dim TargetparagraphWork As Paragraph = WorkDocument.GetParagraph(TargetParagraphText, True, False, True)
         If TargetparagraphWork Is Nothing Then
             Return False
         End If

@@ -23,15 +23,15 @@ Public Class Verifier5_1_5
            Dim ansTable = Me.AnswerDocument.GetTables.FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(u) u.Text.Equals(TargetTableText)).Count > 0)
            If workTable Is Nothing Then Return False
 
-           Dim workTaleRows = workTable.Elements(Of TableRow)()
+           Dim workTableRows = workTable.Elements(Of TableRow)()
            Dim ansTableRows = ansTable.Elements(Of TableRow)()
 
            ' Rows and then the cells in each row must match in number, and cells are compared by
            ' position.
-           If workTaleRows.Count <> ansTableRows.Count Then Return False
+           If workTableRows.Count <> ansTableRows.Count Then Return False
 
-           For i As Integer = 0 To workTaleRows.Count - 1
-               Dim workRow = workTaleRows(i)
+           For i As Integer = 0 To workTableRows.Count - 1
+               Dim workRow = workTableRows(i)
                Dim AnsRow = ansTableRows(i)
 
                Dim workCells = workRow.Elements(Of TableCell)
