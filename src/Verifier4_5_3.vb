@@ -129,9 +129,9 @@ Public Class Verifier4_5_3
         Return True
     End Function
 
-    Private Function Compare(arg0 As Run, arg1 As Run) As Boolean
-        Dim work_RunProperties = arg0.Descendants(Of RunProperties)().FirstOrDefault()
-        Dim answer_RunProperties = arg1.Descendants(Of RunProperties)().FirstOrDefault()
+    Private Function Compare(workRun As Run, answerRun As Run) As Boolean
+        Dim work_RunProperties = workRun.Descendants(Of RunProperties)().FirstOrDefault()
+        Dim answer_RunProperties = answerRun.Descendants(Of RunProperties)().FirstOrDefault()
 
         ' Run properties must exist on both sides. Color, however, is compared only when both
         ' runs set it, so a color missing on either side is not checked.
@@ -149,43 +149,43 @@ Public Class Verifier4_5_3
         Return True
     End Function
 
-    Private Function Compare(arg0 As DocumentFormat.OpenXml.Office2010.Word.Shadow, arg1 As DocumentFormat.OpenXml.Office2010.Word.Shadow) As Boolean
+    Private Function Compare(workShadow As DocumentFormat.OpenXml.Office2010.Word.Shadow, answerShadow As DocumentFormat.OpenXml.Office2010.Word.Shadow) As Boolean
         ' Two absent elements count as a match, and one absent element counts as a mismatch.
-        If arg0 Is Nothing AndAlso arg1 Is Nothing Then
+        If workShadow Is Nothing AndAlso answerShadow Is Nothing Then
             Return True
-        ElseIf arg0 Is Nothing Then
+        ElseIf workShadow Is Nothing Then
             Return False
-        ElseIf arg1 Is Nothing Then
+        ElseIf answerShadow Is Nothing Then
             Return False
         End If
 
         ' Any difference in alignment, blur, distance, angle, element name or hex color fails
         ' the comparison.
-        If Not arg0.Alignment.Value.Equals(arg1.Alignment.Value) Then Return False
-        If Not arg0.BlurRadius.Value.Equals(arg1.BlurRadius.Value) Then Return False
-        If Not arg0.DistanceFromText.Value.Equals(arg1.DistanceFromText.Value) Then Return False
-        If Not arg0.DirectionAngle.Value.Equals(arg1.DirectionAngle.Value) Then Return False
-        If Not arg0.XmlQualifiedName.Equals(arg1.XmlQualifiedName) Then Return False
-        If Not arg0.RgbColorModelHex.Val.Value.Equals(arg1.RgbColorModelHex.Val.Value) Then Return False
+        If Not workShadow.Alignment.Value.Equals(answerShadow.Alignment.Value) Then Return False
+        If Not workShadow.BlurRadius.Value.Equals(answerShadow.BlurRadius.Value) Then Return False
+        If Not workShadow.DistanceFromText.Value.Equals(answerShadow.DistanceFromText.Value) Then Return False
+        If Not workShadow.DirectionAngle.Value.Equals(answerShadow.DirectionAngle.Value) Then Return False
+        If Not workShadow.XmlQualifiedName.Equals(answerShadow.XmlQualifiedName) Then Return False
+        If Not workShadow.RgbColorModelHex.Val.Value.Equals(answerShadow.RgbColorModelHex.Val.Value) Then Return False
 
         Return True
     End Function
 
-    Private Function Compare(arg0 As TextOutlineEffect, arg1 As TextOutlineEffect) As Boolean
-        If arg0 Is Nothing AndAlso arg1 Is Nothing Then
+    Private Function Compare(workOutline As TextOutlineEffect, answerOutline As TextOutlineEffect) As Boolean
+        If workOutline Is Nothing AndAlso answerOutline Is Nothing Then
             Return True
-        ElseIf arg0 Is Nothing Then
+        ElseIf workOutline Is Nothing Then
             Return False
-        ElseIf arg1 Is Nothing Then
+        ElseIf answerOutline Is Nothing Then
             Return False
         End If
 
         ' Alignment, cap type, compound type, line width and element name must all match.
-        If Not arg0.Alignment.Value.Equals(arg1.Alignment.Value) Then Return False
-        If Not arg0.CapType.Value.Equals(arg1.CapType.Value) Then Return False
-        If Not arg0.Compound.Value.Equals(arg1.Compound.Value) Then Return False
-        If Not arg0.LineWidth.Value.Equals(arg1.LineWidth.Value) Then Return False
-        If Not arg0.XmlQualifiedName.Equals(arg1.XmlQualifiedName) Then Return False
+        If Not workOutline.Alignment.Value.Equals(answerOutline.Alignment.Value) Then Return False
+        If Not workOutline.CapType.Value.Equals(answerOutline.CapType.Value) Then Return False
+        If Not workOutline.Compound.Value.Equals(answerOutline.Compound.Value) Then Return False
+        If Not workOutline.LineWidth.Value.Equals(answerOutline.LineWidth.Value) Then Return False
+        If Not workOutline.XmlQualifiedName.Equals(answerOutline.XmlQualifiedName) Then Return False
 
         Return True
     End Function

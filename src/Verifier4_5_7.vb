@@ -51,9 +51,9 @@ Public Class Verifier4_5_7
             ' Ending inside the heading itself passes only if the bookmark encloses every run of
             ' that paragraph.
             If WorkDocument.GetParagraphs.IndexOf(NextParagraphWork) = WorkDocument.GetParagraphs.IndexOf(TargetparagraphWork) Then
-                For Each Runs As Run In TargetparagraphWork.Elements(Of Run)
-                    If TargetparagraphWork.ChildElements.IndexOf(Runs) < TargetparagraphWork.ChildElements.IndexOf(BookmarkStartWork) OrElse _
-                        TargetparagraphWork.ChildElements.IndexOf(BookmarkEndWork) < TargetparagraphWork.ChildElements.IndexOf(Runs) Then
+                For Each RunWork As Run In TargetparagraphWork.Elements(Of Run)
+                    If TargetparagraphWork.ChildElements.IndexOf(RunWork) < TargetparagraphWork.ChildElements.IndexOf(BookmarkStartWork) OrElse _
+                        TargetparagraphWork.ChildElements.IndexOf(BookmarkEndWork) < TargetparagraphWork.ChildElements.IndexOf(RunWork) Then
                         Return False
                     End If
                 Next

@@ -18,19 +18,19 @@ Public Class Verifier4_6_4
     End If
 
     For idx As Integer = 0 To workDrawings.Count - 1
-      Dim workd As W.Drawing = workDrawings(idx)
-      Dim answerd As W.Drawing = answerDrawings(idx)
+      Dim workDrawing As W.Drawing = workDrawings(idx)
+      Dim answerDrawing As W.Drawing = answerDrawings(idx)
 
-      Dim workPresetGeometry As PresetGeometry = workd.Descendants(Of PresetGeometry)().FirstOrDefault()
-      Dim answerPresetGeometry As PresetGeometry = answerd.Descendants(Of PresetGeometry)().FirstOrDefault()
+      Dim workPresetGeometry As PresetGeometry = workDrawing.Descendants(Of PresetGeometry)().FirstOrDefault()
+      Dim answerPresetGeometry As PresetGeometry = answerDrawing.Descendants(Of PresetGeometry)().FirstOrDefault()
 
       ' Only the first preset shape found in each drawing is compared.
       If Not IsSameVal_OpenXmlSimpleType(workPresetGeometry.Preset, answerPresetGeometry.Preset, Nothing) Then
         Return False
       End If
 
-      Dim workSoftEdge As SoftEdge = workd.Descendants(Of SoftEdge)().FirstOrDefault()
-      Dim answerSoftEdge As SoftEdge = answerd.Descendants(Of SoftEdge)().FirstOrDefault()
+      Dim workSoftEdge As SoftEdge = workDrawing.Descendants(Of SoftEdge)().FirstOrDefault()
+      Dim answerSoftEdge As SoftEdge = answerDrawing.Descendants(Of SoftEdge)().FirstOrDefault()
 
       ' Only whether a soft edge exists is checked; its radius may differ from the answer.
       If workSoftEdge Is Nothing Xor answerSoftEdge Is Nothing Then

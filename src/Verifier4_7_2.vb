@@ -96,13 +96,13 @@ Public Class Verifier4_7_2
         ' Runs that contain a drawing graphic are skipped. Every other direct run in the last
         ' paragraph needs explicit fonts, and runs nested inside other elements are not seen.
         Dim runIEnumerable = lastParagraph.Elements(Of Run)().Where(Function(r) r.Descendants(Of DocumentFormat.OpenXml.Drawing.Graphic)().FirstOrDefault() Is Nothing)
-        For Each tmp In runIEnumerable
+        For Each workRun In runIEnumerable
 
-            If tmp.RunProperties Is Nothing Then
+            If workRun.RunProperties Is Nothing Then
                 Return False
             End If
 
-            Dim fonts As RunFonts = tmp.RunProperties.RunFonts
+            Dim fonts As RunFonts = workRun.RunProperties.RunFonts
 
             If fonts Is Nothing Then
                 Return False

@@ -80,12 +80,12 @@ Public Class Verifier5_1_2
             End If
         End If
         ' Only the answer's first run is used as the reference for all work runs.
-        Dim answerShadowOnShadowRun As DocumentFormat.OpenXml.Office2010.Word.Shadow = answerParagraph.Elements(Of Run)().FirstOrDefault.Descendants(Of DocumentFormat.OpenXml.Office2010.Word.Shadow)().FirstOrDefault
+        Dim answerRunShadow As DocumentFormat.OpenXml.Office2010.Word.Shadow = answerParagraph.Elements(Of Run)().FirstOrDefault.Descendants(Of DocumentFormat.OpenXml.Office2010.Word.Shadow)().FirstOrDefault
         ' A paragraph with no runs skips the loop and passes.
         For Each workRun As Run In workParagraph.Elements(Of Run)()
 
-            Dim workShadowOnShadowRun As DocumentFormat.OpenXml.Office2010.Word.Shadow = workRun.Descendants(Of DocumentFormat.OpenXml.Office2010.Word.Shadow)().FirstOrDefault
-            If Not Me.IsSameW14Shadow(workShadowOnShadowRun, answerShadowOnShadowRun) Then
+            Dim workRunShadow As DocumentFormat.OpenXml.Office2010.Word.Shadow = workRun.Descendants(Of DocumentFormat.OpenXml.Office2010.Word.Shadow)().FirstOrDefault
+            If Not Me.IsSameW14Shadow(workRunShadow, answerRunShadow) Then
 
                 Return False
             End If
@@ -113,11 +113,11 @@ Public Class Verifier5_1_2
                 Return True
             End If
         End If
-        Dim answerTextOutLineOnTextOutLineRun As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect = answerParagraph.Elements(Of Run)().FirstOrDefault.Descendants(Of DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect)().FirstOrDefault
+        Dim answerRunTextOutLine As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect = answerParagraph.Elements(Of Run)().FirstOrDefault.Descendants(Of DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect)().FirstOrDefault
         For Each workRun As Run In workParagraph.Elements(Of Run)()
 
-            Dim workTextOutLineOnTextOutLineRun As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect = workRun.Descendants(Of DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect)().FirstOrDefault
-            If Not Me.IsSameW14TextOutLineEffect(workTextOutLineOnTextOutLineRun, answerTextOutLineOnTextOutLineRun) Then
+            Dim workRunTextOutLine As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect = workRun.Descendants(Of DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect)().FirstOrDefault
+            If Not Me.IsSameW14TextOutLineEffect(workRunTextOutLine, answerRunTextOutLine) Then
 
                 Return False
             End If
