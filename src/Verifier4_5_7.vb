@@ -81,7 +81,7 @@ Public Class Verifier4_5_7
     Private Function GetBookmarkEnd(document As Mos2016.Core.WordprocessingDocument, id As DocumentFormat.OpenXml.StringValue) As DocumentFormat.OpenXml.Wordprocessing.BookmarkEnd
         ' The first end marker in document order whose Id text equals the start's Id is taken, and
         ' Nothing is returned when none matches.
-        Return document.Document.MainDocumentPart.RootElement.Descendants(Of BookmarkEnd).Where(Function(b) CType(b, DocumentFormat.OpenXml.Wordprocessing.MarkupRangeType).Id IsNot Nothing AndAlso CType(b, DocumentFormat.OpenXml.Wordprocessing.MarkupRangeType).Id.Value.Equals(id.Value)).FirstOrDefault
+        Return document.Document.MainDocumentPart.RootElement.Descendants(Of BookmarkEnd).Where(Function(b) b.Id IsNot Nothing AndAlso b.Id.Value.Equals(id.Value)).FirstOrDefault
     End Function
 
     ''' <summary>
