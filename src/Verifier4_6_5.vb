@@ -213,55 +213,55 @@ Public Class Verifier4_6_5 : Inherits AbstractWordprocessingDocumentVerifier
     ''' Checks the top, left, bottom and right sides of w:tblCellMar in that order. A side set in
     ''' only one document fails.
     ''' </summary>
-    Private Function IsSameTblCellMar(ByVal workTbleCellMar As TableCellMarginDefault, ByVal answerTbleCellMar As TableCellMarginDefault) As Boolean
+    Private Function IsSameTblCellMar(ByVal workTableCellMar As TableCellMarginDefault, ByVal answerTableCellMar As TableCellMarginDefault) As Boolean
         ' Check top margin is same
-        If (workTbleCellMar.TopMargin Is Nothing Xor answerTbleCellMar.TopMargin Is Nothing) Then
+        If (workTableCellMar.TopMargin Is Nothing Xor answerTableCellMar.TopMargin Is Nothing) Then
             Return False
         End If
-        If (workTbleCellMar.TopMargin IsNot Nothing AndAlso answerTbleCellMar.TopMargin IsNot Nothing) Then
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TopMargin.Width, answerTbleCellMar.TopMargin.Width, Nothing) Then
+        If (workTableCellMar.TopMargin IsNot Nothing AndAlso answerTableCellMar.TopMargin IsNot Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.TopMargin.Width, answerTableCellMar.TopMargin.Width, Nothing) Then
                 Return False
             End If
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TopMargin.Type, answerTbleCellMar.TopMargin.Type, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.TopMargin.Type, answerTableCellMar.TopMargin.Type, Nothing) Then
                 Return False
             End If
         End If
 
         ' Check left margin is same
-        If (workTbleCellMar.TableCellLeftMargin Is Nothing Xor answerTbleCellMar.TableCellLeftMargin Is Nothing) Then
+        If (workTableCellMar.TableCellLeftMargin Is Nothing Xor answerTableCellMar.TableCellLeftMargin Is Nothing) Then
             Return False
         End If
-        If (workTbleCellMar.TableCellLeftMargin IsNot Nothing AndAlso answerTbleCellMar.TableCellLeftMargin IsNot Nothing) Then
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellLeftMargin.Width, answerTbleCellMar.TableCellLeftMargin.Width, Nothing) Then
+        If (workTableCellMar.TableCellLeftMargin IsNot Nothing AndAlso answerTableCellMar.TableCellLeftMargin IsNot Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.TableCellLeftMargin.Width, answerTableCellMar.TableCellLeftMargin.Width, Nothing) Then
                 Return False
             End If
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellLeftMargin.Type, answerTbleCellMar.TableCellLeftMargin.Type, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.TableCellLeftMargin.Type, answerTableCellMar.TableCellLeftMargin.Type, Nothing) Then
                 Return False
             End If
         End If
 
         ' Check bottom margin is same
-        If (workTbleCellMar.BottomMargin Is Nothing Xor answerTbleCellMar.BottomMargin Is Nothing) Then
+        If (workTableCellMar.BottomMargin Is Nothing Xor answerTableCellMar.BottomMargin Is Nothing) Then
             Return False
         End If
-        If (workTbleCellMar.BottomMargin IsNot Nothing AndAlso answerTbleCellMar.BottomMargin IsNot Nothing) Then
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.BottomMargin.Width, answerTbleCellMar.BottomMargin.Width, Nothing) Then
+        If (workTableCellMar.BottomMargin IsNot Nothing AndAlso answerTableCellMar.BottomMargin IsNot Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.BottomMargin.Width, answerTableCellMar.BottomMargin.Width, Nothing) Then
                 Return False
             End If
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.BottomMargin.Type, answerTbleCellMar.BottomMargin.Type, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.BottomMargin.Type, answerTableCellMar.BottomMargin.Type, Nothing) Then
                 Return False
             End If
         End If
 
         ' Check right margin is same
-        If (workTbleCellMar.TableCellRightMargin Is Nothing Xor answerTbleCellMar.TableCellRightMargin Is Nothing) Then
+        If (workTableCellMar.TableCellRightMargin Is Nothing Xor answerTableCellMar.TableCellRightMargin Is Nothing) Then
             Return False
         End If
-        If (workTbleCellMar.TableCellRightMargin IsNot Nothing AndAlso answerTbleCellMar.TableCellRightMargin IsNot Nothing) Then
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellRightMargin.Width, answerTbleCellMar.TableCellRightMargin.Width, Nothing) Then
+        If (workTableCellMar.TableCellRightMargin IsNot Nothing AndAlso answerTableCellMar.TableCellRightMargin IsNot Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.TableCellRightMargin.Width, answerTableCellMar.TableCellRightMargin.Width, Nothing) Then
                 Return False
             End If
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellRightMargin.Type, answerTbleCellMar.TableCellRightMargin.Type, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.TableCellRightMargin.Type, answerTableCellMar.TableCellRightMargin.Type, Nothing) Then
                 Return False
             End If
         End If
