@@ -9,7 +9,7 @@ Public Class Verifier4_5_7
     Inherits Zalrovan.Mos.Mos2016.Core.AbstractWordprocessingDocumentVerifier
 
     '検定でチェックするの文字列
-    Private Const TaargetparagraphText As String = "簿記の五大要素とは"
+    Private Const TargetParagraphText As String = "簿記の五大要素とは"
     '検定でチェックする図の代替テキスト
     Private Const Drawingtitle As String = "簿記の五大要素"
     Private Const BookmarkName As String = "要確認"
@@ -17,13 +17,13 @@ Public Class Verifier4_5_7
     Protected Overrides Function VerifyInner() As Boolean
 
         '検定でチェックする段落を指定する
-        Dim TargetparagraphWork As Paragraph = WorkDocument.GetParagraph(TaargetparagraphText, True, False, True)
+        Dim TargetparagraphWork As Paragraph = WorkDocument.GetParagraph(TargetParagraphText, True, False, True)
         If TargetparagraphWork Is Nothing Then
             Return False
         End If
 
         'Docuwmentの中での位置を取得
-        Dim WorkParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(TargetparagraphWork)
+        Dim TargetParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(TargetparagraphWork)
         'ブックマークを取得
         Dim BookmarkStartWork As BookmarkStart = TargetparagraphWork.Descendants(Of BookmarkStart).Where(Function(b) b.Name IsNot Nothing AndAlso b.Name.Value.Equals(BookmarkName)).FirstOrDefault
 
@@ -51,9 +51,9 @@ Public Class Verifier4_5_7
             ' Ending inside the heading itself passes only if the bookmark encloses every run of
             ' that paragraph.
             If WorkDocument.GetParagraphs.IndexOf(NextParagraphWork) = WorkDocument.GetParagraphs.IndexOf(TargetparagraphWork) Then
-                For Each Runs As Run In TargetparagraphWork.Elements(Of Run)
-                    If TargetparagraphWork.ChildElements.IndexOf(Runs) < TargetparagraphWork.ChildElements.IndexOf(BookmarkStartWork) OrElse _
-                        TargetparagraphWork.ChildElements.IndexOf(BookmarkEndWork) < TargetparagraphWork.ChildElements.IndexOf(Runs) Then
+                For Each RunWork As Run In TargetparagraphWork.Elements(Of Run)
+                    If TargetparagraphWork.ChildElements.IndexOf(RunWork) < TargetparagraphWork.ChildElements.IndexOf(BookmarkStartWork) OrElse _
+                        TargetparagraphWork.ChildElements.IndexOf(BookmarkEndWork) < TargetparagraphWork.ChildElements.IndexOf(RunWork) Then
                         Return False
                     End If
                 Next
@@ -61,15 +61,15 @@ Public Class Verifier4_5_7
         End If
 
         'ブックマークより『簿記の五大要素とは』のテキストを含む段落のほうが前であること
-        Dim Work_ParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(NextParagraphWork)
+        Dim BookmarkEndParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(NextParagraphWork)
 
         'ブックマークより図のほうがあとであること
         ' A missing figure gives index -1, which comes before the bookmark and fails.
-        Dim Work_SentenceParagraph As Paragraph = GetDrawingByTitle(WorkDocument, Drawingtitle)?.Ancestors(Of Paragraph).FirstOrDefault
-        Dim Work_SentenceParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(Work_SentenceParagraph)
+        Dim DrawingParagraph As Paragraph = GetDrawingByTitle(WorkDocument, Drawingtitle)?.Ancestors(Of Paragraph).FirstOrDefault
+        Dim DrawingParagraphIndex As Integer = WorkDocument.GetParagraphs.IndexOf(DrawingParagraph)
 
         ' Equal indexes pass, so the bookmark may end in the figure's own paragraph.
-        If Work_ParagraphIndex < WorkParagraphIndex OrElse Work_SentenceParagraphIndex < Work_ParagraphIndex Then
+        If BookmarkEndParagraphIndex < TargetParagraphIndex OrElse DrawingParagraphIndex < BookmarkEndParagraphIndex Then
             Return False
         Else
             Return True
@@ -81,7 +81,7 @@ Public Class Verifier4_5_7
     Private Function GetBookmarkEnd(document As Mos2016.Core.WordprocessingDocument, id As DocumentFormat.OpenXml.StringValue) As DocumentFormat.OpenXml.Wordprocessing.BookmarkEnd
         ' The first end marker in document order whose Id text equals the start's Id is taken, and
         ' Nothing is returned when none matches.
-        Return document.Document.MainDocumentPart.RootElement.Descendants(Of BookmarkEnd).Where(Function(b) CType(b, DocumentFormat.OpenXml.Wordprocessing.MarkupRangeType).Id IsNot Nothing AndAlso CType(b, DocumentFormat.OpenXml.Wordprocessing.MarkupRangeType).Id.Value.Equals(id.Value)).FirstOrDefault
+        Return document.Document.MainDocumentPart.RootElement.Descendants(Of BookmarkEnd).Where(Function(b) b.Id IsNot Nothing AndAlso b.Id.Value.Equals(id.Value)).FirstOrDefault
     End Function
 
     ''' <summary>

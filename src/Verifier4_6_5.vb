@@ -10,21 +10,21 @@ Imports W = DocumentFormat.OpenXml.Wordprocessing
 Public Class Verifier4_6_5 : Inherits AbstractWordprocessingDocumentVerifier
 
     Protected Overrides Function VerifyInner() As Boolean
-        Dim newSetting As Settings = Me.WorkDocument.Settings.Base
+        Dim workSettings As Settings = Me.WorkDocument.Settings.Base
 
         'Check the even and odd headers setting are added for the document  
-        If newSetting.Elements(Of EvenAndOddHeaders)().Count > 0 Then
+        If workSettings.Elements(Of EvenAndOddHeaders)().Count > 0 Then
             ' Any w:evenAndOddHeaders element fails the check, even one whose value turns the
             ' setting off, because only its presence is counted.
             Return False
         End If
 
         'Check the first page of all sectoin, header and footer have different for each page 
-        Dim newTitlePage As TitlePage
+        Dim workTitlePage As TitlePage
         ' Searches every section's properties in the body, so a w:titlePg in any section fails,
         ' whatever its value.
-        newTitlePage = Me.WorkDocument.Body.Descendants(Of TitlePage)().FirstOrDefault()
-        If newTitlePage IsNot Nothing Then
+        workTitlePage = Me.WorkDocument.Body.Descendants(Of TitlePage)().FirstOrDefault()
+        If workTitlePage IsNot Nothing Then
             Return False
         End If
 
@@ -213,55 +213,55 @@ Public Class Verifier4_6_5 : Inherits AbstractWordprocessingDocumentVerifier
     ''' Checks the top, left, bottom and right sides of w:tblCellMar in that order. A side set in
     ''' only one document fails.
     ''' </summary>
-    Private Function IsSameTblCellMar(ByVal workTbleCellMar As TableCellMarginDefault, ByVal answerTbleCellMar As TableCellMarginDefault) As Boolean
+    Private Function IsSameTblCellMar(ByVal workTableCellMar As TableCellMarginDefault, ByVal answerTableCellMar As TableCellMarginDefault) As Boolean
         ' Check top margin is same
-        If (workTbleCellMar.TopMargin Is Nothing Xor answerTbleCellMar.TopMargin Is Nothing) Then
+        If (workTableCellMar.TopMargin Is Nothing Xor answerTableCellMar.TopMargin Is Nothing) Then
             Return False
         End If
-        If (workTbleCellMar.TopMargin IsNot Nothing AndAlso answerTbleCellMar.TopMargin IsNot Nothing) Then
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TopMargin.Width, answerTbleCellMar.TopMargin.Width, Nothing) Then
+        If (workTableCellMar.TopMargin IsNot Nothing AndAlso answerTableCellMar.TopMargin IsNot Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.TopMargin.Width, answerTableCellMar.TopMargin.Width, Nothing) Then
                 Return False
             End If
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TopMargin.Type, answerTbleCellMar.TopMargin.Type, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.TopMargin.Type, answerTableCellMar.TopMargin.Type, Nothing) Then
                 Return False
             End If
         End If
 
         ' Check left margin is same
-        If (workTbleCellMar.TableCellLeftMargin Is Nothing Xor answerTbleCellMar.TableCellLeftMargin Is Nothing) Then
+        If (workTableCellMar.TableCellLeftMargin Is Nothing Xor answerTableCellMar.TableCellLeftMargin Is Nothing) Then
             Return False
         End If
-        If (workTbleCellMar.TableCellLeftMargin IsNot Nothing AndAlso answerTbleCellMar.TableCellLeftMargin IsNot Nothing) Then
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellLeftMargin.Width, answerTbleCellMar.TableCellLeftMargin.Width, Nothing) Then
+        If (workTableCellMar.TableCellLeftMargin IsNot Nothing AndAlso answerTableCellMar.TableCellLeftMargin IsNot Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.TableCellLeftMargin.Width, answerTableCellMar.TableCellLeftMargin.Width, Nothing) Then
                 Return False
             End If
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellLeftMargin.Type, answerTbleCellMar.TableCellLeftMargin.Type, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.TableCellLeftMargin.Type, answerTableCellMar.TableCellLeftMargin.Type, Nothing) Then
                 Return False
             End If
         End If
 
         ' Check bottom margin is same
-        If (workTbleCellMar.BottomMargin Is Nothing Xor answerTbleCellMar.BottomMargin Is Nothing) Then
+        If (workTableCellMar.BottomMargin Is Nothing Xor answerTableCellMar.BottomMargin Is Nothing) Then
             Return False
         End If
-        If (workTbleCellMar.BottomMargin IsNot Nothing AndAlso answerTbleCellMar.BottomMargin IsNot Nothing) Then
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.BottomMargin.Width, answerTbleCellMar.BottomMargin.Width, Nothing) Then
+        If (workTableCellMar.BottomMargin IsNot Nothing AndAlso answerTableCellMar.BottomMargin IsNot Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.BottomMargin.Width, answerTableCellMar.BottomMargin.Width, Nothing) Then
                 Return False
             End If
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.BottomMargin.Type, answerTbleCellMar.BottomMargin.Type, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.BottomMargin.Type, answerTableCellMar.BottomMargin.Type, Nothing) Then
                 Return False
             End If
         End If
 
         ' Check right margin is same
-        If (workTbleCellMar.TableCellRightMargin Is Nothing Xor answerTbleCellMar.TableCellRightMargin Is Nothing) Then
+        If (workTableCellMar.TableCellRightMargin Is Nothing Xor answerTableCellMar.TableCellRightMargin Is Nothing) Then
             Return False
         End If
-        If (workTbleCellMar.TableCellRightMargin IsNot Nothing AndAlso answerTbleCellMar.TableCellRightMargin IsNot Nothing) Then
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellRightMargin.Width, answerTbleCellMar.TableCellRightMargin.Width, Nothing) Then
+        If (workTableCellMar.TableCellRightMargin IsNot Nothing AndAlso answerTableCellMar.TableCellRightMargin IsNot Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.TableCellRightMargin.Width, answerTableCellMar.TableCellRightMargin.Width, Nothing) Then
                 Return False
             End If
-            If Not IsSameVal_OpenXmlSimpleType(workTbleCellMar.TableCellRightMargin.Type, answerTbleCellMar.TableCellRightMargin.Type, Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workTableCellMar.TableCellRightMargin.Type, answerTableCellMar.TableCellRightMargin.Type, Nothing) Then
                 Return False
             End If
         End If
@@ -359,31 +359,31 @@ Public Class Verifier4_6_5 : Inherits AbstractWordprocessingDocumentVerifier
         End If
 
         'Check the Caps setting 
-        Dim workBold As RunProperties = workSdtProperties.Elements(Of RunProperties).FirstOrDefault()
-        Dim answerBold As RunProperties = answerSdtProperties.Elements(Of RunProperties).FirstOrDefault()
+        Dim workRunProperties As RunProperties = workSdtProperties.Elements(Of RunProperties).FirstOrDefault()
+        Dim answerRunProperties As RunProperties = answerSdtProperties.Elements(Of RunProperties).FirstOrDefault()
         ' Caps is compared only as present or absent, so w:caps with value off still matches a set
         ' caps. The color must agree in both theme color and explicit value.
-        If (workBold?.Caps Is Nothing Xor answerBold?.Caps Is Nothing) Then
+        If (workRunProperties?.Caps Is Nothing Xor answerRunProperties?.Caps Is Nothing) Then
             Return False
         End If
 
         'Check the Color  
-        If Not IsSameVal_OpenXmlSimpleType(workBold?.Color?.ThemeColor, answerBold?.Color?.ThemeColor, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workRunProperties?.Color?.ThemeColor, answerRunProperties?.Color?.ThemeColor, Nothing) Then
             Return False
-        ElseIf Not IsSameVal_OpenXmlSimpleType(workBold?.Color?.Val, answerBold?.Color?.Val, Nothing) Then
+        ElseIf Not IsSameVal_OpenXmlSimpleType(workRunProperties?.Color?.Val, answerRunProperties?.Color?.Val, Nothing) Then
             Return False
         End If
 
         'Check the Alias   
-        Dim workTag As SdtAlias = workSdtProperties.Elements(Of SdtAlias)().FirstOrDefault()
+        Dim workAlias As SdtAlias = workSdtProperties.Elements(Of SdtAlias)().FirstOrDefault()
         ' The control's display name (w:alias) must match. w:tag is not read.
-        Dim answerTag As SdtAlias = answerSdtProperties.Elements(Of SdtAlias)().FirstOrDefault()
-        If (workTag Is Nothing Xor answerTag Is Nothing) Then
+        Dim answerAlias As SdtAlias = answerSdtProperties.Elements(Of SdtAlias)().FirstOrDefault()
+        If (workAlias Is Nothing Xor answerAlias Is Nothing) Then
             Return False
         End If
 
-        If (workTag IsNot Nothing AndAlso answerTag IsNot Nothing) Then
-            If Not IsSameVal_OpenXmlSimpleType(workTag.Val, answerTag.Val, Nothing) Then
+        If (workAlias IsNot Nothing AndAlso answerAlias IsNot Nothing) Then
+            If Not IsSameVal_OpenXmlSimpleType(workAlias.Val, answerAlias.Val, Nothing) Then
                 Return False
             End If
         End If
