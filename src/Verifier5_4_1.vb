@@ -51,9 +51,9 @@ Public Class Verifier5_4_1
 	''' does; drawings without DocProperties are skipped.
 	''' </summary>
 	Public Function GetDrawingbyName(ByVal document As WordprocessingDocument, ByVal name As String) As Drawing
-		Dim workDrawings As IEnumerable(Of Drawing) = document.Body.Descendants(Of Drawing)()
+		Dim drawings As IEnumerable(Of Drawing) = document.Body.Descendants(Of Drawing)()
 		Dim wD As Drawing = Nothing
-		For Each d As Drawing In workDrawings
+		For Each d As Drawing In drawings
 			Dim docProperties As DocProperties = d.Descendants(Of DocProperties)().FirstOrDefault()
 			If docProperties Is Nothing Then
 				Continue For

@@ -145,27 +145,27 @@ Public Class Verifier5_5_3
 
         'ParagraphからNumberingPropertiesを作成する。
         If paragraph.ParagraphProperties Is Nothing Then Return Nothing
-        Dim workNumberingProperties As NumberingProperties = paragraph.ParagraphProperties.Elements(Of NumberingProperties)().FirstOrDefault()
-        If workNumberingProperties Is Nothing Then Return Nothing
+        Dim numberingProperties As NumberingProperties = paragraph.ParagraphProperties.Elements(Of NumberingProperties)().FirstOrDefault()
+        If numberingProperties Is Nothing Then Return Nothing
 
         '設定されたNumberingPropertiesを使用してAbstractNumIdを取得する。
-        Dim workNumbering As Numbering = DirectCast(document.NumberingDefinitionsPart.RootElement, Numbering)
+        Dim numbering As Numbering = DirectCast(document.NumberingDefinitionsPart.RootElement, Numbering)
         ' NumberingId is read without a null check, so numbered paragraphs must carry it.
-        Dim workNumberingInstance As NumberingInstance = workNumbering.Elements(Of NumberingInstance)() _
-            .FirstOrDefault(Function(ni) IsSameVal_OpenXmlSimpleType(ni.NumberID, workNumberingProperties.NumberingId.Val, Nothing))
-        If workNumberingInstance Is Nothing Then Return Nothing
-        Dim abstractNumId As AbstractNumId = workNumberingInstance.AbstractNumId
+        Dim numberingInstance As NumberingInstance = numbering.Elements(Of NumberingInstance)() _
+            .FirstOrDefault(Function(ni) IsSameVal_OpenXmlSimpleType(ni.NumberID, numberingProperties.NumberingId.Val, Nothing))
+        If numberingInstance Is Nothing Then Return Nothing
+        Dim abstractNumId As AbstractNumId = numberingInstance.AbstractNumId
         If abstractNumId Is Nothing Then Return Nothing
 
         'AbstractNumIdとNumberingLevelReferenceを使用してLevelオブジェクトを返す。
-        Dim workAbstractNum As AbstractNum = workNumbering.Elements(Of AbstractNum)() _
+        Dim abstractNum As AbstractNum = numbering.Elements(Of AbstractNum)() _
             .FirstOrDefault(Function(an) IsSameVal_OpenXmlSimpleType(an.AbstractNumberId, abstractNumId.Val, Nothing))
-        If workAbstractNum Is Nothing Then Return Nothing
-        Dim workNumberingLevelReference As NumberingLevelReference = workNumberingProperties.NumberingLevelReference
-        If workNumberingLevelReference Is Nothing Then Return Nothing
+        If abstractNum Is Nothing Then Return Nothing
+        Dim numberingLevelReference As NumberingLevelReference = numberingProperties.NumberingLevelReference
+        If numberingLevelReference Is Nothing Then Return Nothing
 
-        Return workAbstractNum.Elements(Of Level)() _
-            .FirstOrDefault(Function(l) IsSameVal_OpenXmlSimpleType(l.LevelIndex, workNumberingProperties.NumberingLevelReference.Val, Nothing))
+        Return abstractNum.Elements(Of Level)() _
+            .FirstOrDefault(Function(l) IsSameVal_OpenXmlSimpleType(l.LevelIndex, numberingProperties.NumberingLevelReference.Val, Nothing))
 
     End Function
 

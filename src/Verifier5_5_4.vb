@@ -95,12 +95,12 @@ Public Class Verifier5_5_4
         Dim workTable As Table = workParagraph.NextSibling(Of Table)()
         ' False is passed for the partial-match flag, unlike the other lookups, so the heading
         ' must match exactly.
-        Dim workParagraphFooter As Paragraph = WorkDocument.GetParagraph(AftertParagraphText, False, False, True)
+        Dim workAfterParagraph As Paragraph = WorkDocument.GetParagraph(AftertParagraphText, False, False, True)
         Dim workTableIndex As Integer = WorkDocument.Body.IndexOf(workTable)
-        Dim workParagraphFooterIndex As Integer = WorkDocument.Body.IndexOf(workParagraphFooter)
+        Dim workAfterParagraphIndex As Integer = WorkDocument.Body.IndexOf(workAfterParagraph)
         ' Returns False when the heading sits at or before the table, which means the table was
         ' placed after it.
-        If workParagraphFooterIndex <= workTableIndex Then Return False
+        If workAfterParagraphIndex <= workTableIndex Then Return False
 
         Return True
 

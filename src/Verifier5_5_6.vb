@@ -19,10 +19,10 @@ Public Class Verifier5_5_6
         If workParagraphList Is Nothing Then Return False
         If Not workParagraphList.Count = answerParagraphList.Count Then Return False
 
-        For count As Integer = 0 To workParagraphList.Count - 1
+        For index As Integer = 0 To workParagraphList.Count - 1
 
-            Dim work = workParagraphList(count)
-            Dim answer = answerParagraphList(count)
+            Dim work = workParagraphList(index)
+            Dim answer = answerParagraphList(index)
 
             ' A neighbour missing in one document must be missing in the other. When it is missing
             ' in both, that position is skipped.

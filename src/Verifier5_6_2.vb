@@ -35,10 +35,10 @@ Public Class Verifier5_6_2
         If workParagraphList Is Nothing Then Return False
         If Not workParagraphList.Count = answerParagraphList.Count Then Return False
 
-        For count As Integer = 0 To workParagraphList.Count - 1
+        For index As Integer = 0 To workParagraphList.Count - 1
 
-            Dim workPara = workParagraphList(count)
-            Dim answerPara = answerParagraphList(count)
+            Dim workPara = workParagraphList(index)
+            Dim answerPara = answerParagraphList(index)
 
             If Not IsSameParagraphLevel(workPara, answerPara) Then Return False
         Next

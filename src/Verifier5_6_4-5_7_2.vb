@@ -172,14 +172,14 @@ Public Class Verifier5_7_1
     ''' </summary>
     Private Function GetMokujiParagraphs(startParagraph As Paragraph) As IEnumerable(Of Paragraph)
 
-        Dim workMokujis As New List(Of Paragraph)
+        Dim mokujis As New List(Of Paragraph)
         Dim mokujiParagraph = startParagraph
         While mokujiParagraph IsNot Nothing AndAlso mokujiParagraph.GetFirstChild(Of Hyperlink) IsNot Nothing
-            workMokujis.Add(mokujiParagraph)
+            mokujis.Add(mokujiParagraph)
             mokujiParagraph = mokujiParagraph.NextSibling(Of Paragraph)
         End While
 
-        Return workMokujis
+        Return mokujis
 
     End Function
 

@@ -57,7 +57,7 @@ Dim workBodyFirstLevelParagraph As DocumentFormat.OpenXml.Wordprocessing.Paragra
 ' The picture's position is the index of its nearest enclosing paragraph among the
 ' body's children. Page placement is therefore judged by paragraph order, not by
 ' rendered layout.
-Dim workPictureSecitonIdx As Integer = WorkDocument.Body.IndexOf(workBodyFirstLevelParagraph)
+Dim workPictureParagraphIdx As Integer = WorkDocument.Body.IndexOf(workBodyFirstLevelParagraph)
 
 Dim workSecondPageStartPragraph As DocumentFormat.OpenXml.Wordprocessing.Paragraph = WorkDocument.GetParagraph(SecondPageStartText, True, False, True)
 Dim workSecondPageStartIdx As Integer = WorkDocument.Body.IndexOf(workSecondPageStartPragraph)
@@ -67,10 +67,10 @@ Dim workThurdPageStartIdx As Integer = WorkDocument.Body.IndexOf(workThurdPageSt
 
 ' Equal indexes pass, so the picture may sit in the paragraph that opens the second
 ' page.
-If workPictureSecitonIdx < workSecondPageStartIdx Then Return False
+If workPictureParagraphIdx < workSecondPageStartIdx Then Return False
 ' Here equality fails, so the picture may not share the third page's opening
 ' paragraph.
-If workThurdPageStartIdx <= workPictureSecitonIdx Then Return False
+If workThurdPageStartIdx <= workPictureParagraphIdx Then Return False
 
 If Not IsSamePosition(workDrawing, answerDrawing) Then
 Return False
