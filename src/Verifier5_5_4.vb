@@ -11,7 +11,7 @@ Public Class Verifier5_5_4
 #Region "定数、フィールド"
 
     Private Const BeforeParagraphText As String = "参考：都道府県別の摘採面積・生葉収穫量・荒茶生産量（上位12位まで）"
-    Private Const AftertParagraphText As String = "お茶の効能"
+    Private Const AfterParagraphText As String = "お茶の効能"
 
 #End Region
 
@@ -95,7 +95,7 @@ Public Class Verifier5_5_4
         Dim workTable As Table = workParagraph.NextSibling(Of Table)()
         ' False is passed for the partial-match flag, unlike the other lookups, so the heading
         ' must match exactly.
-        Dim workAfterParagraph As Paragraph = WorkDocument.GetParagraph(AftertParagraphText, False, False, True)
+        Dim workAfterParagraph As Paragraph = WorkDocument.GetParagraph(AfterParagraphText, False, False, True)
         Dim workTableIndex As Integer = WorkDocument.Body.IndexOf(workTable)
         Dim workAfterParagraphIndex As Integer = WorkDocument.Body.IndexOf(workAfterParagraph)
         ' Returns False when the heading sits at or before the table, which means the table was

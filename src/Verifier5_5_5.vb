@@ -15,7 +15,7 @@ Public Class Verifier5_5_5
     Protected Overrides Function VerifyInner() As Boolean
         ' Display settings are checked before any document content, so one wrong setting fails the
         ' task whatever the table holds.
-        If Not HasChechedEditMarks() Then Return False
+        If Not HasCheckedEditMarks() Then Return False
         ' 操作チェック
         Dim wrkTbl = WorkDocument.GetTables().FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(e) e.Text.Equals(TargetTableText)).Count > 0)
         Dim ansTbl = AnswerDocument.GetTables().FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(e) e.Text.Equals(TargetTableText)).Count > 0)
@@ -30,7 +30,7 @@ Public Class Verifier5_5_5
     ''' Every setting must read 0 except hidden text, which must read 1. The first mismatch returns
     ''' False.
     ''' </summary>
-    Private Function HasChechedEditMarks() As Boolean
+    Private Function HasCheckedEditMarks() As Boolean
 
         '編集記号のタブ文字(→) 
         Dim showTabs = Word2013Registry(Of Integer).ShowTabs.GetRegistoryInfo

@@ -59,18 +59,18 @@ Dim workBodyFirstLevelParagraph As DocumentFormat.OpenXml.Wordprocessing.Paragra
 ' rendered layout.
 Dim workPictureParagraphIdx As Integer = WorkDocument.Body.IndexOf(workBodyFirstLevelParagraph)
 
-Dim workSecondPageStartPragraph As DocumentFormat.OpenXml.Wordprocessing.Paragraph = WorkDocument.GetParagraph(SecondPageStartText, True, False, True)
-Dim workSecondPageStartIdx As Integer = WorkDocument.Body.IndexOf(workSecondPageStartPragraph)
+Dim workSecondPageStartParagraph As DocumentFormat.OpenXml.Wordprocessing.Paragraph = WorkDocument.GetParagraph(SecondPageStartText, True, False, True)
+Dim workSecondPageStartIdx As Integer = WorkDocument.Body.IndexOf(workSecondPageStartParagraph)
 
-Dim workThurdPageStartPragraph As DocumentFormat.OpenXml.Wordprocessing.Paragraph = WorkDocument.GetParagraph(ThirdPageStartText, False, False, True)
-Dim workThurdPageStartIdx As Integer = WorkDocument.Body.IndexOf(workThurdPageStartPragraph)
+Dim workThirdPageStartParagraph As DocumentFormat.OpenXml.Wordprocessing.Paragraph = WorkDocument.GetParagraph(ThirdPageStartText, False, False, True)
+Dim workThirdPageStartIdx As Integer = WorkDocument.Body.IndexOf(workThirdPageStartParagraph)
 
 ' Equal indexes pass, so the picture may sit in the paragraph that opens the second
 ' page.
 If workPictureParagraphIdx < workSecondPageStartIdx Then Return False
 ' Here equality fails, so the picture may not share the third page's opening
 ' paragraph.
-If workThurdPageStartIdx <= workPictureParagraphIdx Then Return False
+If workThirdPageStartIdx <= workPictureParagraphIdx Then Return False
 
 If Not IsSamePosition(workDrawing, answerDrawing) Then
 Return False
@@ -296,43 +296,43 @@ Return True
 End If
 
 Dim workReflection As DocumentFormat.OpenXml.Drawing.Reflection = workEffectLst.Reflection
-Dim answarReflection As DocumentFormat.OpenXml.Drawing.Reflection = answerEffectLst.Reflection
-If workReflection Is Nothing Xor answarReflection Is Nothing Then
+Dim answerReflection As DocumentFormat.OpenXml.Drawing.Reflection = answerEffectLst.Reflection
+If workReflection Is Nothing Xor answerReflection Is Nothing Then
 Return False
-Else If workReflection Is Nothing AndAlso answarReflection Is Nothing Then
+Else If workReflection Is Nothing AndAlso answerReflection Is Nothing Then
 Return True
 End If
 
-If Not IsSameVal_OpenXmlSimpleType(workReflection.Alignment, answarReflection.Alignment, Nothing) Then
+If Not IsSameVal_OpenXmlSimpleType(workReflection.Alignment, answerReflection.Alignment, Nothing) Then
 Return False
 End If
 
-If Not IsSameVal_OpenXmlSimpleType(workReflection.BlurRadius, answarReflection.BlurRadius, Nothing) Then
+If Not IsSameVal_OpenXmlSimpleType(workReflection.BlurRadius, answerReflection.BlurRadius, Nothing) Then
 Return False
 End If
 
-If Not IsSameVal_OpenXmlSimpleType(workReflection.Direction, answarReflection.Direction, Nothing) Then
+If Not IsSameVal_OpenXmlSimpleType(workReflection.Direction, answerReflection.Direction, Nothing) Then
 Return False
 End If
 
-If Not IsSameVal_OpenXmlSimpleType(workReflection.Distance, answarReflection.Distance, Nothing) Then
+If Not IsSameVal_OpenXmlSimpleType(workReflection.Distance, answerReflection.Distance, Nothing) Then
 Return False
 End If
 
-If Not IsSameVal_OpenXmlSimpleType(workReflection.EndPosition, answarReflection.EndPosition, Nothing) Then
+If Not IsSameVal_OpenXmlSimpleType(workReflection.EndPosition, answerReflection.EndPosition, Nothing) Then
 Return False
 End If
 
-If Not IsSameVal_OpenXmlSimpleType(workReflection.RotateWithShape, answarReflection.RotateWithShape, Nothing) Then
+If Not IsSameVal_OpenXmlSimpleType(workReflection.RotateWithShape, answerReflection.RotateWithShape, Nothing) Then
 Return False
 End If
 
 ' x：半透明
-If Not IsSameVal_OpenXmlSimpleType(workReflection.StartOpacity, answarReflection.StartOpacity, Nothing) Then
+If Not IsSameVal_OpenXmlSimpleType(workReflection.StartOpacity, answerReflection.StartOpacity, Nothing) Then
 Return False
 End If
 
-If Not IsSameVal_OpenXmlSimpleType(workReflection.VerticalRatio, answarReflection.VerticalRatio, Nothing) Then
+If Not IsSameVal_OpenXmlSimpleType(workReflection.VerticalRatio, answerReflection.VerticalRatio, Nothing) Then
 Return False
 End If
 
