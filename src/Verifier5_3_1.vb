@@ -19,11 +19,11 @@ Public Class Verifier5_3_1
         End If
 
         Dim answerTable As Table = AnswerDocument.GetTables().FirstOrDefault(Function(t) t.Descendants(Of TableCaption).FirstOrDefault(Function(tc) tc.Val.Value.Equals(CaptionText)) IsNot Nothing)
-        Dim tp1 = workTable.Elements(Of TableProperties).FirstOrDefault()
-        Dim tp2 = answerTable.Elements(Of TableProperties).FirstOrDefault()
+        Dim workTableProperties = workTable.Elements(Of TableProperties).FirstOrDefault()
+        Dim answerTableProperties = answerTable.Elements(Of TableProperties).FirstOrDefault()
 
         ' Only the alt-text description is graded, and it must equal the answer table's value.
-        If Not MyBase.IsSameVal_OpenXmlLeafElement(Of TableDescription)(tp1.TableDescription, tp2.TableDescription) Then
+        If Not MyBase.IsSameVal_OpenXmlLeafElement(Of TableDescription)(workTableProperties.TableDescription, answerTableProperties.TableDescription) Then
             Return False
         End If
 

@@ -26,17 +26,17 @@ Public Class Verifier5_4_1
         If workDrawing Is Nothing Then Return False
 
 		' The caption must be the next paragraph sibling of the paragraph that holds the drawing.
-		Dim workPar1 As Paragraph = workDrawing.Ancestors(Of Paragraph)().FirstOrDefault().NextSibling(Of Paragraph)()
-		Dim answerPar1 As Paragraph = answerDrawing.Ancestors(Of Paragraph)().FirstOrDefault().NextSibling(Of Paragraph)()
+		Dim workCaptionParagraph As Paragraph = workDrawing.Ancestors(Of Paragraph)().FirstOrDefault().NextSibling(Of Paragraph)()
+		Dim answerCaptionParagraph As Paragraph = answerDrawing.Ancestors(Of Paragraph)().FirstOrDefault().NextSibling(Of Paragraph)()
 
-		If workPar1 Is Nothing Then Return False
+		If workCaptionParagraph Is Nothing Then Return False
 
 		' InnerText includes the field's result text, so the number must already appear in the
 		' paragraph.
-		If TargetTextList.Contains(workPar1.InnerText) = False Then Return False
+		If TargetTextList.Contains(workCaptionParagraph.InnerText) = False Then Return False
 
-		Dim workField As SimpleField = workPar1.Descendants(Of SimpleField)().FirstOrDefault()
-		Dim answerField As SimpleField = answerPar1.Descendants(Of SimpleField)().FirstOrDefault()
+		Dim workField As SimpleField = workCaptionParagraph.Descendants(Of SimpleField)().FirstOrDefault()
+		Dim answerField As SimpleField = answerCaptionParagraph.Descendants(Of SimpleField)().FirstOrDefault()
 
 		If workField Is Nothing Then Return False
 		' Field instructions are compared as exact strings, so any difference in spacing or
@@ -52,17 +52,17 @@ Public Class Verifier5_4_1
 	''' </summary>
 	Public Function GetDrawingbyName(ByVal document As WordprocessingDocument, ByVal name As String) As Drawing
 		Dim drawings As IEnumerable(Of Drawing) = document.Body.Descendants(Of Drawing)()
-		Dim wD As Drawing = Nothing
+		Dim foundDrawing As Drawing = Nothing
 		For Each d As Drawing In drawings
 			Dim docProperties As DocProperties = d.Descendants(Of DocProperties)().FirstOrDefault()
 			If docProperties Is Nothing Then
 				Continue For
 			End If
 			If name.Equals(docProperties.Name) Then
-				wD = d
+				foundDrawing = d
 				Exit For
 			End If
 		Next
-		Return wD
+		Return foundDrawing
 	End Function
 End Class

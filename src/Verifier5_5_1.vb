@@ -69,8 +69,8 @@ Public Class Verifier5_5_1
         Dim answerDocDefault As DocDefaults = Me.AnswerDocument.Body.Descendants(Of DocDefaults)().FirstOrDefault()
 
         ' 対象ドキュメント内のスタイル名を取得
-        Dim work_Dotx_Styles As IEnumerable(Of Style) = Me.WorkDocument.GetStyles()
-        Dim answer_Dotx_Styles As IEnumerable(Of Style) = Me.AnswerDocument.GetStyles()
+        Dim workStyles As IEnumerable(Of Style) = Me.WorkDocument.GetStyles()
+        Dim answerStyles As IEnumerable(Of Style) = Me.AnswerDocument.GetStyles()
 
         ' スタイル名が一致している場合、書式が同一であること
         For Each styleName As String In StyleNames
@@ -78,8 +78,8 @@ Public Class Verifier5_5_1
             ' Only the first style whose name matches exactly, case included, is used. Styles
             ' without a name element are skipped, and later styles with the same name are never
             ' compared.
-            Dim workStyle As Style = work_Dotx_Styles.FirstOrDefault(Function(s) s.StyleName IsNot Nothing AndAlso s.StyleName.Val.Value.Equals(styleName))
-            Dim ansStyle As Style = answer_Dotx_Styles.FirstOrDefault(Function(s) s.StyleName IsNot Nothing AndAlso s.StyleName.Val.Value.Equals(styleName))
+            Dim workStyle As Style = workStyles.FirstOrDefault(Function(s) s.StyleName IsNot Nothing AndAlso s.StyleName.Val.Value.Equals(styleName))
+            Dim ansStyle As Style = answerStyles.FirstOrDefault(Function(s) s.StyleName IsNot Nothing AndAlso s.StyleName.Val.Value.Equals(styleName))
 
             ' 作問者側にない場合 OR 解答側にない場合 返す
             If (workStyle Is Nothing) Xor (ansStyle Is Nothing) Then

@@ -90,19 +90,19 @@ Public Class Verifier5_5_5
                 ' Run texts are joined so that the same cell text split into different runs still
                 ' compares equal. Formatting is ignored.
                 Dim wrkTxts = wrkCell.Descendants(Of Text)
-                Dim sb = New System.Text.StringBuilder
+                Dim wrkText = New System.Text.StringBuilder
                 For Each txt In wrkTxts
-                    sb.Append(txt.Text)
+                    wrkText.Append(txt.Text)
                 Next
 
                 Dim ansTxts = ansCell.Descendants(Of Text)
-                Dim sb2 = New System.Text.StringBuilder
+                Dim ansText = New System.Text.StringBuilder
                 For Each txt In ansTxts
-                    sb2.Append(txt.Text)
+                    ansText.Append(txt.Text)
                 Next
                 ' String.Equals is ordinal and case-sensitive, so a difference in spacing or
                 ' character width fails.
-                If Not sb.ToString().Equals(sb2.ToString()) Then Return False
+                If Not wrkText.ToString().Equals(ansText.ToString()) Then Return False
 
             Next
         Next

@@ -86,20 +86,20 @@ Public Class Verifier5_6_5
 
     Protected Overrides Function VerifyInner() As Boolean
 
-        Dim checkItems =
+        Dim previousTextParagraphs =
             From p In Me.WorkDocument.Body.Elements(Of Paragraph)
             Where p.InnerText.Contains(Verifier5_6_5.PreviousText)
         ' Any remaining occurrence of PreviousText fails, even if TargetText is also present.
-        If checkItems.Count > 0 Then
+        If previousTextParagraphs.Count > 0 Then
             Return False
         End If
 
-        Dim checkItems2 =
+        Dim targetTextParagraphs =
             From p In Me.WorkDocument.Body.Elements(Of Paragraph)
             Where p.InnerText.Contains(Verifier5_6_5.TargetText)
         ' Also requires TargetText to appear, so deleting the old word without replacing it is not
         ' enough.
-        If checkItems2.Count <= 0 Then
+        If targetTextParagraphs.Count <= 0 Then
             Return False
         End If
 
@@ -227,19 +227,19 @@ Public Class Verifier5_7_2
     ''' Only the first RunProperties of each run is used. A run without properties on either side
     ''' fails.
     ''' </summary>
-    Private Function Compare(arg0 As Run, arg1 As Run) As Boolean
-        Dim runProp0 = arg0.Descendants(Of RunProperties).FirstOrDefault
-        Dim runProp1 = arg1.Descendants(Of RunProperties).FirstOrDefault
+    Private Function Compare(workRun As Run, answerRun As Run) As Boolean
+        Dim workRunProperties = workRun.Descendants(Of RunProperties).FirstOrDefault
+        Dim answerRunProperties = answerRun.Descendants(Of RunProperties).FirstOrDefault
 
-        If runProp0 Is Nothing OrElse runProp1 Is Nothing Then Return False
+        If workRunProperties Is Nothing OrElse answerRunProperties Is Nothing Then Return False
 
         ' Color is compared only when both runs set it, so a color missing on one side does not
         ' fail the check.
-        If runProp0.Color IsNot Nothing AndAlso runProp1.Color IsNot Nothing AndAlso Not runProp0.Color.Val.Value.Equals(runProp1.Color.Val.Value) Then Return False
+        If workRunProperties.Color IsNot Nothing AndAlso answerRunProperties.Color IsNot Nothing AndAlso Not workRunProperties.Color.Val.Value.Equals(answerRunProperties.Color.Val.Value) Then Return False
 
-        If Not Me.Compare(runProp0.Shadow14, runProp1.Shadow14) Then Return False
+        If Not Me.Compare(workRunProperties.Shadow14, answerRunProperties.Shadow14) Then Return False
 
-        If Not Me.Compare(runProp0.TextOutlineEffect, runProp1.TextOutlineEffect) Then Return False
+        If Not Me.Compare(workRunProperties.TextOutlineEffect, answerRunProperties.TextOutlineEffect) Then Return False
 
         Return True
     End Function
