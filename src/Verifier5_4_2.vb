@@ -46,7 +46,7 @@ Public Class Verifier5_4_2
                 ' columns only matches another cell spanning 3.
                 If (workCell.TableCellProperties.GridSpan Is Nothing) Xor (answerCell.TableCellProperties.GridSpan Is Nothing) Then Return False
                 If Not ((workCell.TableCellProperties.GridSpan Is Nothing) And (answerCell.TableCellProperties.GridSpan Is Nothing)) Then
-                    If Not IsSameVal_OpenXmlSimpleType(CType(workCell.TableCellProperties.GridSpan, DecimalNumberType).Val, CType(answerCell.TableCellProperties.GridSpan, DecimalNumberType).Val, Nothing) Then Return False
+                    If Not IsSameVal_OpenXmlSimpleType(workCell.TableCellProperties.GridSpan.Val, answerCell.TableCellProperties.GridSpan.Val, Nothing) Then Return False
                 End If
                 If (workCell.TableCellProperties.TableCellVerticalAlignment Is Nothing) Xor (answerCell.TableCellProperties.TableCellVerticalAlignment Is Nothing) Then Return False
                 If Not ((workCell.TableCellProperties.TableCellVerticalAlignment Is Nothing) And (answerCell.TableCellProperties.TableCellVerticalAlignment Is Nothing)) Then
