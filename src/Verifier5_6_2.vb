@@ -127,9 +127,8 @@ Public Class Verifier5_6_2
 
         ' Example: numId 3 pointing to abstractNum 1 with ilvl 0 yields abstractNum 1's lvl with
         ' index 0.
-        Dim level = absNum.Elements(Of Level).FirstOrDefault(Function(l) IsSameVal_OpenXmlSimpleType(l.LevelIndex, numPro.NumberingLevelReference.Val))
+        Return absNum.Elements(Of Level).FirstOrDefault(Function(l) IsSameVal_OpenXmlSimpleType(l.LevelIndex, numPro.NumberingLevelReference.Val))
 
-        Return level
     End Function
 
 End Class
