@@ -43,27 +43,27 @@ Public Class Verifier5_6_4
     Private Function IsSamePageBorders(workSectionProperties As SectionProperties, answerSectionProperties As SectionProperties) As Boolean
 
         If workSectionProperties Is Nothing Then Return False
-        Dim workpageBorders = workSectionProperties.Elements(Of PageBorders)().FirstOrDefault()
+        Dim workPageBorders = workSectionProperties.Elements(Of PageBorders)().FirstOrDefault()
 
-        If workpageBorders Is Nothing Then Return False
+        If workPageBorders Is Nothing Then Return False
 
         Dim answerPageBorders = answerSectionProperties.Elements(Of PageBorders)().FirstOrDefault
 
-        If Not Me.IsSameVal_OpenXmlSimpleType(workpageBorders.OffsetFrom, answerPageBorders.OffsetFrom, Nothing) Then Return False
+        If Not Me.IsSameVal_OpenXmlSimpleType(workPageBorders.OffsetFrom, answerPageBorders.OffsetFrom, Nothing) Then Return False
 
-        Dim workTopBorder = workpageBorders.TopBorder
+        Dim workTopBorder = workPageBorders.TopBorder
         Dim answerTopBorder = answerPageBorders.TopBorder
         If Not Me.IsSameBorder(workTopBorder, answerTopBorder) Then Return False
 
-        Dim workLeftBorder = workpageBorders.LeftBorder
+        Dim workLeftBorder = workPageBorders.LeftBorder
         Dim answerLeftBorder = answerPageBorders.LeftBorder
         If Not Me.IsSameBorder(workLeftBorder, answerLeftBorder) Then Return False
 
-        Dim workBottomBorder = workpageBorders.BottomBorder
+        Dim workBottomBorder = workPageBorders.BottomBorder
         Dim answerBottomBorder = answerPageBorders.BottomBorder
         If Not Me.IsSameBorder(workBottomBorder, answerBottomBorder) Then Return False
 
-        Dim workRightBorder = workpageBorders.RightBorder
+        Dim workRightBorder = workPageBorders.RightBorder
         Dim answerRightBorder = answerPageBorders.RightBorder
         If Not Me.IsSameBorder(workRightBorder, answerRightBorder) Then Return False
 
