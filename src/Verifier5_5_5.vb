@@ -15,7 +15,7 @@ Public Class Verifier5_5_5
     Protected Overrides Function VerifyInner() As Boolean
         ' Display settings are checked before any document content, so one wrong setting fails the
         ' task whatever the table holds.
-        If Not HasChechedEditMarks() Then Return False
+        If Not HasCheckedEditMarks() Then Return False
         ' 操作チェック
         Dim wrkTbl = WorkDocument.GetTables().FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(e) e.Text.Equals(TargetTableText)).Count > 0)
         Dim ansTbl = AnswerDocument.GetTables().FirstOrDefault(Function(t) t.Descendants(Of Text).Where(Function(e) e.Text.Equals(TargetTableText)).Count > 0)
@@ -30,7 +30,7 @@ Public Class Verifier5_5_5
     ''' Every setting must read 0 except hidden text, which must read 1. The first mismatch returns
     ''' False.
     ''' </summary>
-    Private Function HasChechedEditMarks() As Boolean
+    Private Function HasCheckedEditMarks() As Boolean
 
         '編集記号のタブ文字(→) 
         Dim showTabs = Word2013Registry(Of Integer).ShowTabs.GetRegistoryInfo
@@ -90,19 +90,19 @@ Public Class Verifier5_5_5
                 ' Run texts are joined so that the same cell text split into different runs still
                 ' compares equal. Formatting is ignored.
                 Dim wrkTxts = wrkCell.Descendants(Of Text)
-                Dim sb = New System.Text.StringBuilder
+                Dim wrkText = New System.Text.StringBuilder
                 For Each txt In wrkTxts
-                    sb.Append(txt.Text)
+                    wrkText.Append(txt.Text)
                 Next
 
                 Dim ansTxts = ansCell.Descendants(Of Text)
-                Dim sb2 = New System.Text.StringBuilder
+                Dim ansText = New System.Text.StringBuilder
                 For Each txt In ansTxts
-                    sb2.Append(txt.Text)
+                    ansText.Append(txt.Text)
                 Next
                 ' String.Equals is ordinal and case-sensitive, so a difference in spacing or
                 ' character width fails.
-                If Not sb.ToString().Equals(sb2.ToString()) Then Return False
+                If Not wrkText.ToString().Equals(ansText.ToString()) Then Return False
 
             Next
         Next

@@ -35,10 +35,10 @@ Public Class Verifier5_6_2
         If workParagraphList Is Nothing Then Return False
         If Not workParagraphList.Count = answerParagraphList.Count Then Return False
 
-        For count As Integer = 0 To workParagraphList.Count - 1
+        For index As Integer = 0 To workParagraphList.Count - 1
 
-            Dim workPara = workParagraphList(count)
-            Dim answerPara = answerParagraphList(count)
+            Dim workPara = workParagraphList(index)
+            Dim answerPara = answerParagraphList(index)
 
             If Not IsSameParagraphLevel(workPara, answerPara) Then Return False
         Next
@@ -127,9 +127,8 @@ Public Class Verifier5_6_2
 
         ' Example: numId 3 pointing to abstractNum 1 with ilvl 0 yields abstractNum 1's lvl with
         ' index 0.
-        Dim level = absNum.Elements(Of Level).FirstOrDefault(Function(l) IsSameVal_OpenXmlSimpleType(l.LevelIndex, numPro.NumberingLevelReference.Val))
+        Return absNum.Elements(Of Level).FirstOrDefault(Function(l) IsSameVal_OpenXmlSimpleType(l.LevelIndex, numPro.NumberingLevelReference.Val))
 
-        Return level
     End Function
 
 End Class
