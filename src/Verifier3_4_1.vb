@@ -94,29 +94,29 @@ Public Class Verifier3_4_1
 
     End Function
 
-    Private Overloads Function Compare(arg0 As Run, arg1 As Run) As Boolean
+    Private Overloads Function Compare(workRun As Run, answerRun As Run) As Boolean
 
-        Dim properties0 As RunProperties = arg0.Descendants(Of RunProperties).FirstOrDefault()
-        Dim properties1 As RunProperties = arg1.Descendants(Of RunProperties).FirstOrDefault()
+        Dim workRunProperties As RunProperties = workRun.Descendants(Of RunProperties).FirstOrDefault()
+        Dim answerRunProperties As RunProperties = answerRun.Descendants(Of RunProperties).FirstOrDefault()
         ' A run with no properties fails, even when the answer's run also has none.
-        If properties0 Is Nothing OrElse properties1 Is Nothing Then
+        If workRunProperties Is Nothing OrElse answerRunProperties Is Nothing Then
             Return False
         End If
 
         '文字色
-        If (properties0.Color IsNot Nothing) AndAlso (properties1.Color IsNot Nothing) Then
-            If Not properties0.Color.Val.Value.Equals(properties1.Color.Val.Value) Then
+        If (workRunProperties.Color IsNot Nothing) AndAlso (answerRunProperties.Color IsNot Nothing) Then
+            If Not workRunProperties.Color.Val.Value.Equals(answerRunProperties.Color.Val.Value) Then
                 Return False
             End If
         End If
 
         '文字に影を付ける
-        If Not Compare(properties0.Shadow14, properties1.Shadow14) Then
+        If Not Compare(workRunProperties.Shadow14, answerRunProperties.Shadow14) Then
             Return False
         End If
 
         '文字のアウトラインを設定する
-        If Not Compare(properties0.TextOutlineEffect, properties1.TextOutlineEffect) Then
+        If Not Compare(workRunProperties.TextOutlineEffect, answerRunProperties.TextOutlineEffect) Then
             Return False
         End If
 
@@ -128,36 +128,36 @@ Public Class Verifier3_4_1
     ''' Two absent shadows match and one absent shadow fails. Otherwise the alignment, blur,
     ''' distance, direction, element name and RGB colour must all be equal.
     ''' </summary>
-    Private Overloads Function Compare(arg0 As DocumentFormat.OpenXml.Office2010.Word.Shadow, arg1 As DocumentFormat.OpenXml.Office2010.Word.Shadow) As Boolean
-        If arg0 Is Nothing AndAlso arg1 Is Nothing Then
+    Private Overloads Function Compare(workShadow As DocumentFormat.OpenXml.Office2010.Word.Shadow, answerShadow As DocumentFormat.OpenXml.Office2010.Word.Shadow) As Boolean
+        If workShadow Is Nothing AndAlso answerShadow Is Nothing Then
             Return True
-        ElseIf arg0 Is Nothing Then
+        ElseIf workShadow Is Nothing Then
             Return False
-        ElseIf arg1 Is Nothing Then
-            Return False
-        End If
-
-        If Not arg0.Alignment.Value.Equals(arg1.Alignment.Value) Then
+        ElseIf answerShadow Is Nothing Then
             Return False
         End If
 
-        If Not arg0.BlurRadius.Value.Equals(arg1.BlurRadius.Value) Then
+        If Not workShadow.Alignment.Value.Equals(answerShadow.Alignment.Value) Then
             Return False
         End If
 
-        If Not arg0.DistanceFromText.Value.Equals(arg1.DistanceFromText.Value) Then
+        If Not workShadow.BlurRadius.Value.Equals(answerShadow.BlurRadius.Value) Then
             Return False
         End If
 
-        If Not arg0.DirectionAngle.Value.Equals(arg1.DirectionAngle.Value) Then
+        If Not workShadow.DistanceFromText.Value.Equals(answerShadow.DistanceFromText.Value) Then
             Return False
         End If
 
-        If Not arg0.XmlQualifiedName.Equals(arg1.XmlQualifiedName) Then
+        If Not workShadow.DirectionAngle.Value.Equals(answerShadow.DirectionAngle.Value) Then
             Return False
         End If
 
-        If Not arg0.RgbColorModelHex.Val.Value.Equals(arg1.RgbColorModelHex.Val.Value) Then
+        If Not workShadow.XmlQualifiedName.Equals(answerShadow.XmlQualifiedName) Then
+            Return False
+        End If
+
+        If Not workShadow.RgbColorModelHex.Val.Value.Equals(answerShadow.RgbColorModelHex.Val.Value) Then
             Return False
         End If
 
@@ -168,33 +168,33 @@ Public Class Verifier3_4_1
     ''' Uses the same rule for absent outlines as for shadows. The outline must match in
     ''' alignment, cap type, compound type and width, and its fill is not compared.
     ''' </summary>
-    Private Overloads Function Compare(arg0 As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect, arg1 As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect) As Boolean
-        If arg0 Is Nothing AndAlso arg1 Is Nothing Then
+    Private Overloads Function Compare(workOutline As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect, answerOutline As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect) As Boolean
+        If workOutline Is Nothing AndAlso answerOutline Is Nothing Then
             Return True
-        ElseIf arg0 Is Nothing Then
+        ElseIf workOutline Is Nothing Then
             Return False
-        ElseIf arg1 Is Nothing Then
-            Return False
-        End If
-
-        If Not arg0.Alignment.Value.Equals(arg1.Alignment.Value) Then
+        ElseIf answerOutline Is Nothing Then
             Return False
         End If
 
-        If Not arg0.CapType.Value.Equals(arg1.CapType.Value) Then
+        If Not workOutline.Alignment.Value.Equals(answerOutline.Alignment.Value) Then
             Return False
         End If
 
-        If Not arg0.Compound.Value.Equals(arg1.Compound.Value) Then
+        If Not workOutline.CapType.Value.Equals(answerOutline.CapType.Value) Then
+            Return False
+        End If
+
+        If Not workOutline.Compound.Value.Equals(answerOutline.Compound.Value) Then
             Return False
         End If
 
         ' LineWidth is in EMUs at 12700 per point, so 9525 means 0.75 pt.
-        If Not arg0.LineWidth.Value.Equals(arg1.LineWidth.Value) Then
+        If Not workOutline.LineWidth.Value.Equals(answerOutline.LineWidth.Value) Then
             Return False
         End If
 
-        If Not arg0.XmlQualifiedName.Equals(arg1.XmlQualifiedName) Then
+        If Not workOutline.XmlQualifiedName.Equals(answerOutline.XmlQualifiedName) Then
             Return False
         End If
 

@@ -247,25 +247,25 @@ Public Class Verifier5_7_2
     ''' <summary>
     ''' A shadow absent on both sides counts as a match, while one absent on only one side fails.
     ''' </summary>
-    Private Function Compare(arg0 As DocumentFormat.OpenXml.Office2010.Word.Shadow, arg1 As DocumentFormat.OpenXml.Office2010.Word.Shadow) As Boolean
-        If arg0 Is Nothing AndAlso arg1 Is Nothing Then Return True
-        If arg0 Is Nothing Then Return False
-        If arg1 Is Nothing Then Return False
+    Private Function Compare(workShadow As DocumentFormat.OpenXml.Office2010.Word.Shadow, answerShadow As DocumentFormat.OpenXml.Office2010.Word.Shadow) As Boolean
+        If workShadow Is Nothing AndAlso answerShadow Is Nothing Then Return True
+        If workShadow Is Nothing Then Return False
+        If answerShadow Is Nothing Then Return False
 
-        If Not Me.IsSameVal_OpenXmlSimpleType(arg0.Alignment, arg1.Alignment, Nothing) Then Return False
+        If Not Me.IsSameVal_OpenXmlSimpleType(workShadow.Alignment, answerShadow.Alignment, Nothing) Then Return False
 
-        If Not Me.IsSameVal_OpenXmlSimpleType(arg0.BlurRadius, arg1.BlurRadius, Nothing) Then Return False
+        If Not Me.IsSameVal_OpenXmlSimpleType(workShadow.BlurRadius, answerShadow.BlurRadius, Nothing) Then Return False
 
-        If Not Me.IsSameVal_OpenXmlSimpleType(arg0.DistanceFromText, arg1.DistanceFromText, Nothing) Then Return False
+        If Not Me.IsSameVal_OpenXmlSimpleType(workShadow.DistanceFromText, answerShadow.DistanceFromText, Nothing) Then Return False
 
-        If Not Me.IsSameVal_OpenXmlSimpleType(arg0.DirectionAngle, arg1.DirectionAngle, Nothing) Then Return False
+        If Not Me.IsSameVal_OpenXmlSimpleType(workShadow.DirectionAngle, answerShadow.DirectionAngle, Nothing) Then Return False
 
-        If Not arg0.XmlQualifiedName.Equals(arg1.XmlQualifiedName) Then Return False
+        If Not workShadow.XmlQualifiedName.Equals(answerShadow.XmlQualifiedName) Then Return False
 
         ' Fails when exactly one shadow has an RGB color. When both lack one, that part passes.
-        If (arg0.RgbColorModelHex Is Nothing Xor arg1.RgbColorModelHex Is Nothing) Then Return False
-        If arg0.RgbColorModelHex IsNot Nothing AndAlso arg1.RgbColorModelHex IsNot Nothing Then
-            If Not Me.IsSameVal_OpenXmlSimpleType(arg0.RgbColorModelHex.Val, arg1.RgbColorModelHex.Val, Nothing) Then Return False
+        If (workShadow.RgbColorModelHex Is Nothing Xor answerShadow.RgbColorModelHex Is Nothing) Then Return False
+        If workShadow.RgbColorModelHex IsNot Nothing AndAlso answerShadow.RgbColorModelHex IsNot Nothing Then
+            If Not Me.IsSameVal_OpenXmlSimpleType(workShadow.RgbColorModelHex.Val, answerShadow.RgbColorModelHex.Val, Nothing) Then Return False
         End If
 
         Return True
@@ -276,38 +276,38 @@ Public Class Verifier5_7_2
     ''' Uses the same absence rule as the shadow. Alignment, cap type, compound type and line width
     ''' must then be equal.
     ''' </summary>
-    Private Function Compare(arg0 As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect, arg1 As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect) As Boolean
+    Private Function Compare(workOutline As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect, answerOutline As DocumentFormat.OpenXml.Office2010.Word.TextOutlineEffect) As Boolean
 
 
-        If arg0 Is Nothing AndAlso arg1 Is Nothing Then Return True
-        If arg0 Is Nothing Then Return False
-        If arg1 Is Nothing Then Return False
+        If workOutline Is Nothing AndAlso answerOutline Is Nothing Then Return True
+        If workOutline Is Nothing Then Return False
+        If answerOutline Is Nothing Then Return False
 
-        If Not arg0.Alignment.Value.Equals(arg1.Alignment.Value) Then Return False
+        If Not workOutline.Alignment.Value.Equals(answerOutline.Alignment.Value) Then Return False
 
-        If Not arg0.CapType.Value.Equals(arg1.CapType.Value) Then Return False
+        If Not workOutline.CapType.Value.Equals(answerOutline.CapType.Value) Then Return False
 
-        If Not arg0.Compound.Value.Equals(arg1.Compound.Value) Then Return False
+        If Not workOutline.Compound.Value.Equals(answerOutline.Compound.Value) Then Return False
 
-        If Not arg0.LineWidth.Value.Equals(arg1.LineWidth.Value) Then Return False
+        If Not workOutline.LineWidth.Value.Equals(answerOutline.LineWidth.Value) Then Return False
 
-        If Not arg0.XmlQualifiedName.Equals(arg1.XmlQualifiedName) Then Return False
+        If Not workOutline.XmlQualifiedName.Equals(answerOutline.XmlQualifiedName) Then Return False
 
-        If Not arg0.XmlQualifiedName.Equals(arg1.XmlQualifiedName) Then Return False
+        If Not workOutline.XmlQualifiedName.Equals(answerOutline.XmlQualifiedName) Then Return False
 
-        Dim arg0SolidColorFillProperties = arg0.Elements(Of DocumentFormat.OpenXml.Office2010.Word.SolidColorFillProperties).FirstOrDefault
-        Dim arg1SolidColorFillProperties = arg1.Elements(Of DocumentFormat.OpenXml.Office2010.Word.SolidColorFillProperties).FirstOrDefault
+        Dim workSolidColorFillProperties = workOutline.Elements(Of DocumentFormat.OpenXml.Office2010.Word.SolidColorFillProperties).FirstOrDefault
+        Dim answerSolidColorFillProperties = answerOutline.Elements(Of DocumentFormat.OpenXml.Office2010.Word.SolidColorFillProperties).FirstOrDefault
 
         ' Fill presence must agree. If only one outline has a solid fill, the check fails.
-        If (arg0SolidColorFillProperties Is Nothing Xor arg1SolidColorFillProperties Is Nothing) Then Return False
+        If (workSolidColorFillProperties Is Nothing Xor answerSolidColorFillProperties Is Nothing) Then Return False
 
-        If arg0SolidColorFillProperties IsNot Nothing AndAlso arg1SolidColorFillProperties IsNot Nothing Then
+        If workSolidColorFillProperties IsNot Nothing AndAlso answerSolidColorFillProperties IsNot Nothing Then
 
-            If (arg0SolidColorFillProperties.RgbColorModelHex Is Nothing Xor arg1SolidColorFillProperties.RgbColorModelHex Is Nothing) Then
+            If (workSolidColorFillProperties.RgbColorModelHex Is Nothing Xor answerSolidColorFillProperties.RgbColorModelHex Is Nothing) Then
                 Return False
             End If
-            If arg0SolidColorFillProperties.RgbColorModelHex IsNot Nothing AndAlso arg1SolidColorFillProperties.RgbColorModelHex IsNot Nothing Then
-                If Not Me.IsSameVal_OpenXmlSimpleType(arg0SolidColorFillProperties.RgbColorModelHex.Val, arg1SolidColorFillProperties.RgbColorModelHex.Val, Nothing) Then Return False
+            If workSolidColorFillProperties.RgbColorModelHex IsNot Nothing AndAlso answerSolidColorFillProperties.RgbColorModelHex IsNot Nothing Then
+                If Not Me.IsSameVal_OpenXmlSimpleType(workSolidColorFillProperties.RgbColorModelHex.Val, answerSolidColorFillProperties.RgbColorModelHex.Val, Nothing) Then Return False
 
             End If
         End If
