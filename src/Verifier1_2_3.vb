@@ -108,14 +108,14 @@ Public Class Verifier1_2_3
     Private Function PickSchemeColorValues(fillColorList As FillColorList) As List(Of SchemeColorValues)
         ' Keeps each scheme colour once, in first-seen order; only SchemeColor children are read,
         ' so other colour kinds in the list are not collected.
-        Dim ret = New List(Of SchemeColorValues)
+        Dim schemeColors = New List(Of SchemeColorValues)
         fillColorList.Elements(Of SchemeColor)().ToList() _
             .ForEach(Sub(sc)
-                         If Not ret.Contains(sc.Val) Then
-                             ret.Add(sc.Val)
+                         If Not schemeColors.Contains(sc.Val) Then
+                             schemeColors.Add(sc.Val)
                          End If
                      End Sub)
-        Return ret
+        Return schemeColors
     End Function
 
 End Class

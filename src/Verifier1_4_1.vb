@@ -15,11 +15,11 @@ Public Class Verifier1_4_1
     Private Shared ReadOnly MeanTexts As New List(Of String)({"図  SEQ 図 \* ARABIC 2ロシアンブルー", "図 2ロシアンブルー"})
 
     Protected Overrides Function VerifyInner() As Boolean
-        Dim dWork As DocumentFormat.OpenXml.Wordprocessing.Drawing = Me.WorkDocument.GetDrawing(FileName)
-        If dWork Is Nothing Then
+        Dim drawingWork As DocumentFormat.OpenXml.Wordprocessing.Drawing = Me.WorkDocument.GetDrawing(FileName)
+        If drawingWork Is Nothing Then
             Return False
         End If
-        Dim runWork As DocumentFormat.OpenXml.Wordprocessing.Run = dWork.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.Run).FirstOrDefault()
+        Dim runWork As DocumentFormat.OpenXml.Wordprocessing.Run = drawingWork.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.Run).FirstOrDefault()
         ' The caption is searched for only among the runs of the picture's own paragraph. The
         ' first run holding AlternateContent is taken as the caption box, so another floating
         ' object placed earlier in that paragraph would be picked instead.
@@ -27,33 +27,33 @@ Public Class Verifier1_4_1
         If runWorkList Is Nothing OrElse runWorkList.Count = 0 Then
             Return False
         End If
-        Dim runWork2 As DocumentFormat.OpenXml.Wordprocessing.Run = runWorkList.FirstOrDefault()
-        Dim gWork As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Graphic) = runWork2.Descendants(Of DocumentFormat.OpenXml.Drawing.Graphic)()
-        If gWork Is Nothing OrElse gWork.Count = 0 Then
+        Dim captionRunWork As DocumentFormat.OpenXml.Wordprocessing.Run = runWorkList.FirstOrDefault()
+        Dim graphicsWork As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Graphic) = captionRunWork.Descendants(Of DocumentFormat.OpenXml.Drawing.Graphic)()
+        If graphicsWork Is Nothing OrElse graphicsWork.Count = 0 Then
             Return False
         End If
-        Dim gWork2 As DocumentFormat.OpenXml.Drawing.Graphic = gWork.FirstOrDefault()
-        Dim dWork2 As DocumentFormat.OpenXml.Wordprocessing.Drawing = gWork2.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault()
+        Dim captionGraphicWork As DocumentFormat.OpenXml.Drawing.Graphic = graphicsWork.FirstOrDefault()
+        Dim captionDrawingWork As DocumentFormat.OpenXml.Wordprocessing.Drawing = captionGraphicWork.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault()
         ' Only an anchored, floating drawing has an Anchor, and the vertical offset read below
         ' depends on it.
-        Dim anchorWork As DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor = dWork2.Elements(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor).FirstOrDefault()
+        Dim anchorWork As DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor = captionDrawingWork.Elements(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor).FirstOrDefault()
         If anchorWork Is Nothing Then
             Return False
         End If
 
         ' The answer side is not null-checked, so the answer document must contain the same
         ' picture, caption run and anchor or these lines throw.
-        Dim dAnswer As DocumentFormat.OpenXml.Wordprocessing.Drawing = Me.AnswerDocument.GetDrawing(FileName)
-        Dim runAnswer As DocumentFormat.OpenXml.Wordprocessing.Run = dAnswer.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.Run).FirstOrDefault()
+        Dim drawingAnswer As DocumentFormat.OpenXml.Wordprocessing.Drawing = Me.AnswerDocument.GetDrawing(FileName)
+        Dim runAnswer As DocumentFormat.OpenXml.Wordprocessing.Run = drawingAnswer.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.Run).FirstOrDefault()
         Dim runAnswerList As IEnumerable(Of DocumentFormat.OpenXml.Wordprocessing.Run) = runAnswer.Parent.Elements(Of DocumentFormat.OpenXml.Wordprocessing.Run).Where(Function(r) 0 < r.Elements(Of DocumentFormat.OpenXml.AlternateContent).Count)
-        Dim runAnswer2 As DocumentFormat.OpenXml.Wordprocessing.Run = runAnswerList.FirstOrDefault()
-        Dim gAnswer As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Graphic) = runAnswer2.Descendants(Of DocumentFormat.OpenXml.Drawing.Graphic)()
-        Dim gAnswer2 As DocumentFormat.OpenXml.Drawing.Graphic = gAnswer.FirstOrDefault()
-        Dim dAnswer2 As DocumentFormat.OpenXml.Wordprocessing.Drawing = gAnswer2.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault()
-        Dim anchorAnswer As DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor = dAnswer2.Elements(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor).FirstOrDefault()
+        Dim captionRunAnswer As DocumentFormat.OpenXml.Wordprocessing.Run = runAnswerList.FirstOrDefault()
+        Dim graphicsAnswer As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Graphic) = captionRunAnswer.Descendants(Of DocumentFormat.OpenXml.Drawing.Graphic)()
+        Dim captionGraphicAnswer As DocumentFormat.OpenXml.Drawing.Graphic = graphicsAnswer.FirstOrDefault()
+        Dim captionDrawingAnswer As DocumentFormat.OpenXml.Wordprocessing.Drawing = captionGraphicAnswer.Ancestors(Of DocumentFormat.OpenXml.Wordprocessing.Drawing).FirstOrDefault()
+        Dim anchorAnswer As DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor = captionDrawingAnswer.Elements(Of DocumentFormat.OpenXml.Drawing.Wordprocessing.Anchor).FirstOrDefault()
 
 
-        If Not MeanTexts.Contains(gWork2.InnerText) Then
+        If Not MeanTexts.Contains(captionGraphicWork.InnerText) Then
             Return False
         End If
 

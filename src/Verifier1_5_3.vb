@@ -15,15 +15,15 @@ Public Class Verifier1_5_3
             Return False
         End If
 
-        Dim table_0 As Table = workDocument.GetTables().FirstOrDefault()
-        Dim answerTable_0 As Table = answerDocument.GetTables().FirstOrDefault()
+        Dim workTable As Table = workDocument.GetTables().FirstOrDefault()
+        Dim answerTable As Table = answerDocument.GetTables().FirstOrDefault()
 
-        Dim tablePro_0 As TableProperties = table_0.Elements(Of TableProperties)().FirstOrDefault()
-        Dim ansTablePro_0 As TableProperties = answerTable_0.Elements(Of TableProperties)().FirstOrDefault()
+        Dim workTableProperties As TableProperties = workTable.Elements(Of TableProperties)().FirstOrDefault()
+        Dim answerTableProperties As TableProperties = answerTable.Elements(Of TableProperties)().FirstOrDefault()
 
         ' Only the first table of each document is compared, by the TableCaption value in its
         ' properties.
-        If Not IsSameVal_OpenXmlLeafElement(tablePro_0.TableCaption, ansTablePro_0.TableCaption) Then
+        If Not IsSameVal_OpenXmlLeafElement(workTableProperties.TableCaption, answerTableProperties.TableCaption) Then
             Return False
         End If
 

@@ -73,13 +73,13 @@ Public Class Verifier3_3_1
         Dim meanParagraph = WorkDocument.GetParagraph(MeanTextStart, True, False, True)
         Dim paragraphs = WorkDocument.GetParagraphs
         Dim idx = paragraphs.IndexOf(meanParagraph)
-        Dim prv = paragraphs(idx - 1)
+        Dim previousParagraph = paragraphs(idx - 1)
 
-        If Not prv.ParagraphProperties?.Justification Is Nothing Then Return False
-        If Not prv.ParagraphProperties?.ParagraphMarkRunProperties Is Nothing Then
-            If prv.ParagraphProperties.ParagraphMarkRunProperties.Elements(Of Italic).Count > 0 Then Return False
+        If Not previousParagraph.ParagraphProperties?.Justification Is Nothing Then Return False
+        If Not previousParagraph.ParagraphProperties?.ParagraphMarkRunProperties Is Nothing Then
+            If previousParagraph.ParagraphProperties.ParagraphMarkRunProperties.Elements(Of Italic).Count > 0 Then Return False
         End If
-        For Each run In prv.Elements(Of Run)()
+        For Each run In previousParagraph.Elements(Of Run)()
             ' Runs without properties are skipped, so plain unformatted runs pass.
             If run.RunProperties Is Nothing Then
                 Continue For

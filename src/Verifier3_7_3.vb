@@ -18,14 +18,14 @@ Public Class Verifier3_7_3
         If targetRun.RunProperties Is Nothing Then
             Return False
         End If
-        Dim hilight As Highlight =
+        Dim highlight As Highlight =
             targetRun.RunProperties.Highlight
-        If hilight Is Nothing Then
+        If highlight Is Nothing Then
             Return False
         End If
 
         ' Only yellow passes. Any other highlight color fails.
-        If Not hilight.Val.Value = HighlightColorValues.Yellow Then
+        If Not highlight.Val.Value = HighlightColorValues.Yellow Then
             Return False
         End If
 

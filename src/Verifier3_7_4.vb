@@ -20,13 +20,13 @@ Public Class Verifier3_7_4
             Return False
         End If
 
-        Dim drawes As IEnumerable(Of Drawing) =
+        Dim drawings As IEnumerable(Of Drawing) =
             workRun.Elements(Of Drawing)()
         ' The run must hold exactly one drawing. Zero or several drawings both fail.
-        If drawes.Count <> 1 Then
+        If drawings.Count <> 1 Then
             Return False
         End If
-        Dim workDrawing As Drawing = drawes(0)
+        Dim workDrawing As Drawing = drawings(0)
 
 
         Dim paraWrapperA As WordprocessingDocument.ParagraphWrapper =
@@ -60,45 +60,45 @@ Public Class Verifier3_7_4
         If workEL Is Nothing Then
             Return False
         End If
-        Dim workRef As DocumentFormat.OpenXml.Drawing.Reflection =
+        Dim workReflection As DocumentFormat.OpenXml.Drawing.Reflection =
             workEL.Elements(Of DocumentFormat.OpenXml.Drawing.Reflection).FirstOrDefault
-        Dim answerRef As DocumentFormat.OpenXml.Drawing.Reflection =
+        Dim answerReflection As DocumentFormat.OpenXml.Drawing.Reflection =
             answerEL.Elements(Of DocumentFormat.OpenXml.Drawing.Reflection).FirstOrDefault
-        If workRef Is Nothing Then
+        If workReflection Is Nothing Then
             Return False
         End If
 
         ' Each reflection attribute is compared on its own, so a difference in any one of them,
         ' such as blur or end position, fails.
-        If Not IsSameVal_OpenXmlSimpleType(workRef.Alignment, answerRef.Alignment, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workReflection.Alignment, answerReflection.Alignment, Nothing) Then
             Return False
         End If
 
-        If Not IsSameVal_OpenXmlSimpleType(workRef.BlurRadius, answerRef.BlurRadius, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workReflection.BlurRadius, answerReflection.BlurRadius, Nothing) Then
             Return False
         End If
 
-        If Not IsSameVal_OpenXmlSimpleType(workRef.Direction, answerRef.Direction, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workReflection.Direction, answerReflection.Direction, Nothing) Then
             Return False
         End If
 
-        If Not IsSameVal_OpenXmlSimpleType(workRef.EndAlpha, answerRef.EndAlpha, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workReflection.EndAlpha, answerReflection.EndAlpha, Nothing) Then
             Return False
         End If
 
-        If Not IsSameVal_OpenXmlSimpleType(workRef.EndPosition, answerRef.EndPosition, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workReflection.EndPosition, answerReflection.EndPosition, Nothing) Then
             Return False
         End If
 
-        If Not IsSameVal_OpenXmlSimpleType(workRef.RotateWithShape, answerRef.RotateWithShape, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workReflection.RotateWithShape, answerReflection.RotateWithShape, Nothing) Then
             Return False
         End If
 
-        If Not IsSameVal_OpenXmlSimpleType(workRef.StartOpacity, answerRef.StartOpacity, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workReflection.StartOpacity, answerReflection.StartOpacity, Nothing) Then
             Return False
         End If
 
-        If Not IsSameVal_OpenXmlSimpleType(workRef.StartPosition, answerRef.StartPosition, Nothing) Then
+        If Not IsSameVal_OpenXmlSimpleType(workReflection.StartPosition, answerReflection.StartPosition, Nothing) Then
             Return False
         End If
         Return True

@@ -174,38 +174,38 @@ Public Class Verifier4_2_1
             Return Nothing
         End If
 
-        Dim np As NumberingProperties = paragraph.ParagraphProperties.Elements(Of NumberingProperties)().FirstOrDefault()
-        If np Is Nothing Then
+        Dim numberingProperties As NumberingProperties = paragraph.ParagraphProperties.Elements(Of NumberingProperties)().FirstOrDefault()
+        If numberingProperties Is Nothing Then
             Return Nothing
         End If
 
         Dim numbering As Numbering = DirectCast(document.NumberingDefinitionsPart.RootElement, Numbering)
         ' The paragraph's numId picks the num instance. That instance then names its
         ' abstractNum.
-        Dim ni As NumberingInstance = numbering.Elements(Of NumberingInstance)().FirstOrDefault(Function(inst) IsSameVal_OpenXmlSimpleType(inst.NumberID, np.NumberingId.Val, Nothing))
-        If ni Is Nothing Then
+        Dim numberingInstance As NumberingInstance = numbering.Elements(Of NumberingInstance)().FirstOrDefault(Function(inst) IsSameVal_OpenXmlSimpleType(inst.NumberID, numberingProperties.NumberingId.Val, Nothing))
+        If numberingInstance Is Nothing Then
             Return Nothing
         End If
 
         ' リスト名を取得
-        Dim abstractNumID As AbstractNumId = ni.AbstractNumId
+        Dim abstractNumID As AbstractNumId = numberingInstance.AbstractNumId
         If abstractNumID Is Nothing Then
             Return Nothing
         End If
 
-        Dim an As AbstractNum = numbering.Elements(Of AbstractNum).FirstOrDefault(Function(n) IsSameVal_OpenXmlSimpleType(n.AbstractNumberId, abstractNumID.Val, Nothing))
-        If an Is Nothing Then
+        Dim abstractNum As AbstractNum = numbering.Elements(Of AbstractNum).FirstOrDefault(Function(n) IsSameVal_OpenXmlSimpleType(n.AbstractNumberId, abstractNumID.Val, Nothing))
+        If abstractNum Is Nothing Then
             Return Nothing
         End If
 
-        Dim nlr As NumberingLevelReference = np.NumberingLevelReference
-        If nlr Is Nothing Then
+        Dim numberingLevelReference As NumberingLevelReference = numberingProperties.NumberingLevelReference
+        If numberingLevelReference Is Nothing Then
             Return Nothing
         End If
 
         ' Level indexes are compared with the paragraph's ilvl. For example, ilvl 0 picks the
         ' level with w:ilvl="0".
-        Return an.Elements(Of Level).FirstOrDefault(Function(l) IsSameVal_OpenXmlSimpleType(l.LevelIndex, np.NumberingLevelReference.Val, Nothing))
+        Return abstractNum.Elements(Of Level).FirstOrDefault(Function(l) IsSameVal_OpenXmlSimpleType(l.LevelIndex, numberingProperties.NumberingLevelReference.Val, Nothing))
 
     End Function
 

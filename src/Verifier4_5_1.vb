@@ -42,14 +42,14 @@ Public Class Verifier4_5_1
             Dim work_ParagraphList = work_ShapeList(l).Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)()
             Dim answer_ParagraphList = answer_ShapeList(l).Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)()
 
-            Dim work_Count2 = work_ParagraphList.Count()
-            Dim answer_Count2 = answer_ParagraphList.Count()
+            Dim work_ParagraphCount = work_ParagraphList.Count()
+            Dim answer_ParagraphCount = answer_ParagraphList.Count()
 
-            If Not work_Count2 = answer_Count2 Then Return False
+            If Not work_ParagraphCount = answer_ParagraphCount Then Return False
 
             ' Paragraphs are paired by order, and only their plain text is compared, so
             ' formatting is ignored. A shape with no paragraphs on either side passes.
-            For m As Integer = 0 To work_Count2 - 1
+            For m As Integer = 0 To work_ParagraphCount - 1
                 Dim workText As String = work_ParagraphList(m).InnerText
                 Dim answerText As String = answer_ParagraphList(m).InnerText
 

@@ -24,16 +24,16 @@ Public Class Verifier4_6_3
       Return False
     End If
 
-    Dim worktable2 As Table = WorkDocument.GetTables()(1)
-    Dim worktable2Index As Integer = WorkDocument.Body.ChildElements.IndexOf(worktable2)
+    Dim workSecondTable As Table = WorkDocument.GetTables()(1)
+    Dim workSecondTableIndex As Integer = WorkDocument.Body.ChildElements.IndexOf(workSecondTable)
     ' Two positions after the first table means the empty paragraph is the only body element
     ' between the tables.
-    If worktableIndex + 2 <> worktable2Index Then
+    If worktableIndex + 2 <> workSecondTableIndex Then
       Return False
     End If
 
-    Dim answertable2 As Table = AnswerDocument.GetTables()(1)
-    Return IsSameTableString(worktable2, answertable2)
+    Dim answerSecondTable As Table = AnswerDocument.GetTables()(1)
+    Return IsSameTableString(workSecondTable, answerSecondTable)
   End Function
 
   ''' <summary>

@@ -139,15 +139,15 @@ Public Class Verifier5_3_4
             If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workSz.Val, answerSz.Val, Nothing) Then Return False
         End If
 
-        Dim workU As Underline = workPMRPr.Elements(Of Underline)().FirstOrDefault()
-        Dim answerU As Underline = answerPMRPr.Elements(Of Underline)().FirstOrDefault()
+        Dim workUnderline As Underline = workPMRPr.Elements(Of Underline)().FirstOrDefault()
+        Dim answerUnderline As Underline = answerPMRPr.Elements(Of Underline)().FirstOrDefault()
 
         ' 下線がどちらも存在しているか判定
-        If workU Is Nothing Xor answerU Is Nothing Then Return False
+        If workUnderline Is Nothing Xor answerUnderline Is Nothing Then Return False
 
-        If workU IsNot Nothing AndAlso answerU IsNot Nothing Then
-            If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of UnderlineValues))(workU.Val, answerU.Val, Nothing) Then Return False ' 下線の種類
-            If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workU.Color, answerU.Color, Nothing) Then Return False ' 下線の色
+        If workUnderline IsNot Nothing AndAlso answerUnderline IsNot Nothing Then
+            If Not IsSameVal_OpenXmlSimpleType(Of EnumValue(Of UnderlineValues))(workUnderline.Val, answerUnderline.Val, Nothing) Then Return False ' 下線の種類
+            If Not IsSameVal_OpenXmlSimpleType(Of StringValue)(workUnderline.Color, answerUnderline.Color, Nothing) Then Return False ' 下線の色
         End If
 
         Return True
